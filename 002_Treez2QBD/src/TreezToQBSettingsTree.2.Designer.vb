@@ -1,0 +1,53 @@
+Partial Class TreezToQBSettingsTree
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents scSettings As SplitContainer
+    Friend WithEvents tvSettings As TreeView
+    Friend WithEvents btnExit As System.Windows.Forms.Button
+    Friend WithEvents btnSave As System.Windows.Forms.Button
+    Friend WithEvents lblStatus As System.Windows.Forms.Label
+    Friend WithEvents panEntity As System.Windows.Forms.Panel
+    Friend WithEvents panSharedFolder As System.Windows.Forms.Panel
+    Friend WithEvents btnBrowseSharedFolder As System.Windows.Forms.Button
+    Friend WithEvents txtSharedFolder As System.Windows.Forms.TextBox
+    Friend WithEvents lblSharedFolder As System.Windows.Forms.Label
+    Friend WithEvents btnEntityDelete As System.Windows.Forms.Button
+    Friend WithEvents btnEntityAddUpdate As System.Windows.Forms.Button
+    Friend WithEvents lbEntity As System.Windows.Forms.ListBox
+    Friend WithEvents cmbEntityQBFile As System.Windows.Forms.ComboBox
+    Friend WithEvents txtEntityName As System.Windows.Forms.TextBox
+    Friend WithEvents cmbEntityType As System.Windows.Forms.ComboBox
+    Friend WithEvents lblEntityQBFile As Label
+    Friend WithEvents lblEntityName As Label
+    Friend WithEvents lblEntityType As Label
+    Friend WithEvents dtReceiptLastProcessed As DateTimePicker
+    Friend WithEvents lblReceiptLastProcessed As System.Windows.Forms.Label
+    Friend WithEvents btnEntityClear As Button
+    Friend WithEvents lblEntityID As Label
+    Friend WithEvents cmbSalesRecCustomer As ComboBox
+    Friend WithEvents lblSalesRecCustomer As Label
+    Friend WithEvents cmbSubtotalItem As System.Windows.Forms.ComboBox
+    Friend WithEvents lblSubtotalItem As System.Windows.Forms.Label
+    Friend WithEvents cbAutomatedProcess As System.Windows.Forms.CheckBox
+    Friend WithEvents txtLogRetention As System.Windows.Forms.TextBox
+    Friend WithEvents lblLogRetention As System.Windows.Forms.Label
+    Friend WithEvents lblQBFileStatus As System.Windows.Forms.Label
+    Friend WithEvents dtBillLastProcessed As System.Windows.Forms.DateTimePicker
+    Friend WithEvents lblBillLastProcessed As System.Windows.Forms.Label
+    Friend WithEvents gbBills As System.Windows.Forms.GroupBox
+    Friend WithEvents cmbBillAPAccount As System.Windows.Forms.ComboBox
+    Friend WithEvents lblBillAPAccount As System.Windows.Forms.Label
+    Friend WithEvents gbSalesReceipts As System.Windows.Forms.GroupBox
+    Friend WithEvents cmbBillExciseCOGSAccount As ComboBox
+    Friend WithEvents lblExciseCOGSAccount As Label
+    Friend WithEvents gbCashDrop As GroupBox
+    Friend WithEvents lblDropLastProcessed As Label
+    Friend WithEvents dtDropLastProcessed As DateTimePicker
+    Friend WithEvents cmbQBClass As ComboBox
+    Friend WithEvents lblQBClass As Label
+    Friend WithEvents lblDropXref As Label
+    Friend WithEvents dgvDropXref As DataGridView
+    Friend WithEvents tcEntity As TabControl
+    Friend WithEvents tcEntitySalesReceipts As TabPage
+    Friend WithEvents tcEntityBills As TabPage
+End Class

@@ -1,0 +1,49 @@
+Partial Class TreezToQBSettingsTree
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents lblQBReportingPassword As Label
+    Friend WithEvents lblQBReportUser As Label
+    Friend WithEvents lblQBVersion As Label
+    Friend WithEvents txtQBVersion As TextBox
+    Friend WithEvents lblQBPathRealm As Label
+    Friend WithEvents txtQBPathOrRealm As TextBox
+    Friend WithEvents btnQBSaveFiles As Button
+    Friend WithEvents btnQBDesktop As Button
+    Friend WithEvents lblQBCompanyFile As Label
+    Friend WithEvents txtQBCompanyName As TextBox
+    Friend WithEvents lbQBFiles As ListBox
+    Friend WithEvents lblQBFileID As Label
+    Friend WithEvents txtQBFileID As TextBox
+    Friend WithEvents lnkMapProducts As LinkLabel
+    Friend WithEvents cmbGroupMedicalThirdParty As ComboBox
+    Friend WithEvents lblGroupMed3rdParty As Label
+    Friend WithEvents lblMedicalGroupBy As Label
+    Friend WithEvents cmbGroupAdultMedicalBy As ComboBox
+    Friend WithEvents lblAdultMedical As Label
+    Friend WithEvents cbBreakoutAdultMedical As CheckBox
+    Friend WithEvents cmbInvAdjustExciseTaxAdjustment As ComboBox
+    Friend WithEvents lblInvAdjustExciseTaxAdjustment As Label
+    Friend WithEvents cbReducedVendorCreditFilter As CheckBox
+    Friend WithEvents cbReducedBillFilter As CheckBox
+    Friend WithEvents lblReducedVendorCreditFilter As Label
+    Friend WithEvents lblReducedBillFilter As Label
+    Friend WithEvents cmbCardFeesItem As ComboBox
+    Friend WithEvents lblCardFeesItem As Label
+    Friend WithEvents lblExciseInCOGS As Label
+    Friend WithEvents txtProcessBuffer As TextBox
+    Friend WithEvents lblProcessBuffer As Label
+    Friend WithEvents lblBillUseVendorMap As Label
+    Friend WithEvents cbBillUseVendorMap As CheckBox
+    Friend WithEvents lblVendorXref As Label
+    Friend WithEvents dgvVendorXref As DataGridView
+    Friend WithEvents cmbBillNonProductOffsetAccount As ComboBox
+    Friend WithEvents lblNonProductOffsetAccount As Label
+    Friend WithEvents cmbTipItem As ComboBox
+    Friend WithEvents lblTipItem As Label
+    Friend WithEvents lblExcludeInvAdjust As Label
+    Friend WithEvents cbExcludeInvAdjust As CheckBox
+    Friend WithEvents lblExcludeCashMovement As Label
+    Friend WithEvents cbExcludeCashMovement As CheckBox
+    Friend WithEvents lblExcludeBills As Label
+    Friend WithEvents cbExcludeBills As CheckBox
+End Class

@@ -1,0 +1,443 @@
+Imports System.IO
+Imports System.Security.Cryptography
+Imports QBSDKHelperV2
+Imports System.Drawing
+Imports System.Data.SqlClient
+Imports Treez2QBD.TreezToQBMethodHelper
+Imports Treez2QBD.TreezToQBClassHelper
+
+Partial Public Class TreezToQBSettingsTree
+    Inherits System.Windows.Forms.Form
+
+    Private Sub txtEntityName_TextChanged(sender As Object, e As EventArgs) Handles txtEntityName.TextChanged
+        If String.IsNullOrEmpty(txtEntityName.Text) Then
+            btnEntityAddUpdate.Enabled = False
+        Else
+            btnEntityAddUpdate.Enabled = True
+        End If
+        ' The button captions also act as mode flags. The Leave handler and the Add/Update click
+        ' compare against "Add" and "Update", so renaming these strings changes behaviour.
+        If lbEntity.SelectedIndex < 0 Then
+            btnEntityAddUpdate.Text = "Add"
+            btnEntityClear.Text = "Clear"
+        Else
+            btnEntityAddUpdate.Text = "Update"
+            btnEntityClear.Text = "Reset"
+        End If
+        ' While the form is being filled or cleared, initializing is set, so these programmatic
+        ' text changes do not overwrite currentEntity.
+        If Not initializing Then currentEntity.EntityName = txtEntityName.Text.Trim
+    End Sub
+
+
+    Private Sub txtEntityName_Leave(sender As Object, e As EventArgs) Handles txtEntityName.Leave
+        If txtEntityName.Text = "" Then
+            btnEntityAddUpdate.Enabled = False
+        Else
+            'Check for Max Limit on number of entities  
+            If appSettings.TreezEntitySettings.Count < maxDatabaseLicense Then
+                atMaxEntity = False
+                btnEntityAddUpdate.Enabled = True
+            Else
+                If btnEntityAddUpdate.Text = "Add" Then
+                    atMaxEntity = True
+                    Dim msg As String = "Your account allows a maximum of " & maxDatabaseLicense.ToString & " stores."
+                    msg &= vbLf & "There are currently " & appSettings.TreezEntitySettings.Count.ToString & " stores set up."
+                    msg &= vbLf & vbLf & "Changes to existing stores are disabled until the number" & vbLf & "of stores no longer exceeds the maximum allowed." & vbLf
+                    msg &= vbLf & "Contact Fabrikam Software to add additional licensing."
+                    MessageBox.Show(msg, "Max Store Limit")
+                    btnEntityAddUpdate.Enabled = False
+                    ' This clears the typed name along with the rest of the form, so the refused
+                    ' entry is discarded.
+                    ResetEntity()
+                End If
+            End If
+        End If
+    End Sub
+
+    Private Sub btnEntityAddUpdate_Click(sender As Object, e As EventArgs) Handles btnEntityAddUpdate.Click
+        ' An empty result means validation passed. If the user declines to save with issues,
+        ' msgTxt stays non-empty and nothing below runs.
+        Dim msgTxt As String = ValidateSettings("Entity")
+        If String.IsNullOrEmpty(msgTxt) Then
+            currentEntity.PartialEntityData = False
+        Else
+            If MessageBox.Show("Do you want to save the changes with these validation issues:" & vbLf & vbLf & msgTxt, "Validation Issues", MessageBoxButtons.YesNo) = Windows.Forms.DialogResult.Yes Then
+                currentEntity.PartialEntityData = True
+                msgTxt = ""
+            End If
+        End If
+        If String.IsNullOrEmpty(msgTxt) Then
+            If btnEntityAddUpdate.Text = "Update" Then
+                ' Update replaces the entry in place by removing it, then adding the edited copy
+                ' below. This relies on the listbox being bound to entitySettingsList, so its
+                ' SelectedIndex is also the list index.
+                entitySettingsList.RemoveAt(lbEntity.SelectedIndex)
+            End If
+            ' An updated entry keeps the Id parsed from lblEntityID. Only new entries, or those
+            ' without a Guid, get a fresh one.
+            If currentEntity.Id Is Nothing OrElse currentEntity.Id = Guid.Empty Then
+                currentEntity.Id = Guid.NewGuid
+            End If
+            entitySettingsList.Add(currentEntity)
+            ' The list is kept sorted by name after every add, so the listbox order follows
+            ' EntityName rather than insertion order.
+            entitySettingsList.Sort(Function(x, y) x.EntityName.CompareTo(y.EntityName))
+            ResetEntityListbox()
+            ResetEntity()
+            SaveSettings()
+        End If
+    End Sub
+
+    Private Sub btnEntityClear_Click(sender As Object, e As EventArgs) Handles btnEntityClear.Click
+        ResetEntity()
+    End Sub
+
+    Private Sub ResetEntity()
+        ' Setting initializing blocks change handlers from copying half-cleared controls into
+        ' currentEntity. It is reset before currentEntity is rebuilt below.
+        initializing = True
+        CloseQBFile()
+        lblQBFileStatus.Text = "Not Connected"
+        ' Refresh repaints the label at once, before the blocking work that follows.
+        lblQBFileStatus.Refresh()
+        lnkMapProducts.Enabled = False
+        lnkMapPayments.Enabled = False
+        lnkMapTaxes.Enabled = False
+
+        lblEntityID.Text = ""
+        txtEntityName.Text = ""
+        cbExciseInCOGS.Checked = False
+        cbExcludeBills.Checked = False
+        cbExcludeCashMovement.Checked = False
+        cbExcludeInvAdjust.Checked = False
+        cbShowDiscount.Checked = False
+        txtProcessBuffer.Text = "0"
+
+        txtAPIClientID.Text = ""
+        txtAPIClientSecret.Text = ""
+        txtAPIStoreId.Text = ""
+        btnTestAPIConnection.Visible = False
+
+        lblDiscountItem.Visible = cbShowDiscount.Checked
+        cmbDiscountItem.Visible = cbShowDiscount.Checked
+        cbShowReturn.Checked = False
+        lblReturnItem.Visible = cbShowReturn.Checked
+        cmbReturnItem.Visible = cbShowReturn.Checked
+
+        cbBreakoutAdultMedical.Checked = False
+        lblMedicalGroupBy.Visible = cbBreakoutAdultMedical.Checked
+        lblGroupMed3rdParty.Visible = cbBreakoutAdultMedical.Checked
+        cmbGroupAdultMedicalBy.Visible = cbBreakoutAdultMedical.Checked
+        cmbGroupMedicalThirdParty.Visible = cbBreakoutAdultMedical.Checked
+
+        ' An index of -1 makes the name TextChanged handler show "Add"/"Clear". The captions are
+        ' also set explicitly below.
+        lbEntity.SelectedIndex = -1
+        lbEntityLastIndex = lbEntity.SelectedIndex
+        cmbEntityType.SelectedIndex = 0
+        cmbEntityQBFile.SelectedIndex = 0
+        dtReceiptLastProcessed.Value = defaultProcessDate
+        dtBillLastProcessed.Value = defaultProcessDate
+        dtBillCreditLastProcessed.Value = defaultProcessDate
+        dtDropLastProcessed.Value = defaultProcessDate
+        dtInvAdjustProcessed.Value = defaultProcessDate
+        cbAutomatedProcess.Checked = False
+        btnEntityAddUpdate.Text = "Add"
+        btnEntityClear.Text = "Clear"
+        btnEntityDelete.Enabled = False
+
+        'Product Mapping 
+        ClearComboBox(cmbSalesRecCustomer)
+        ClearComboBox(cmbQBClass)
+
+        'Payment Mapping
+        ClearComboBox(cmbPointsAccount)
+        ClearComboBox(cmbCardFeesItem)
+        ClearComboBox(cmbTipItem)
+        ClearComboBox(cmbSubtotalItem)
+        ClearComboBox(cmbTotalSalesOffestItem)
+        ClearComboBox(cmbDiscountItem)
+
+        'Tax Mapping 
+        ClearComboBox(cmbReturnItem)
+
+        'Bill processing 
+        ClearComboBox(cmbBillAPAccount)
+        ClearComboBox(cmbBillExciseCOGSAccount)
+        ClearComboBox(cmbBillNonProductOffsetAccount)
+
+        'Vendor Credit Processing
+        ClearComboBox(cmbDropClearingAccount)
+
+        cbBillTreezPORefNum.Checked = False
+        cbReducedBillFilter.Checked = False
+        cbReducedVendorCreditFilter.Checked = False
+        cbBillUseVendorMap.Checked = False
+        lblVendorXref.Visible = cbBillUseVendorMap.Checked
+        dgvVendorXref.Visible = cbBillUseVendorMap.Checked
+
+        'Cash Drop Processing 
+        cbCashDropSummary.Checked = False
+        ' Columns are cleared first, so the Count check below is always true and the grid is
+        ' rebuilt empty.
+        dgvDropXref.Columns.Clear()
+        dgvDropXref.DataSource = Nothing
+        qbCashDropAccountList = Nothing
+        qbCashDropAccountList = New List(Of QBSDKHelper.Account)
+        If dgvDropXref.Columns.Count < 1 Then Call SetupCashDropXrefGrid()
+
+        'InvAdjust Processing 
+        ClearComboBox(cmbInvAdjustExciseTaxAdjustment)
+        dgvInvAdjustXref.Columns.Clear()
+        dgvInvAdjustXref.DataSource = Nothing
+        qbInvAdjustAccountList = Nothing
+        qbInvAdjustAccountList = New List(Of QBSDKHelper.Account)
+        If dgvInvAdjustXref.Columns.Count < 1 Then Call SetupInvAdjustXrefGrid()
+
+        'Vendor Grid 
+        dgvVendorXref.Columns.Clear()
+        dgvVendorXref.DataSource = Nothing
+        qbVendorList = Nothing
+        qbVendorList = New List(Of QBSDKHelper.Vendor)
+        If dgvVendorXref.Columns.Count < 1 Then Call SetupVendorXrefGrid()
+
+        Call EmptyLists()
+        initializing = False
+        ' Two separate calls give currentEntity and initialEntity their own instances, so edits to
+        ' one do not show in the other.
+        currentEntity = SetEntityFromEntry()
+        initialEntity = SetEntityFromEntry()
+        ' SetEntityFromEntry does not fill the product, payment or tax mappings, so each entity
+        ' starts with empty lists here instead of Nothing.
+        currentEntity.ProductXref = New List(Of ProductXref)
+        initialEntity.ProductXref = New List(Of ProductXref)
+        currentEntity.PaymentItemXref = New List(Of PaymentXref)
+        initialEntity.PaymentItemXref = New List(Of PaymentXref)
+        currentEntity.TaxItemXref = New List(Of TreezXref)
+        initialEntity.TaxItemXref = New List(Of TreezXref)
+        txtEntityName.SelectAll()
+        txtEntityName.Focus()
+    End Sub
+
+    Private Sub CloseQBFile()
+        lblQBFileStatus.ForeColor = Color.Red
+        ' This uses ActiveQBFileAndPath before it is cleared below.
+        lblQBFileStatus.Text = "Closing Connection to " & Path.GetFileName(ActiveQBFileAndPath)
+        lblQBFileStatus.Refresh()
+        If qbconn IsNot Nothing Then
+            ' qbconn is closed but not set to Nothing here, so a later call closes it again.
+            WaitCursor()
+            qbconn.Close()
+            RegularCursor()
+        End If
+        qbComp = Nothing
+        ActiveQBFileAndPath = ""
+    End Sub
+
+    ''' <summary>
+    ''' A bound combo box cannot have its Items edited, so the DataSource is removed before
+    ''' clearing.
+    ''' </summary>
+    Private Sub ClearComboBox(ByRef comboBox As ComboBox)
+        If comboBox.DataSource Is Nothing Then
+            comboBox.Items.Clear()
+        Else
+            comboBox.DataSource = Nothing
+            comboBox.Items.Add("")
+            comboBox.Items.Clear()
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Each list is replaced by a new empty instance rather than cleared in place.
+    ''' </summary>
+    Private Sub EmptyLists()
+        qbClassList = New List(Of QBSDKHelper.Class)
+        qbCustomerList = New List(Of QBSDKHelper.Customer)
+        qbPaymentItemList = New List(Of QBSDKHelper.ItemPayment)
+        qbPaymentOffsetItemList = New List(Of QBSDKHelper.ItemOtherCharge)
+        qbPointsItemList = New List(Of QBSDKHelper.ItemOtherCharge)
+        qbNonInvCardFeesItemList = New List(Of QBSDKHelper.ItemOtherCharge)
+        qbTipItemList = New List(Of QBSDKHelper.ItemOtherCharge)
+        qbSubtotalItemList = New List(Of QBSDKHelper.ItemSubtotal)
+        qbTaxItemList = New List(Of QBSDKHelper.ItemOtherCharge)
+        qbTotalSalesOffsetItemList = New List(Of QBSDKHelper.ItemOtherCharge)
+        qbDiscountItemList = New List(Of QBSDKHelper.ItemDiscount)
+        qbReturnItemList = New List(Of QBSDKHelper.ItemOtherCharge)
+        qbBillAPAccountList = New List(Of QBSDKHelper.Account)
+        qbBillExciseCOGSAccountList = New List(Of QBSDKHelper.Account)
+        qbBillNonProductOffsetList = New List(Of QBSDKHelper.Account)
+        qbDropClearingAccountList = New List(Of QBSDKHelper.Account)
+        qbCashDropAccountList = New List(Of QBSDKHelper.Account)
+        qbInvAdjustAccountList = New List(Of QBSDKHelper.Account)
+        qbVendorList = New List(Of QBSDKHelper.Vendor)
+        qbNonInventoryItemList = New List(Of QBSDKHelper.ItemNonInventory)
+        qbInvAssetAccountList = New List(Of QBSDKHelper.Account)
+        qbCOGSAccountList = New List(Of QBSDKHelper.Account)
+        qbCOGSAdultAccountList = New List(Of QBSDKHelper.Account)
+        qbCOGSMedicalAccountList = New List(Of QBSDKHelper.Account)
+        qbCOGS3rdPartyAccountList = New List(Of QBSDKHelper.Account)
+    End Sub
+
+    ''' <summary>
+    ''' This builds a new TreezEntity from the current control values. It does not modify
+    ''' currentEntity.
+    ''' </summary>
+    Private Function SetEntityFromEntry() As TreezEntity
+        Dim entityToSave As New TreezEntity
+
+        ' An empty label means a new entry, so Id is left as Nothing and a Guid is assigned on
+        ' save. A non-GUID label text makes Guid.Parse throw.
+        If String.IsNullOrEmpty(lblEntityID.Text) Then
+            entityToSave.Id = Nothing
+        Else
+            entityToSave.Id = Guid.Parse(lblEntityID.Text)
+        End If
+        entityToSave.EntityName = txtEntityName.Text.Trim
+        Dim ib As Integer
+        ' Non-numeric text leaves ProcessBuffer at the TreezEntity default instead of failing. For
+        ' example, "abc" is skipped and "5" is stored.
+        If Integer.TryParse(txtProcessBuffer.Text.Trim, ib) Then
+            entityToSave.ProcessBuffer = txtProcessBuffer.Text.Trim
+        End If
+        ' This starts as partial. The Add/Update click clears it only when validation returns no
+        ' issues.
+        entityToSave.PartialEntityData = True 'Will be set to False later if everything is valid 
+        entityToSave.TreezAPIClientID = txtAPIClientID.Text.Trim
+        entityToSave.TreezAPIClientSecret = txtAPIClientSecret.Text.Trim
+        Dim id As Long
+        ' The store id is only set when the text fits a Long, so blank or non-numeric input leaves
+        ' the default.
+        If Long.TryParse(txtAPIStoreId.Text.Trim, id) Then
+            entityToSave.TreezAPIStoreID = Convert.ToInt64(txtAPIStoreId.Text.Trim)
+        End If
+        entityToSave.ExciseInCOGS = cbExciseInCOGS.Checked
+        entityToSave.QBFullFileName = cmbEntityQBFile.SelectedValue
+        entityToSave.QBClassID = cmbQBClass.SelectedValue
+        entityToSave.EntityType = cmbEntityType.SelectedItem
+        entityToSave.ShowDiscount = cbShowDiscount.Checked
+        entityToSave.ShowReturn = cbShowReturn.Checked
+        entityToSave.ReceiptLastProcessed = dtReceiptLastProcessed.Value.Date
+        entityToSave.BillLastProcessed = dtBillLastProcessed.Value.Date
+        entityToSave.BillCreditLastProcessed = dtBillCreditLastProcessed.Value.Date
+        entityToSave.DropLastProcessed = dtDropLastProcessed.Value.Date
+        entityToSave.InvAdjustLastProcessed = dtInvAdjustProcessed.Value.Date
+        entityToSave.ExcludeBillProcessing = cbExcludeBills.Checked
+        entityToSave.ExcludeCashMovementProcessing = cbExcludeCashMovement.Checked
+        entityToSave.ExcludeInvAdjustProcessing = cbExcludeInvAdjust.Checked
+        entityToSave.AllowAutomatedProcess = cbAutomatedProcess.Checked
+
+        'Product Mapping
+        entityToSave.QBReceiptCustomerItemID = cmbSalesRecCustomer.SelectedValue
+
+        'Payment Mapping
+        entityToSave.QBPointsItemID = cmbPointsAccount.SelectedValue
+        entityToSave.QBNonInvFeesItemID = cmbCardFeesItem.SelectedValue
+        entityToSave.QBTipItemID = cmbTipItem.SelectedValue
+        entityToSave.QBSubtotalItemID = cmbSubtotalItem.SelectedValue
+        entityToSave.QBTotalSalesOffsetItemID = cmbTotalSalesOffestItem.SelectedValue
+        ' With no selection, an empty string is stored rather than SelectedValue.
+        If Not cmbDiscountItem.SelectedIndex < 0 Then
+            entityToSave.QBDiscountItemID = cmbDiscountItem.SelectedValue
+        Else
+            entityToSave.QBDiscountItemID = ""
+        End If
+
+        'Tax Mapping 
+        If Not cmbReturnItem.SelectedIndex < 0 Then
+            entityToSave.QBReturnItemID = cmbReturnItem.SelectedValue
+        Else
+            entityToSave.QBReturnItemID = ""
+        End If
+        entityToSave.BreakoutAdultMedical = cbBreakoutAdultMedical.Checked
+        If Not cmbGroupAdultMedicalBy.SelectedIndex < 0 Then
+            entityToSave.GroupAdultMedicalBy = cmbGroupAdultMedicalBy.SelectedItem
+        Else
+            entityToSave.GroupAdultMedicalBy = ""
+        End If
+        If Not cmbGroupMedicalThirdParty.SelectedIndex < 0 Then
+            entityToSave.GroupMedicalThirdPartyBy = cmbGroupMedicalThirdParty.SelectedItem
+        Else
+            entityToSave.GroupMedicalThirdPartyBy = ""
+        End If
+
+        'Bill processing 
+        entityToSave.QBBillAPAccountID = cmbBillAPAccount.SelectedValue
+        entityToSave.QBBillExciseCOGSAccountID = cmbBillExciseCOGSAccount.SelectedValue
+        entityToSave.QBBillNonProductOffsetAccountID = cmbBillNonProductOffsetAccount.SelectedValue
+        entityToSave.BillTreezPORefNum = cbBillTreezPORefNum.Checked
+        entityToSave.BillReducedFilter = cbReducedBillFilter.Checked
+        entityToSave.VendorCreditReducedFilter = cbReducedVendorCreditFilter.Checked
+        entityToSave.BillUseVendorMap = cbBillUseVendorMap.Checked
+
+        'Cash Drop Processing 
+        entityToSave.QBDropClearingAccountID = cmbDropClearingAccount.SelectedValue
+        entityToSave.CashDropSummary = cbCashDropSummary.Checked
+        entityToSave.QBInvAdjustExciseTaxAdjustAccountID = cmbInvAdjustExciseTaxAdjustment.SelectedValue
+        Dim CashDropList As New List(Of TreezXref)
+        Dim tuple As TreezXref
+        For Each row As DataGridViewRow In dgvDropXref.Rows
+            ' The grid's blank new-entry row is skipped so it is not saved as a mapping.
+            If Not row.IsNewRow Then
+                tuple = New TreezXref
+                tuple.TreezValue = row.Cells(treezCashDropToFromIdx).Value.ToString.Trim
+                tuple.QBListID = row.Cells(qbCashDropAcctIdx).Value.ToString
+                CashDropList.Add(tuple)
+            End If
+        Next
+        ' The sort is case-insensitive through ToUpper, so "drop" and "Drop" compare equal and
+        ' keep no defined order between them.
+        If CashDropList.Count > 1 Then CashDropList.Sort(Function(x, y) x.TreezValue.ToUpper.CompareTo(y.TreezValue.ToUpper))
+        entityToSave.CashDropXref = CashDropList
+
+        'Inv Adjust Reason Grid To Save 
+        Dim invAdjustXrefList As New List(Of TreezXref)
+        For Each row As DataGridViewRow In dgvInvAdjustXref.Rows
+            If Not row.IsNewRow Then
+                tuple = New TreezXref
+                tuple.TreezValue = row.Cells(treezInvAdjustReasonIdx).Value.ToString.Trim
+                tuple.QBListID = row.Cells(qbInvAdjustReasonAcctIdx).Value.ToString
+                invAdjustXrefList.Add(tuple)
+            End If
+        Next
+        If invAdjustXrefList.Count > 1 Then invAdjustXrefList.Sort(Function(x, y) x.TreezValue.ToUpper.CompareTo(y.TreezValue.ToUpper))
+        entityToSave.InvAdjustXref = invAdjustXrefList
+
+        'Vendor Xref Tuple List To Save 
+        Dim treezVendorXrefList As New List(Of TreezXref)
+        For Each row As DataGridViewRow In dgvVendorXref.Rows
+            If Not row.IsNewRow Then
+                treezVendorXrefList.Add(New TreezXref With {.TreezValue = row.Cells(treezVendorIdx).Value.ToString.Trim, .QBListID = row.Cells(qbVendorIdx).Value.ToString})
+            End If
+        Next
+        If treezVendorXrefList.Count > 1 Then treezVendorXrefList.Sort(Function(x, y) x.TreezValue.ToUpper.CompareTo(y.TreezValue.ToUpper))
+        entityToSave.VendorXref = treezVendorXrefList
+
+        Return entityToSave
+    End Function
+
+    ''' <summary>
+    ''' This depends on a listbox selection. ResetEntity disables this button whenever the selection
+    ''' is cleared.
+    ''' </summary>
+    Private Sub btnEntityDelete_Click(sender As Object, e As EventArgs) Handles btnEntityDelete.Click
+        entitySettingsList.RemoveAt(lbEntity.SelectedIndex)
+        ResetEntityListbox()
+        ResetEntity()
+        SaveSettings()
+    End Sub
+
+    Private Sub ResetEntityListbox()
+        ' The flag is raised while rebinding so handlers that check initializing ignore the
+        ' selection changes this causes.
+        initializing = True
+        ' Setting DataSource to Nothing first forces the listbox to rebind the same list instance
+        ' and show its added, removed or reordered entries.
+        lbEntity.DataSource = Nothing
+        lbEntity.DataSource = entitySettingsList
+        lbEntity.DisplayMember = "EntityName"
+        lbEntity.ValueMember = "Id"
+        initializing = False
+    End Sub
+End Class
