@@ -298,7 +298,7 @@ Public Module CommonMethod
             End If
 
             tmpStr = fullString
-            RetStr = tmpStr.Split(primaryDelim, StringSplitOptions.None)(0)
+            RetStr = tmpStr.Split({primaryDelim}, StringSplitOptions.None)(0)
             ' Every replaceDelim in the returned field comes back as primaryDelim, including any
             ' that were already in the input.
             If RetStr.IndexOf(replaceDelim) >= 0 Then

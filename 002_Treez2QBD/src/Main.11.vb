@@ -17,21 +17,19 @@ Imports Treez_3_API_Helper.JsonDataStructure
 Partial Public Class Main
     Inherits Form
 
-    Private summaryItems As SummaryList
-
 #Region "Subroutines and Functions"
 
     Private Sub UpdateSummaryList(ByRef SummarizedKVPList As List(Of CashDropSummaryItem), ByVal accountName As String, ByVal accountID As String, ByVal lineAmt As Decimal, ByVal entryType As String, ByVal entity As TreezEntity, processDate As Date)
         Dim foundKVP As IEnumerable(Of CashDropSummaryItem)
 
-        ' Items are keyed by Treez account ID, so repeated cash movements to one account add to
-        ' one summarized line.
-        foundKVP = SummarizedKVPList.Where(Function(x) x.TreezAcctID = accountID)
+        ' Items are keyed by QB account ID, so repeated cash movements to one account add to one
+        ' summarized line.
+        foundKVP = SummarizedKVPList.Where(Function(x) x.AccountID = accountID)
         If foundKVP.Count = 1 Then
             Dim found As CashDropSummaryItem = foundKVP.Single
             found.LineAmount += lineAmt
             msg = "  Treez account (" & accountName & ") summarized as a " & entryType & " to QB account (" & foundKVP.Single.Account & "). Amount: " & lineAmt.ToString("C2")
-            summaryItems.Add(entity.EntityName, entity.TreezAPIStoreID.Value.ToString, "Cash Movement", processDate, msg)
+            summaryList.Add(entity.EntityName, entity.TreezAPIStoreID.Value.ToString, "Cash Movement", processDate, msg)
             LogEntry(logFile, "  Treez account (" & accountName & ") summarized as a " & entryType & " to QB account (" & foundKVP.Single.Account & "). Amount: " & lineAmt.ToString("C2"), False)
         Else
             ' look up the account Name
@@ -50,7 +48,7 @@ Partial Public Class Main
                 End If
             Catch ex As Exception
                 msg = "Exception error looking up Account ListID '" & accountID & "'. See logs for more information."
-                summaryItems.Add(entity.EntityName, entity.TreezAPIStoreID.Value.ToString, "Cash Movement", processDate, msg)
+                summaryList.Add(entity.EntityName, entity.TreezAPIStoreID.Value.ToString, "Cash Movement", processDate, msg)
                 summaryErrorList.Add(entity.EntityName, entity.TreezAPIStoreID.Value.ToString, "Cash Movement", processDate, msg)
                 LogEntry(logFile, "QB SDK error looking up Account ListID (" & accountID & "): " & ex.Message, False)
                 LogEntry(logErrorFile, "QB SDK error looking up Account ListID (" & accountID & "): " & ex.Message, True)
@@ -64,7 +62,7 @@ Partial Public Class Main
             Dim newCD As New CashDropSummaryItem(accountName, accountID, acctName, lineAmt)
             SummarizedKVPList.Add(newCD)
             msg = "  Treez account (" & accountName & ") summarized as a " & entryType & " to QB account (" & acctName & "). Amount: " & lineAmt.ToString("C2")
-            summaryItems.Add(entity.EntityName, entity.TreezAPIStoreID.Value.ToString, "Cash Movement", processDate, msg)
+            summaryList.Add(entity.EntityName, entity.TreezAPIStoreID.Value.ToString, "Cash Movement", processDate, msg)
             LogEntry(logFile, "  Treez account (" & accountName & ") summarized as a " & entryType & " to QB account (" & acctName & "). Amount: " & lineAmt.ToString("C2"), False)
         End If
 

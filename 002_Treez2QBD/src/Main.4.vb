@@ -5,7 +5,6 @@ Imports System.Runtime.InteropServices
 Imports APIHelper
 Imports ApplicationUpdater
 Imports ExcelHelper
-Imports Interop.QBFC16
 Imports QBSDKHelperV2
 Imports Treez3APIHelper
 Imports TreezToQBClassHelper

@@ -288,8 +288,41 @@ Partial Public Class Main
         panSelection.Left = Me.ClientSize.Width \ 2 - panSelection.Width \ 2
     End Sub
 
+    ''' <summary>
+    ''' Shows each summary grid that holds rows of the current run, under its label, in a column to
+    ''' the right of the processing controls, and sizes the form to fit that column. Grids without
+    ''' rows are hidden with their labels, and with neither grid the form returns to its designed
+    ''' width. The height is kept; when both grids show, the summary takes three fifths of it.
+    ''' </summary>
     Private Sub ResizeMain()
+        Dim showSummary As Boolean = summaryList IsNot Nothing AndAlso summaryList.ItemList.Count > 0 AndAlso dgvSummary.DataSource IsNot Nothing
+        Dim showError As Boolean = summaryErrorList IsNot Nothing AndAlso summaryErrorList.ItemList.Count > 0 AndAlso dgvSummaryError.DataSource IsNot Nothing
 
+        ' The panel is anchored on all sides, so it follows the form. The grid column starts just
+        ' right of the end date pickers, the right-most processing controls. It is 600 wide, or
+        ' narrower when the screen has less room, and the form is kept on the screen.
+        Dim workArea As Rectangle = Screen.FromControl(Me).WorkingArea
+        Dim gridLeft As Integer = dtEndReceipts.Right + 17
+        Dim gridWidth As Integer = Math.Min(600, workArea.Width - (Me.Width - panSelection.Width) - gridLeft - 3)
+        Dim panelWidth As Integer = If(showSummary Or showError, gridLeft + gridWidth + 3, dtEndReceipts.Right + 18)
+        Me.ClientSize = New Size(panelWidth + Me.ClientSize.Width - panSelection.Width, Me.ClientSize.Height)
+        If Me.Right > workArea.Right Then Me.Left = Math.Max(workArea.Left, workArea.Right - Me.Width)
+
+        ' Each grid shown has its label above it, and a gap of 8 separates two grids.
+        Dim shownCount As Integer = If(showSummary, 1, 0) + If(showError, 1, 0)
+        Dim gridSpace As Integer = panSelection.ClientSize.Height - 6 - shownCount * (lblProcessSummary.Height + 3) - If(shownCount = 2, 8, 0)
+        Dim nextTop As Integer = 3
+        Dim place = Sub(lbl As Label, grid As DataGridView, show As Boolean, height As Integer)
+                        lbl.Visible = show
+                        grid.Visible = show
+                        If show Then
+                            lbl.Location = New Point(gridLeft, nextTop)
+                            grid.Bounds = New Rectangle(gridLeft, lbl.Bottom + 3, gridWidth, height)
+                            nextTop = grid.Bottom + 8
+                        End If
+                    End Sub
+        place(lblProcessSummary, dgvSummary, showSummary, If(showError, gridSpace * 3 \ 5, gridSpace))
+        place(lblProcessErrorSummary, dgvSummaryError, showError, If(showSummary, gridSpace - gridSpace * 3 \ 5, gridSpace))
     End Sub
 
     Private Sub CallTreezToQBSettingsTreeForm(ByVal compName As String)
@@ -336,6 +369,10 @@ Partial Public Class Main
     End Sub
 
     Private Sub SetupLocationSelection()
+        ' The counters start from their first values on every call, because the steps below lower
+        ' them for each entry that is left out.
+        processAllCount = 2
+        entityStart = 3
 
         treezEntityList = New List(Of TreezToQBClassHelper.TreezEntity)
         If TreezToQBMethodHelper.appSettings.TreezEntitySettings IsNot Nothing Then

@@ -1506,14 +1506,14 @@ Partial Public Class Main
                                                 Dim consolidateCOGS As New List(Of InvoiceItemTypeSummary)
 
                                                 ' Consolidates costs by account. Each cost item
-                                                ' finds its product by a QBItemFullName equal to its
+                                                ' finds its product by a TreezValue equal to its
                                                 ' product type. Its rounded amount is added once to
                                                 ' the inventory asset account ("From") and once to
                                                 ' the chosen COGS account ("To"), so total debits
                                                 ' and credits stay equal.
                                                 For Each defaultCostItem In default_CostItems
                                                     Dim checkProducts = From g In .ProductXref
-                                                                        Where g.QBItemFullName = defaultCostItem.ItemType
+                                                                        Where g.TreezValue = defaultCostItem.ItemType
 
                                                     ' A product type matching no ProductXref, or more
                                                     ' than one, posts no COGS for that item and logs no

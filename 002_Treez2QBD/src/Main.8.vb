@@ -103,7 +103,7 @@ Partial Public Class Main
                         Dim description As String = "Store ID - " & entity.TreezAPIStoreID.Value.ToString()
                         ' The check-in result only sets checkedIn. A failed check-in does not stop
                         ' bill processing.
-                        If CheckinModule.GeneralProductActivity(description, CInt("42"), isTestWebAPI, My.Settings.ACSIUserName, webServiceDomain) Then
+                        If CheckinModule.GeneralProductActivity(description, CInt("42"), isTestWebAPI, My.Settings.ZALROVIOUserName, webServiceDomain) Then
                             checkedIn = True
                         End If
                     End If

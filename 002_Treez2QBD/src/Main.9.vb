@@ -125,7 +125,7 @@ Partial Public Class Main
                         Dim checkInData As String = String.Concat("Store ID - ", entity.TreezAPIStoreID.Value.ToString)
                         ' A failed check-in leaves checkedIn unchanged and does not stop
                         ' processing.
-                        If CheckinModule.GeneralProductActivity(checkInData, "42", isTestWebAPI, My.Settings.ACSIUserName, webServiceDomain) Then checkedIn = True
+                        If CheckinModule.GeneralProductActivity(checkInData, "42", isTestWebAPI, My.Settings.ZALROVIOUserName, webServiceDomain) Then checkedIn = True
                     End If
 
                     ' Days are processed one at a time, and both ends of the range are included.
@@ -762,10 +762,10 @@ Partial Public Class Main
                                                         ' other item.
                                                         ExpenseLine.AccountRef.ListID = entity.QBBillNonProductOffsetAccountID
                                                     Else
-                                                        'find the product excise by using the Treez Item ID in the product XREF
-                                                        Dim productXrefs = entity.ProductXref.Where(Function(t) t.TreezItemID = treezVendorCredit.TreezItemID)
+                                                        'find the product by its Treez product type (the item name) in the product XREF, as Bills do
+                                                        Dim productXrefs = entity.ProductXref.Where(Function(t) t.TreezValue = treezVendorCredit.ItemName)
                                                         ' The inventory asset account comes from the product
-                                                        ' mapped by item ID. With no mapping or with several
+                                                        ' mapped by product type. With no mapping or with several
                                                         ' mappings, the account is left unset.
                                                         If productXrefs.Count = 1 Then
                                                             ExpenseLine.AccountRef.ListID = productXrefs.Single.QBInventoryAssetListID
@@ -1010,8 +1010,8 @@ Partial Public Class Main
                     ' Unmapped vendors from all days are listed once each, after the last day.
                     If vendorErrorList.Count > 0 Then
                         msg = "Vendor Mapping is enabled and one or more QB Vendors are not mapped to Treez Vendor or are invalid." & vbLf & vbLf & "Update the mapping settings and reprocess Vendor Credits." & vbLf
-                        For Each str In vendorErrorList
-                            msg &= vbLf & str
+                        For Each Value As String In vendorErrorList
+                            msg &= vbLf & Value
                         Next
 
                         If hideGUI = False Then

@@ -397,6 +397,7 @@ Public Class TreezToQBClassHelper
 
         Private _invAdjustXref As List(Of TreezXref)
         Private _vendorXref As List(Of TreezXref)
+        Private _deactiveDate As Date?
 
 #Region "TreezEntity Public Properties"
 
@@ -950,6 +951,18 @@ Public Class TreezToQBClassHelper
             End Get
             Set(value As List(Of TreezXref))
                 _vendorXref = value
+            End Set
+        End Property
+
+        ''' <summary>
+        ''' Nothing means the store is active. Nothing writes a date, so every store is active.
+        ''' </summary>
+        Public Property DeactiveDate As Date?
+            Get
+                Return _deactiveDate
+            End Get
+            Set(value As Date?)
+                _deactiveDate = value
             End Set
         End Property
 

@@ -146,6 +146,15 @@ Namespace My
                 Me("ZALROVIOEncryptedPassword") = value
             End Set
         End Property
+
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("https://dispensaryhub.example")>  _
+        Public ReadOnly Property WebServiceDomain() As String
+            Get
+                Return CType(Me("WebServiceDomain"),String)
+            End Get
+        End Property
     End Class
 End Namespace
 
