@@ -109,9 +109,9 @@ Friend Class Run
         Return New AppSettings(Folder).TreezEntitySettings.Find(Function(x) x.EntityName = name)
     End Function
 
-    ''' <summary>The company file's transactions of one kind (SalesReceipt, Bill, JournalEntry, ...).</summary>
+    ''' <summary>The company file's transactions of one kind (SalesReceipt, Bill, JournalEntry, ...) as their qbXML Ret elements.</summary>
     Public Function Transactions(kind As String) As List(Of XElement)
-        Return XDocument.Load(CompanyFile).Descendants(kind).Where(Function(x) x.Parent.Name.LocalName = "Transactions").ToList()
+        Return XDocument.Load(CompanyFile).Root.Element("Transactions").Elements(kind & "Ret").ToList()
     End Function
 
     Public Function LogText() As String

@@ -532,7 +532,7 @@ Partial Public Class TreezToQBSettingsTree
         row.Cells(e.ColumnIndex).Value = ""
     End Sub
 
-    Private Sub TreezToQBSettingsTree_FormClosing(sender As Object, e As FormClosingEventArgs)
+    Private Sub TreezToQBSettingsTree_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
         ' If a cell is in edit mode, it won't be validated unless we
         ' shift focus from the DataGridView control
         If Not Validate() Then

@@ -158,7 +158,8 @@ Partial Public Class TreezToQBSettingsTree
             qbCashDropAccountList.Insert(1, excludeAccount)
         End If
 
-        treezCashDropXRefList = New List(Of TreezXref)
+        ' The rows come from the store selected in the list. With none selected the grid starts empty.
+        treezCashDropXRefList = If(lbEntity.SelectedIndex >= 0, CType(lbEntity.SelectedItem, TreezEntity).CashDropXref, Nothing)
         dgvDropXref.AllowUserToAddRows = True
         dgvDropXref.AllowUserToDeleteRows = True
 
@@ -257,7 +258,7 @@ Partial Public Class TreezToQBSettingsTree
             qbInvAdjustAccountList.Insert(0, emptyAccount)
         End If
 
-        treezInvAdjustXRefList = New List(Of TreezXref)
+        treezInvAdjustXRefList = If(lbEntity.SelectedIndex >= 0, CType(lbEntity.SelectedItem, TreezEntity).InvAdjustXref, Nothing)
         dgvInvAdjustXref.AllowUserToAddRows = True
         dgvInvAdjustXref.AllowUserToDeleteRows = True
 
@@ -343,7 +344,7 @@ Partial Public Class TreezToQBSettingsTree
             qbVendorList.Insert(0, emptyVendor)
         End If
 
-        treezVendorList = New List(Of TreezXref)
+        treezVendorList = If(lbEntity.SelectedIndex >= 0, CType(lbEntity.SelectedItem, TreezEntity).VendorXref, Nothing)
 
         ' Columns are built only on the first call. Later calls reuse the indexes found then and
         ' only rebind the data source.

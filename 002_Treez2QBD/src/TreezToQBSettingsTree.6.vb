@@ -58,7 +58,7 @@ Partial Public Class TreezToQBSettingsTree
         End If
     End Sub
 
-    Private Sub TreezToQBSettingsTree_FormClosed(sender As Object, e As FormClosedEventArgs)
+    Private Sub TreezToQBSettingsTree_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
         CloseQBFile()
     End Sub
 

@@ -236,6 +236,133 @@ Partial Public Class TreezToQBSettingsTree
     End Sub
 
     ''' <summary>
+    ''' Opens the store's QB file (currentEntity.QBFullFileName), fills the QB lists from it, binds
+    ''' the store's combos with its saved IDs selected and rebuilds the three cross reference grids.
+    ''' With no file, or one that does not open, the lists stay empty and qbconn is left unopened.
+    ''' </summary>
+    Private Sub UpdateQBControls()
+        Dim hold As Boolean = initializing
+        initializing = True
+        EmptyLists()
+        Dim otherCharges As New List(Of QBSDKHelper.ItemOtherCharge)
+        Dim apAccounts As New List(Of QBSDKHelper.Account)
+        Dim cogsAccounts As New List(Of QBSDKHelper.Account)
+        Dim expenseAccounts As New List(Of QBSDKHelper.Account)
+        Dim cashAccounts As New List(Of QBSDKHelper.Account)
+
+        ' A session still open on the same file is closed first, so each change holds one session.
+        If qbconn IsNot Nothing Then qbconn.Close()
+        qbconn = New QBSDKHelper.QBConnection
+        If Not String.IsNullOrEmpty(currentEntity.QBFullFileName) Then
+            lblQBFileStatus.ForeColor = Color.Red
+            lblQBFileStatus.Text = "Connecting to " & Path.GetFileName(currentEntity.QBFullFileName)
+            lblQBFileStatus.Refresh()
+            WaitCursor()
+            connInfo.UseCurrentOpenQBFile = useCurrentOpenQBFile
+            connInfo.QbFileAndPath = currentEntity.QBFullFileName
+            Try
+                qbconn.Open(connInfo)
+                If qbconn.isValidQBConnection(connInfo) Then
+                    qbCustomerList = GetCustomerList()
+                    qbClassList = GetClassList()
+                    otherCharges = GetItemOtherChargeList()
+                    qbPaymentItemList = GetItemPaymentList()
+                    qbSubtotalItemList = GetItemSubtotalList()
+                    qbDiscountItemList = GetItemDiscountList()
+                    qbNonInventoryItemList = GetItemNonInventoryList()
+                    qbVendorList = GetVendorList()
+                    apAccounts = AccountsOfType(QBSDKHelper.AccountType.AccountsPayable)
+                    cogsAccounts = AccountsOfType(QBSDKHelper.AccountType.CostOfGoodsSold)
+                    expenseAccounts = AccountsOfType(QBSDKHelper.AccountType.CostOfGoodsSold, QBSDKHelper.AccountType.Expense, QBSDKHelper.AccountType.OtherExpense)
+                    cashAccounts = AccountsOfType(QBSDKHelper.AccountType.Bank, QBSDKHelper.AccountType.OtherCurrentAsset)
+                    qbInvAssetAccountList = AccountsOfType(QBSDKHelper.AccountType.OtherCurrentAsset)
+                    lblQBFileStatus.ForeColor = Color.Green
+                    lblQBFileStatus.Text = Path.GetFileName(qbconn.CurrentQBCompanyFileName)
+                Else
+                    lblQBFileStatus.Text = "Not connected to QuickBooks"
+                End If
+            Catch ex As Exception
+                lblQBFileStatus.Text = "Not connected to QuickBooks"
+                MessageBox.Show("Cannot open the selected QuickBooks file." & vbLf & vbLf & ex.Message, "File Open Error")
+            End Try
+            RegularCursor()
+            lblQBFileStatus.Refresh()
+        End If
+
+        ' Every list gets its own copy: two controls bound to one list would share its current
+        ' item, and the map windows insert their own placeholder into theirs.
+        qbTaxItemList = New List(Of QBSDKHelper.ItemOtherCharge)(otherCharges)
+        qbPaymentOffsetItemList = New List(Of QBSDKHelper.ItemOtherCharge)(otherCharges)
+        qbProcessorFeesItemList = New List(Of QBSDKHelper.ItemOtherCharge)(otherCharges)
+        qbCOGSAccountList = New List(Of QBSDKHelper.Account)(cogsAccounts)
+        qbCOGSAdultAccountList = New List(Of QBSDKHelper.Account)(cogsAccounts)
+        qbCOGSMedicalAccountList = New List(Of QBSDKHelper.Account)(cogsAccounts)
+        qbCOGS3rdPartyAccountList = New List(Of QBSDKHelper.Account)(cogsAccounts)
+        qbCashDropAccountList = New List(Of QBSDKHelper.Account)(cashAccounts)
+        qbInvAdjustAccountList = New List(Of QBSDKHelper.Account)(expenseAccounts)
+
+        qbCustomerList = BindQBComboBox(cmbSalesRecCustomer, qbCustomerList, "FullName", currentEntity.QBReceiptCustomerItemID)
+        qbClassList = BindQBComboBox(cmbQBClass, qbClassList, "FullName", currentEntity.QBClassID)
+        qbPointsItemList = BindQBComboBox(cmbPointsAccount, otherCharges, "FullName", currentEntity.QBPointsItemID)
+        qbNonInvCardFeesItemList = BindQBComboBox(cmbCardFeesItem, otherCharges, "FullName", currentEntity.QBNonInvFeesItemID)
+        qbTipItemList = BindQBComboBox(cmbTipItem, otherCharges, "FullName", currentEntity.QBTipItemID)
+        qbSubtotalItemList = BindQBComboBox(cmbSubtotalItem, qbSubtotalItemList, "Name", currentEntity.QBSubtotalItemID)
+        qbTotalSalesOffsetItemList = BindQBComboBox(cmbTotalSalesOffestItem, otherCharges, "FullName", currentEntity.QBTotalSalesOffsetItemID)
+        qbDiscountItemList = BindQBComboBox(cmbDiscountItem, qbDiscountItemList, "FullName", currentEntity.QBDiscountItemID)
+        qbReturnItemList = BindQBComboBox(cmbReturnItem, otherCharges, "FullName", currentEntity.QBReturnItemID)
+        qbBillAPAccountList = BindQBComboBox(cmbBillAPAccount, apAccounts, "AccountNumberName", currentEntity.QBBillAPAccountID)
+        qbBillExciseCOGSAccountList = BindQBComboBox(cmbBillExciseCOGSAccount, cogsAccounts, "AccountNumberName", currentEntity.QBBillExciseCOGSAccountID)
+        qbBillNonProductOffsetList = BindQBComboBox(cmbBillNonProductOffsetAccount, expenseAccounts, "AccountNumberName", currentEntity.QBBillNonProductOffsetAccountID)
+        qbDropClearingAccountList = BindQBComboBox(cmbDropClearingAccount, cashAccounts, "AccountNumberName", currentEntity.QBDropClearingAccountID)
+        qbExciseTaxAdjustmentAccountList = BindQBComboBox(cmbInvAdjustExciseTaxAdjustment, expenseAccounts, "AccountNumberName", currentEntity.QBInvAdjustExciseTaxAdjustAccountID)
+
+        cmbGroupAdultMedicalBy.DataSource = Nothing
+        cmbGroupAdultMedicalBy.DataSource = TreezAdultMedicalGroupByList
+        cmbGroupAdultMedicalBy.SelectedIndex = TreezAdultMedicalGroupByList.IndexOf(If(currentEntity.GroupAdultMedicalBy, ""))
+        cmbGroupMedicalThirdParty.DataSource = Nothing
+        cmbGroupMedicalThirdParty.DataSource = TreezAdultMedicalTypesList
+        cmbGroupMedicalThirdParty.SelectedIndex = TreezAdultMedicalTypesList.IndexOf(If(currentEntity.GroupMedicalThirdPartyBy, ""))
+
+        ' The grids are rebuilt as ResetEntity builds them, now with this file's accounts and vendors.
+        dgvDropXref.Columns.Clear()
+        SetupCashDropXrefGrid()
+        dgvInvAdjustXref.Columns.Clear()
+        SetupInvAdjustXrefGrid()
+        dgvVendorXref.Columns.Clear()
+        SetupVendorXrefGrid()
+        initializing = hold
+    End Sub
+
+    Private Function AccountsOfType(ParamArray accountTypes() As QBSDKHelper.AccountType) As List(Of QBSDKHelper.Account)
+        Return GetAccountList(accountTypeList:=accountTypes.ToList)
+    End Function
+
+    ''' <summary>
+    ''' Binds a combo to a sorted copy of items, with a "&lt;Not Selected&gt;" entry (ListID "")
+    ''' first when there are items, as the grids do, and selects selectedID or else that entry.
+    ''' Returns the copy, so the form's list field holds what the combo shows.
+    ''' </summary>
+    Private Function BindQBComboBox(Of T As New)(cmb As ComboBox, items As List(Of T), displayMember As String, selectedID As String) As List(Of T)
+        Dim bound As New List(Of T)(items)
+        bound.Sort(Function(x, y) String.Compare(CStr(CallByName(x, displayMember, CallType.Get)), CStr(CallByName(y, displayMember, CallType.Get))))
+        If bound.Count > 0 Then
+            ' Name is set as well, because ValidateEntity reads SelectedItem.Name.
+            Dim notSelected As Object = New T
+            notSelected.ListID = ""
+            notSelected.Name = "<Not Selected>"
+            If displayMember <> "Name" Then notSelected.FullName = "<Not Selected>"
+            bound.Insert(0, DirectCast(notSelected, T))
+        End If
+        cmb.DataSource = Nothing
+        cmb.DisplayMember = displayMember
+        cmb.ValueMember = "ListID"
+        cmb.DataSource = bound
+        cmb.SelectedValue = If(selectedID, "")
+        If cmb.SelectedIndex < 0 AndAlso bound.Count > 0 Then cmb.SelectedIndex = 0
+        Return bound
+    End Function
+
+    ''' <summary>
     ''' A bound combo box cannot have its Items edited, so the DataSource is removed before
     ''' clearing.
     ''' </summary>
@@ -440,4 +567,75 @@ Partial Public Class TreezToQBSettingsTree
         lbEntity.ValueMember = "Id"
         initializing = False
     End Sub
+
+    ''' <summary>
+    ''' Loads the chosen store into the controls and into currentEntity/initialEntity as copies, so
+    ''' edits stay off the saved entry until Add/Update, then selects its QB file, which opens it
+    ''' and fills the QB combos and grids.
+    ''' </summary>
+    Private Sub lbEntity_SelectedIndexChanged(sender As Object, e As EventArgs) Handles lbEntity.SelectedIndexChanged
+        If initializing OrElse lbEntity.SelectedIndex < 0 Then Exit Sub
+        Dim entity As TreezEntity = CType(lbEntity.SelectedItem, TreezEntity)
+        currentEntity = CopyEntity(entity)
+        initialEntity = CopyEntity(entity)
+
+        initializing = True
+        lblEntityID.Text = If(entity.Id.HasValue, entity.Id.Value.ToString, "")
+        txtEntityName.Text = entity.EntityName
+        txtProcessBuffer.Text = entity.ProcessBuffer.GetValueOrDefault.ToString
+        txtAPIClientID.Text = entity.TreezAPIClientID
+        txtAPIClientSecret.Text = entity.TreezAPIClientSecret
+        txtAPIStoreId.Text = If(entity.TreezAPIStoreID.HasValue, entity.TreezAPIStoreID.Value.ToString, "")
+        cmbEntityType.SelectedItem = entity.EntityType
+        cbExciseInCOGS.Checked = entity.ExciseInCOGS.GetValueOrDefault
+        cmbInvAdjustExciseTaxAdjustment.Enabled = Not cbExciseInCOGS.Checked
+        cbShowDiscount.Checked = entity.ShowDiscount.GetValueOrDefault
+        lblDiscountItem.Visible = cbShowDiscount.Checked
+        cmbDiscountItem.Visible = cbShowDiscount.Checked
+        cbShowReturn.Checked = entity.ShowReturn.GetValueOrDefault
+        lblReturnItem.Visible = cbShowReturn.Checked
+        cmbReturnItem.Visible = cbShowReturn.Checked
+        cbBreakoutAdultMedical.Checked = entity.BreakoutAdultMedical.GetValueOrDefault
+        lblMedicalGroupBy.Visible = cbBreakoutAdultMedical.Checked
+        lblGroupMed3rdParty.Visible = cbBreakoutAdultMedical.Checked
+        cmbGroupAdultMedicalBy.Visible = cbBreakoutAdultMedical.Checked
+        cmbGroupMedicalThirdParty.Visible = cbBreakoutAdultMedical.Checked
+        dtReceiptLastProcessed.Value = entity.ReceiptLastProcessed
+        dtBillLastProcessed.Value = entity.BillLastProcessed
+        dtBillCreditLastProcessed.Value = entity.BillCreditLastProcessed
+        dtDropLastProcessed.Value = entity.DropLastProcessed
+        dtInvAdjustProcessed.Value = entity.InvAdjustLastProcessed
+        cbExcludeBills.Checked = entity.ExcludeBillProcessing.GetValueOrDefault
+        cbExcludeCashMovement.Checked = entity.ExcludeCashMovementProcessing.GetValueOrDefault
+        cbExcludeInvAdjust.Checked = entity.ExcludeInvAdjustProcessing.GetValueOrDefault
+        cbAutomatedProcess.Checked = entity.AllowAutomatedProcess
+        cbBillTreezPORefNum.Checked = entity.BillTreezPORefNum.GetValueOrDefault
+        cbReducedBillFilter.Checked = entity.BillReducedFilter.GetValueOrDefault
+        cbReducedVendorCreditFilter.Checked = entity.VendorCreditReducedFilter.GetValueOrDefault
+        cbBillUseVendorMap.Checked = entity.BillUseVendorMap.GetValueOrDefault
+        lblVendorXref.Visible = cbBillUseVendorMap.Checked
+        dgvVendorXref.Visible = cbBillUseVendorMap.Checked
+        cbCashDropSummary.Checked = entity.CashDropSummary.GetValueOrDefault
+        ' The file is picked with the flag set and its change handler run below, so the QB lists
+        ' are reloaded even when this store uses the same file as the last one.
+        cmbEntityQBFile.SelectedIndex = Math.Max(0, qbFileList.FindIndex(Function(f) f.QBPathOrRealm = entity.QBFullFileName))
+        lbEntityLastIndex = lbEntity.SelectedIndex
+        btnEntityDelete.Enabled = True
+        btnEntityAddUpdate.Text = "Update"
+        btnEntityClear.Text = "Reset"
+        initializing = False
+        cmbEntityQBFile_SelectedIndexChanged(cmbEntityQBFile, EventArgs.Empty)
+    End Sub
+
+    ''' <summary>
+    ''' A separate copy of a saved store, made through the XML form the settings file uses.
+    ''' </summary>
+    Private Function CopyEntity(entity As TreezEntity) As TreezEntity
+        Dim xs As New System.Xml.Serialization.XmlSerializer(GetType(TreezEntity))
+        Using ms As New MemoryStream
+            xs.Serialize(ms, entity)
+            ms.Position = 0
+            Return CType(xs.Deserialize(ms), TreezEntity)
+        End Using
+    End Function
 End Class
