@@ -339,26 +339,29 @@ Partial Public Class TreezToQBSettingsTree
 
     ''' <summary>
     ''' Binds a combo to a sorted copy of items, with a "&lt;Not Selected&gt;" entry (ListID "")
-    ''' first when there are items, as the grids do, and selects selectedID or else that entry.
+    ''' first, as the grids do, and selects selectedID or else that entry. No items: an empty combo.
     ''' Returns the copy, so the form's list field holds what the combo shows.
     ''' </summary>
     Private Function BindQBComboBox(Of T As New)(cmb As ComboBox, items As List(Of T), displayMember As String, selectedID As String) As List(Of T)
         Dim bound As New List(Of T)(items)
-        bound.Sort(Function(x, y) String.Compare(CStr(CallByName(x, displayMember, CallType.Get)), CStr(CallByName(y, displayMember, CallType.Get))))
-        If bound.Count > 0 Then
-            ' Name is set as well, because ValidateEntity reads SelectedItem.Name.
-            Dim notSelected As Object = New T
-            notSelected.ListID = ""
-            notSelected.Name = "<Not Selected>"
-            If displayMember <> "Name" Then notSelected.FullName = "<Not Selected>"
-            bound.Insert(0, DirectCast(notSelected, T))
+        ' With nothing to offer, the combo is emptied as ResetEntity empties it.
+        If bound.Count = 0 Then
+            ClearComboBox(cmb)
+            Return bound
         End If
+        bound.Sort(Function(x, y) String.Compare(CStr(CallByName(x, displayMember, CallType.Get)), CStr(CallByName(y, displayMember, CallType.Get))))
+        ' Name is set as well, because ValidateEntity reads SelectedItem.Name.
+        Dim notSelected As Object = New T
+        notSelected.ListID = ""
+        notSelected.Name = "<Not Selected>"
+        If displayMember <> "Name" Then notSelected.FullName = "<Not Selected>"
+        bound.Insert(0, DirectCast(notSelected, T))
         cmb.DataSource = Nothing
         cmb.DisplayMember = displayMember
         cmb.ValueMember = "ListID"
         cmb.DataSource = bound
         cmb.SelectedValue = If(selectedID, "")
-        If cmb.SelectedIndex < 0 AndAlso bound.Count > 0 Then cmb.SelectedIndex = 0
+        If cmb.SelectedIndex < 0 Then cmb.SelectedIndex = 0
         Return bound
     End Function
 
@@ -374,6 +377,8 @@ Partial Public Class TreezToQBSettingsTree
             comboBox.Items.Add("")
             comboBox.Items.Clear()
         End If
+        ' Mono keeps the last shown text in the edit box when the items go; Windows clears it.
+        comboBox.Text = ""
     End Sub
 
     ''' <summary>
@@ -559,6 +564,9 @@ Partial Public Class TreezToQBSettingsTree
         ' The flag is raised while rebinding so handlers that check initializing ignore the
         ' selection changes this causes.
         initializing = True
+        ' The list raises no change events, so its binding is told first that the list changed:
+        ' under Mono, unbinding after the selected last entry was removed throws otherwise.
+        If lbEntity.DataSource IsNot Nothing Then CType(BindingContext(lbEntity.DataSource), CurrencyManager).Refresh()
         ' Setting DataSource to Nothing first forces the listbox to rebind the same list instance
         ' and show its added, removed or reordered entries.
         lbEntity.DataSource = Nothing
