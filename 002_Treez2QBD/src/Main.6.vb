@@ -1062,7 +1062,7 @@ Partial Public Class Main
                                                         If Math.Round(exciseTaxALTotal, 2) <> 0 Or Not Math.Round(exciseTaxTotal, 2) = 0 Then
                                                             Dim exciseALTax As Boolean = True
                                                             Dim findExciseALXref As TreezXref =
-                                                                .TaxItemXref.Find(Function(x) x.TreezValue = taxRecord.Area_Tax_Type)
+                                                                .TaxItemXref.Find(Function(x) x.TreezValue = taxRecord.Area_Tax_Name)
                                                             If findExciseALXref Is Nothing OrElse .QBExciseALTaxItemID Is Nothing _
                                                                 OrElse String.IsNullOrEmpty(.QBExciseALTaxItemID) Then
                                                                 exciseALTax = False
@@ -1621,11 +1621,11 @@ Partial Public Class Main
                                                         Dim debitCreditLine As QBSDKHelper.QBDebitCredit
                                                         Dim debitCreditLine2 As QBSDKHelper.QBDebitCredit
 
-                                                        ' "To" is the COGS side and credits on a positive
-                                                        ' amount; "From" is the inventory asset side and
-                                                        ' debits on a positive amount. Negative amounts flip
-                                                        ' the side and post their absolute value.
-                                                        If cogsConsolidatedItem.ItemDescription = "To" Then
+                                                        ' "From" is the inventory asset side and credits on a
+                                                        ' positive amount; "To" is the COGS side and debits
+                                                        ' on a positive amount. Negative amounts flip the
+                                                        ' side and post their absolute value.
+                                                        If cogsConsolidatedItem.ItemDescription = "From" Then
                                                             If cogsConsolidatedItem.Amount > 0 Then
                                                                 debitCreditLine = New QBSDKHelper.QBDebitCredit()
                                                                 debitCreditLine.LineType = QBSDKHelper.DebitCreditType.Credit
