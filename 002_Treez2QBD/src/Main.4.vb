@@ -21,7 +21,9 @@ Partial Public Class Main
             openLogFileDialog.AddExtension = True
             openLogFileDialog.AddExtension = True
             openLogFileDialog.InitialDirectory = TreezToQBMethodHelper.logFolder
-            openLogFileDialog.Filter = "All Logs and Summaries|*.log; *.xlsx|All Logs|*.log|All Summaries|*.xlsx|Error Logs and Summaries|*Error*.log; *Error*.xlsx"
+            ' The logs are named "*.Log"; both cases are listed because Mono matches the patterns
+            ' case-sensitively.
+            openLogFileDialog.Filter = "All Logs and Summaries|*.log; *.Log; *.xlsx|All Logs|*.log; *.Log|All Summaries|*.xlsx|Error Logs and Summaries|*Error*.log; *Error*.Log; *Error*.xlsx"
 
             Dim logFileDialog As DialogResult = openLogFileDialog.ShowDialog()
 
