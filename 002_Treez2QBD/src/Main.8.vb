@@ -353,9 +353,7 @@ Partial Public Class Main
                                             ' the ref and the memo is empty.
                                             If entity.BillTreezPORefNum.Value Then
                                                 billRefNumber = Genericthing.TreezPO
-                                                If Not String.IsNullOrEmpty(Genericthing.VendorInvoice) Then
-                                                    billMemo = Genericthing.VendorInvoice
-                                                End If
+                                                billMemo = Genericthing.VendorInvoice
                                             Else
                                                 If String.IsNullOrEmpty(Genericthing.VendorInvoice) Then
                                                     billRefNumber = Genericthing.TreezPO
@@ -648,9 +646,9 @@ Partial Public Class Main
                                                     Else
                                                         msg = "Treez amount is less than zero."
                                                     End If
-                                                    ' Whether this popup appears depends only on
-                                                    ' ItemName being non-blank.
-                                                    If Not String.IsNullOrEmpty(Genericthing.ItemName.Trim) Then
+                                                    ' The popup appears only when dialogs are shown
+                                                    ' and ItemName is non-blank.
+                                                    If Not hideGUI AndAlso Not String.IsNullOrEmpty(Genericthing.ItemName.Trim) Then
                                                         MessageBox.Show(msg, "Amount Data Error", MessageBoxButtons.OK)
                                                     End If
                                                     summaryList.Add(entity.EntityName, entity.TreezAPIStoreID.Value.ToString(), "Bills", dteStart, msg)

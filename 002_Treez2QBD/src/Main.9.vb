@@ -286,11 +286,10 @@ Partial Public Class Main
                                             If CurrVendorCredit <> QBVendorFullName Then
                                                 'does this vendor exists in QB - exists and mapped, or exists and added
                                                 Dim vq As New QBSDKHelper.VendorQuery
-                                                vq.FullNameList.Add(treezVendorCredit.Vendor.Trim)
+                                                vq.FullNameList.Add(QBVendorFullName)
                                                 Vendor = vq.QuerySingle(qbconn, qbResponse)
-                                                ' When the lookup by the trimmed point-of-sale name
-                                                ' finds nothing, a vendor is added under
-                                                ' QBVendorFullName.
+                                                ' When the lookup by QBVendorFullName (adjusted or
+                                                ' mapped) finds nothing, a vendor is added under it.
                                                 If String.IsNullOrEmpty(Vendor.Name) Then
                                                     If treezVendorCredit.Vendor.Trim <> QBVendorFullName Then
                                                         msg = String.Concat("Full Treez Vendor '", treezVendorCredit.Vendor.Trim, "' is not in QuickBooks. Vendor will be added as '", QBVendorFullName, "'.")
@@ -378,9 +377,7 @@ Partial Public Class Main
                                             ' ref and the PO number becomes the internal ID.
                                             If entity.BillTreezPORefNum.Value Then
                                                 TreezVendorCreditNumber = treezVendorCredit.TreezPO              'Credit Number (Treez po#)
-                                                If Not String.IsNullOrEmpty(treezVendorCredit.VendorInvoice) Then
-                                                    TreezVendorCreditInternalID = treezVendorCredit.VendorInvoice        'Vendor Invoice is Vendor Credit Internal ID
-                                                End If
+                                                TreezVendorCreditInternalID = treezVendorCredit.VendorInvoice        'Vendor Invoice is Vendor Credit Internal ID
                                             Else
                                                 ' With no Vendor Invoice the PO number stands in as
                                                 ' the ref, and the internal ID is cleared so no memo
