@@ -507,6 +507,9 @@ Partial Public Class TreezToQBSettingsTree
             qbFileInfoList.Sort(Function(x, y) x.QBCompanyname.CompareTo(y.QBCompanyname))
 
         End If
+        ' As for the store list: under Mono, unbinding after the selected last entry was removed
+        ' throws unless the binding is told first that the list changed.
+        If lbQBFiles.DataSource IsNot Nothing Then CType(BindingContext(lbQBFiles.DataSource), CurrencyManager).Refresh()
         lbQBFiles.DataSource = Nothing
         lbQBFiles.DataSource = qbFileInfoList
         lbQBFiles.DisplayMember = "QBCompanyname"

@@ -63,6 +63,8 @@ Partial Public Class TreezToQBSettingsTree
                                 Next
                                 If mI >= lbQBFiles.Items.Count Then
                                     lbQBFiles.SelectedIndex = -1
+                                    ' An empty list never reaches the check in the loop.
+                                    btnQBSaveFiles.Enabled = True
                                 End If
                             End If
                         End If

@@ -134,6 +134,9 @@ Partial Public Class TreezToQBSettingsTree
         ' An index of -1 makes the name TextChanged handler show "Add"/"Clear". The captions are
         ' also set explicitly below.
         lbEntity.SelectedIndex = -1
+        ' Under Mono a bound list box cleared from any but its first entry moves to the first;
+        ' cleared again, it holds.
+        lbEntity.SelectedIndex = -1
         lbEntityLastIndex = lbEntity.SelectedIndex
         cmbEntityType.SelectedIndex = 0
         cmbEntityQBFile.SelectedIndex = 0
@@ -180,7 +183,9 @@ Partial Public Class TreezToQBSettingsTree
         'Cash Drop Processing 
         cbCashDropSummary.Checked = False
         ' Columns are cleared first, so the Count check below is always true and the grid is
-        ' rebuilt empty.
+        ' rebuilt empty. Under Mono a grid whose current cell is on its new row gets no new row
+        ' once its columns are rebuilt (the setup's Rows(0) then throws), so the cell is left first.
+        dgvDropXref.CurrentCell = Nothing
         dgvDropXref.Columns.Clear()
         dgvDropXref.DataSource = Nothing
         qbCashDropAccountList = Nothing
@@ -189,6 +194,7 @@ Partial Public Class TreezToQBSettingsTree
 
         'InvAdjust Processing 
         ClearComboBox(cmbInvAdjustExciseTaxAdjustment)
+        dgvInvAdjustXref.CurrentCell = Nothing
         dgvInvAdjustXref.Columns.Clear()
         dgvInvAdjustXref.DataSource = Nothing
         qbInvAdjustAccountList = Nothing
@@ -324,8 +330,10 @@ Partial Public Class TreezToQBSettingsTree
         cmbGroupMedicalThirdParty.SelectedIndex = TreezAdultMedicalTypesList.IndexOf(If(currentEntity.GroupMedicalThirdPartyBy, ""))
 
         ' The grids are rebuilt as ResetEntity builds them, now with this file's accounts and vendors.
+        dgvDropXref.CurrentCell = Nothing
         dgvDropXref.Columns.Clear()
         SetupCashDropXrefGrid()
+        dgvInvAdjustXref.CurrentCell = Nothing
         dgvInvAdjustXref.Columns.Clear()
         SetupInvAdjustXrefGrid()
         dgvVendorXref.Columns.Clear()
