@@ -169,8 +169,8 @@ Public Class BillsTests
     ''' <summary>
     ''' What <see cref="Describe"/> should give for the bills (or vendor credits) of a sample store's purchase orders
     ''' (or returns) on the days, from the web-service stand-in's data: per order, one line per product type on its
-    ''' inventory-asset account, the excise in it or on one excise line. Orders with a missing cost, a manual or a
-    ''' revert credit are left out.
+    ''' inventory-asset account ("Non-Product" rows on the non-product offset account), the excise in it or on one
+    ''' excise line. Orders with a missing cost, a manual or a revert credit are left out.
     ''' </summary>
     Private Shared Function Expected(storeId As Integer, credits As Boolean, days As Date(), Optional exciseInCOGS As Boolean = False, Optional poRef As Boolean = True) As List(Of String)
         Dim data = JObject.Parse(File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data", "Treez", "store" & storeId & ".json")))
@@ -195,7 +195,7 @@ Public Class BillsTests
                     Dim cost = type.Sum(Function(l) Math.Round(l.Value(Of Decimal)("quantity") * l.Value(Of Decimal)("unitCost"), 2))
                     Dim tax = type.Sum(Function(l) Math.Round(l.Value(Of Decimal)("quantity") * l.Value(Of Decimal)("unitExcise"), 2))
                     If exciseInCOGS Then cost += tax Else excise += tax
-                    lines.Add("Inventory Asset:" & type.Key & " " & money(cost) & " " & className)
+                    lines.Add(If(type.Key = "Non-Product", "Non-Product Offset", "Inventory Asset:" & type.Key) & " " & money(cost) & " " & className)
                     total += cost
                 Next
                 If excise <> 0 Then lines.Add("Excise Tax COGS " & money(excise) & " " & className)
