@@ -8,10 +8,8 @@ Imports APIHelper
 
 ''' <summary>
 ''' The small libraries as the program calls them. The licence and update calls go to the web-service stand-in,
-''' started in-process on a free 127.0.0.1 port. Program.Start sets the stand-in's one data folder, so every test
-''' class that starts it belongs to the collection "WebService stand-in" and none runs alongside another.
+''' started in-process on a free 127.0.0.1 port with a data folder of its own.
 ''' </summary>
-<Collection("WebService stand-in")>
 Public Class LibraryTests
 
 #Region "Helpers"

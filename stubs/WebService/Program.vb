@@ -11,7 +11,8 @@ Imports Newtonsoft.Json
 
 Public Module Program
 
-    Public DataFolder As String
+    ''' <summary>The data folder of the listener whose request this thread serves: each listener keeps its own.</summary>
+    <ThreadStatic> Public DataFolder As String
 
     Sub Main(args As String())
         Dim port As Integer = If(args.Length > 0, CInt(args(0)), 8765)
@@ -22,7 +23,7 @@ Public Module Program
 
     ''' <summary>Starts listening on 127.0.0.1 at the port and serves requests on a background thread.</summary>
     Public Function Start(port As Integer, Optional dataFolderPath As String = Nothing) As HttpListener
-        DataFolder = If(dataFolderPath, Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data"))
+        Dim folder = If(dataFolderPath, Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data"))
         Dim listener As New HttpListener()
         listener.Prefixes.Add("http://127.0.0.1:" & port & "/")
         listener.Start()
@@ -30,7 +31,10 @@ Public Module Program
                                      While listener.IsListening
                                          Try
                                              Dim ctx = listener.GetContext()
-                                             ThreadPool.QueueUserWorkItem(Sub() Handle(ctx))
+                                             ThreadPool.QueueUserWorkItem(Sub()
+                                                                              DataFolder = folder
+                                                                              Handle(ctx)
+                                                                          End Sub)
                                          Catch
                                              Exit While
                                          End Try
