@@ -19,69 +19,46 @@ Public Class ExcelHelperTests
 		Directory.Delete(folder, True)
 	End Sub
 
-#Region " Helpers "
-
-	''' <summary>One run of Main.UpdateSummarySpreadsheet: the day's workbook gets a sheet for the run.</summary>
-	Private Shared Sub WriteSummaryRun(excelFileName As String, excelSheetName As String, gridRows As Object()())
-		Dim exApp As New ZALROVIOExcel
-		If File.Exists(excelFileName) Then
-			exApp.Open(excelFileName, True)
-		Else
-			exApp.FullName = excelFileName
-		End If
-		If exApp.SheetExists("Sheet1") Then
-			exApp.RenameSheet("Sheet1", excelSheetName, True)
-		Else
-			exApp.AddSheet(ZALROVIOExcel.SheetPosition.Before, excelSheetName, "", True)
-		End If
-		exApp.ActiveSheet(excelSheetName, True)
-
-		exApp.xlWorkSheet.Cells(1, 1) = "Version"
-		exApp.xlWorkSheet.Cells(1, 2) = "1.0.0.0"
-		exApp.xlWorkSheet.Cells(2, 1) = "Entity"
-		exApp.xlWorkSheet.Cells(2, 2) = "ProcessDate"
-		exApp.xlWorkSheet.Cells(2, 3) = "Message"
-		For r As Integer = 0 To gridRows.Length - 1
-			For c As Integer = 0 To gridRows(r).Length - 1
-				exApp.xlWorkSheet.Cells(r + 3, c + 1) = gridRows(r)(c)
-			Next
-		Next
-		exApp.xlWorkSheet.Cells(gridRows.Length + 4, 1) = "End of processing"
-
-		exApp.Autofit(excelSheetName, True)
-		exApp.Save(True, "")
-		Assert.True(exApp.Success, exApp.ExtendedMessage)
-		exApp.Close()
-	End Sub
-
-#End Region
-
+	''' <summary>
+	''' Main.UpdateSummarySpreadsheet as each run calls it with its summary grid: the first run of the day creates the
+	''' day's workbook, the next adds a sheet of its own.
+	''' </summary>
 	<Fact>
 	Public Sub SummarySpreadsheet_FirstRunCreatesDayFile_SecondRunAddsSheet()
-		Dim dayFile As String = Path.Combine(folder, "Summary 20261102.xlsx")
+		Using run As New Run()
+			Using form As New Main, grid As New DataGridView With {.AllowUserToAddRows = False}
+				For Each column In {"Entity", "ProcessDate", "Message"}
+					grid.Columns.Add(column, column)
+				Next
+				grid.Rows.Add("Green Leaf Downtown", #11/2/2026#, "Sales receipt posted")
+				grid.Rows.Add("Green Leaf Uptown", Nothing, "No tickets")
+				Run.CallPrivate(form, "UpdateSummarySpreadsheet", "Processing", grid)
+				' A run's sheet is named by its time to the second.
+				Threading.Thread.Sleep(1100)
+				grid.Rows.Clear()
+				grid.Rows.Add("Green Leaf Uptown", #11/3/2026#, "Bill posted")
+				Run.CallPrivate(form, "UpdateSummarySpreadsheet", "Processing", grid)
+			End Using
 
-		WriteSummaryRun(dayFile, "09.15.00 A", {
-			New Object() {"Green Leaf Downtown", #11/2/2026#, "Sales receipt posted"},
-			New Object() {"Green Leaf Uptown", Nothing, "No tickets"}})
-		WriteSummaryRun(dayFile, "09.20.00 A", {
-			New Object() {"Green Leaf Uptown", #11/3/2026#, "Bill posted"}})
+			Using wb As New XLWorkbook(Path.Combine(TreezToQBMethodHelper.logFolder, "Processing " & Date.Now.ToString("yyyyMMdd") & ".xlsx"))
+				Assert.Equal(2, wb.Worksheets.Count)
+				Assert.All(wb.Worksheets, Sub(ws) Assert.Matches("^\d\d\.\d\d\.\d\d [AP]$", ws.Name))
 
-		Using wb As New XLWorkbook(dayFile)
-			Assert.Equal({"09.15.00 A", "09.20.00 A"}, wb.Worksheets.Select(Function(ws) ws.Name).ToArray())
+				Dim first As IXLWorksheet = wb.Worksheet(1)
+				Assert.Equal("Version", first.Cell(1, 1).GetString())
+				Assert.Equal("Message", first.Cell(2, 3).GetString())
+				Assert.Equal("Green Leaf Downtown", first.Cell(3, 1).GetString())
+				Assert.Equal(#11/2/2026#, first.Cell(3, 2).GetDateTime())
+				Assert.True(first.Cell(4, 2).IsEmpty())
+				Assert.Equal("End of processing", first.Cell(6, 1).GetString())
+				' Autofit widened the first column to its longest text.
+				Assert.True(first.Column(1).Width > wb.ColumnWidth, "column 1 width " & first.Column(1).Width)
 
-			Dim first As IXLWorksheet = wb.Worksheet("09.15.00 A")
-			Assert.Equal("Version", first.Cell(1, 1).GetString())
-			Assert.Equal("Message", first.Cell(2, 3).GetString())
-			Assert.Equal("Green Leaf Downtown", first.Cell(3, 1).GetString())
-			Assert.Equal(#11/2/2026#, first.Cell(3, 2).GetDateTime())
-			Assert.True(first.Cell(4, 2).IsEmpty())
-			Assert.Equal("End of processing", first.Cell(6, 1).GetString())
-			' Autofit widened the first column to its longest text.
-			Assert.True(first.Column(1).Width > wb.ColumnWidth, "column 1 width " & first.Column(1).Width)
-
-			Dim second As IXLWorksheet = wb.Worksheet("09.20.00 A")
-			Assert.Equal("Bill posted", second.Cell(3, 3).GetString())
-			Assert.Equal("End of processing", second.Cell(5, 1).GetString())
+				Dim second As IXLWorksheet = wb.Worksheet(2)
+				Assert.NotEqual(first.Name, second.Name)
+				Assert.Equal("Bill posted", second.Cell(3, 3).GetString())
+				Assert.Equal("End of processing", second.Cell(5, 1).GetString())
+			End Using
 		End Using
 	End Sub
 
