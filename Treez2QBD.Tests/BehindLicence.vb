@@ -40,10 +40,7 @@ Friend Class Run
     ''' <summary>Sets up the run; configure may change the sample settings before they are saved.</summary>
     Public Sub New(Optional configure As Action(Of AppSettings) = Nothing)
         If service Is Nothing Then
-            Dim probe As New TcpListener(IPAddress.Loopback, 0)
-            probe.Start()
-            Dim port = CType(probe.LocalEndpoint, IPEndPoint).Port
-            probe.Stop()
+            Dim port = FreePort()
             service = WebService.Program.Start(port, Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data"))
             ServiceUrl = "http://127.0.0.1:" & port
         End If
@@ -69,6 +66,15 @@ Friend Class Run
         If configure IsNot Nothing Then configure(Settings)
         Settings.Save(Path.Combine(Folder, TreezToQBMethodHelper.QBApp & ".XML"))
     End Sub
+
+    ''' <summary>A 127.0.0.1 port free at the moment, for a web-service stand-in.</summary>
+    Public Shared Function FreePort() As Integer
+        Dim probe As New TcpListener(IPAddress.Loopback, 0)
+        probe.Start()
+        Dim port = CType(probe.LocalEndpoint, IPEndPoint).Port
+        probe.Stop()
+        Return port
+    End Function
 
     ''' <summary>Opens the main window and does what Main_Load does after the login, with HIDE on.</summary>
     Public Function OpenMain() As MainBehindLicence

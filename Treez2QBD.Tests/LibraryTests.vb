@@ -1,6 +1,5 @@
 Imports System.IO
 Imports System.Net
-Imports System.Net.Sockets
 Imports System.Reflection
 Imports System.Security.Cryptography
 Imports System.Text
@@ -13,19 +12,11 @@ Imports APIHelper
 Public Class LibraryTests
 
 #Region "Helpers"
-    Private Shared Function FreePort() As Integer
-        Dim probe As New TcpListener(IPAddress.Loopback, 0)
-        probe.Start()
-        Dim port = CType(probe.LocalEndpoint, IPEndPoint).Port
-        probe.Stop()
-        Return port
-    End Function
-
     ''' <summary>Runs the test against the stand-in serving a temporary data folder: test(domain, dataFolder).</summary>
     Private Shared Sub WithStandIn(ByVal test As Action(Of String, String))
         Dim folder = Path.Combine(Path.GetTempPath(), "LibraryTests_" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(folder)
-        Dim port = FreePort()
+        Dim port = Run.FreePort()
         Dim listener = WebService.Program.Start(port, folder)
         Try
             test("http://127.0.0.1:" & port, folder)
@@ -51,7 +42,7 @@ Public Class LibraryTests
 
     <Fact>
     Public Sub LicenceCallsWithTheServiceUnreachableFailWithoutThrowing()
-        Dim domain = "http://127.0.0.1:" & FreePort()
+        Dim domain = "http://127.0.0.1:" & Run.FreePort()
         Dim login = CheckinModule.ZALROVIOProductLogin("owner", "x", "42", False, False, domain)
         Assert.NotEqual(0, login.Code)
         Assert.Contains("could not be reached", login.Message)

@@ -1,7 +1,6 @@
 Imports System.Globalization
 Imports System.IO
 Imports System.Net
-Imports System.Net.Sockets
 Imports Newtonsoft.Json.Linq
 Imports Treez_3_API_Helper
 
@@ -15,15 +14,7 @@ Public Class TreezServiceFixture
 
     Public Sub New()
         DataFolder = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data")
-        Dim dir = New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory)
-        While Not Directory.Exists(Path.Combine(DataFolder, "Treez")) AndAlso dir IsNot Nothing
-            DataFolder = Path.Combine(dir.FullName, "stubs", "WebService", "Data")
-            dir = dir.Parent
-        End While
-        Dim probe As New TcpListener(IPAddress.Loopback, 0)
-        probe.Start()
-        Dim port = CType(probe.LocalEndpoint, IPEndPoint).Port
-        probe.Stop()
+        Dim port = Run.FreePort()
         Listener = WebService.Program.Start(port, DataFolder)
         Domain = "http://127.0.0.1:" & port & "/"
     End Sub
