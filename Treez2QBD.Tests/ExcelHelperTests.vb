@@ -109,10 +109,11 @@ Public Class ExcelHelperTests
 
 		exApp.AddSheet(ZALROVIOExcel.SheetPosition.After, "Sales", "Sheet1")
 		exApp.AddSheet(ZALROVIOExcel.SheetPosition.After, "Taxes", "Sales")
+		exApp.AddSheet(ZALROVIOExcel.SheetPosition.Before, "Notes", "Taxes")
 		exApp.RenameSheet("Sales", "Tickets")
 		exApp.DeleteSheet("Sheet1")
 		Assert.True(exApp.Success, exApp.ExtendedMessage)
-		Assert.Equal({"Tickets", "Taxes"}, exApp.WorkSheetList().ToArray())
+		Assert.Equal({"Tickets", "Notes", "Taxes"}, exApp.WorkSheetList().ToArray())
 		Assert.False(exApp.SheetExists("Sales"))
 
 		exApp.DeleteSheet("Payments")
@@ -125,7 +126,7 @@ Public Class ExcelHelperTests
 		exApp.Close()
 
 		Using wb As New XLWorkbook(bookFile)
-			Assert.Equal({"Tickets", "Taxes"}, wb.Worksheets.Select(Function(ws) ws.Name).ToArray())
+			Assert.Equal({"Tickets", "Notes", "Taxes"}, wb.Worksheets.Select(Function(ws) ws.Name).ToArray())
 			Assert.Equal(1, wb.Worksheet("Tickets").SheetView.SplitRow)
 			Assert.Equal(0, wb.Worksheet("Taxes").SheetView.SplitRow)
 		End Using

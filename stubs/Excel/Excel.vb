@@ -231,7 +231,7 @@ Public Class Sheets
 	End Function
 
 	Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-		Return _wb.Book.Worksheets.Select(Function(ws) New Worksheet(_wb, ws)).ToList().GetEnumerator()
+		Return _wb.Book.Worksheets.OrderBy(Function(ws) ws.Position).Select(Function(ws) New Worksheet(_wb, ws)).ToList().GetEnumerator()
 	End Function
 
 End Class
