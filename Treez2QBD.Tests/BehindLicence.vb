@@ -5,6 +5,7 @@ Imports System.Reflection
 Imports System.Security.Principal
 Imports System.Threading
 Imports System.Xml.Linq
+Imports Newtonsoft.Json.Linq
 Imports Treez2QBD.TreezToQBClassHelper
 
 ' The program keeps its state in module globals and forms: tests run one at a time.
@@ -31,6 +32,7 @@ Friend Class Run
 
     Private Shared service As HttpListener
     Public Shared ServiceUrl As String
+    Private ownService As HttpListener
 
     Public ReadOnly Folder As String
     Public ReadOnly CompanyFile As String
@@ -74,6 +76,22 @@ Friend Class Run
         Dim port = CType(probe.LocalEndpoint, IPEndPoint).Port
         probe.Stop()
         Return port
+    End Function
+
+    ''' <summary>
+    ''' Serves this run a copy of the Treez sample data of the store, changed by change, through a web-service stand-in
+    ''' of its own; returns the copy's file.
+    ''' </summary>
+    Public Function ServeChangedData(storeId As Integer, change As Action(Of JObject)) As String
+        Dim file = Path.Combine(Folder, "Data", "Treez", "store" & storeId & ".json")
+        Directory.CreateDirectory(Path.GetDirectoryName(file))
+        Dim data = JObject.Parse(IO.File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data", "Treez", "store" & storeId & ".json")))
+        change(data)
+        IO.File.WriteAllText(file, data.ToString())
+        Dim port = FreePort()
+        ownService = WebService.Program.Start(port, Path.Combine(Folder, "Data"))
+        TreezToQBMethodHelper.webServiceDomain = "http://127.0.0.1:" & port
+        Return file
     End Function
 
     ''' <summary>Opens the main window and does what Main_Load does after the login, with HIDE on.</summary>
@@ -127,6 +145,7 @@ Friend Class Run
     Public Sub Dispose() Implements IDisposable.Dispose
         If Form IsNot Nothing Then Form.Dispose()
         If TreezToQBMethodHelper.qbconn IsNot Nothing Then TreezToQBMethodHelper.qbconn.Close()
+        If ownService IsNot Nothing Then ownService.Close()
         TreezToQBMethodHelper.ActiveQBFileAndPath = ""
     End Sub
 

@@ -128,6 +128,23 @@ Public Class BillsTests
             Assert.Equal(Expected(101, True, {#11/2/2026#}, True, False), run.Transactions("VendorCredit").Select(AddressOf Describe))
         End Using
     End Sub
+
+    <Fact>
+    Public Sub RunAgain_FindsAVendorInvoiceRefOfMoreThan20ByItsPostedLast20()
+        Using run As New Run(Sub(s) s.TreezEntitySettings(0).BillTreezPORefNum = False)
+            run.ServeChangedData(101, Sub(d)
+                                          d("purchaseOrders").Single(Function(o) o.Value(Of String)("poNumber") = "PO-101-1001")("externalId") = "EMERALD-FARMS-INV-2026-005521"
+                                          d("vendorReturns").Single(Function(o) o.Value(Of String)("poNumber") = "RT-101-2001")("externalId") = "EMERALD-FARMS-RETURN-2026-0014"
+                                      End Sub)
+            run.OpenMain()
+            For Each credits In {False, True, False, True}
+                Process(run, Downtown, credits, #11/2/2026#, #11/2/2026#)
+            Next
+
+            Assert.Equal({"Emerald Farms ARMS-INV-2026-005521", "Sunrise Distribution PO-101-1002"}, run.Transactions("Bill").Select(AddressOf VendorAndRef).OrderBy(Function(x) x))
+            Assert.Equal("Emerald Farms RMS-RETURN-2026-0014", VendorAndRef(run.Transactions("VendorCredit").Single()))
+        End Using
+    End Sub
 #End Region
 
 #Region "Helpers"

@@ -96,6 +96,24 @@ Public Class JournalEntryJobsTests
     End Sub
 
     <Fact>
+    Public Sub InventoryAdjustments_ADayTreezFails_LaterDaysKeepTheDateBeforeIt_TheNextRunPostsIt()
+        Using run As New Run()
+            ' An adjustment too large for the Treez service's sums makes it fail on 11/03.
+            Dim data = run.ServeChangedData(101, Sub(d) CType(d("inventoryAdjustments"), JArray).Add(JObject.FromObject(New With {
+                .time = "2026-11-03T21:00:00", .reason = "Audit", .productType = "FLOWER", .quantity = 1.0E+20, .unitCost = 1.0E+20, .unitExcise = 0})))
+            run.OpenMain()
+            Click(run, Downtown, #11/5/2026#, run.Form.btnInvAdjustment)
+            Assert.Equal({"2026-11-02", "2026-11-05"}, JournalEntries(run, "TreezInvAdj").Select(Function(je) je.<TxnDate>.Value))
+            Assert.Equal(#11/2/2026#, run.SavedStore(Downtown).InvAdjustLastProcessed)
+
+            File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Data", "Treez", "store101.json"), data, True)
+            Click(run, Downtown, #11/5/2026#, run.Form.btnInvAdjustment)
+            Assert.Equal({"2026-11-02", "2026-11-03", "2026-11-05"}, JournalEntries(run, "TreezInvAdj").Select(Function(je) je.<TxnDate>.Value))
+            Assert.Equal(#11/5/2026#, run.SavedStore(Downtown).InvAdjustLastProcessed)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub CashMovements_ExcludedNamesLeftOutAgainstClearing_UnmappedNamesReported()
         Using run As New Run(Sub(s)
                                  Dim xref = s.TreezEntitySettings(0).CashDropXref

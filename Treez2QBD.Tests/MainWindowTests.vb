@@ -153,7 +153,7 @@ Public Class MainWindowTests
 
     ''' <summary>
     ''' "Select dates" runs the picked days only (start and end, or the start alone) and leaves the last-processed
-    ''' dates as they were.
+    ''' dates as they were. Choosing another store unticks "Select dates": its run saves each category's date.
     ''' </summary>
     <Fact>
     Public Sub SelectedDatesLimitTheRunAndKeepTheLastProcessedDates()
@@ -175,6 +175,18 @@ Public Class MainWindowTests
             Assert.Equal({"2026-11-03"}, run.Transactions("JournalEntry").Where(Function(x) x.Element("RefNumber")?.Value = "Treez EOD").Select(Function(x) x.Element("TxnDate").Value))
             Dim saved = run.SavedStore("Green Leaf Downtown")
             Assert.Equal({#11/1/2026#, #11/1/2026#}, {saved.ReceiptLastProcessed, saved.DropLastProcessed})
+
+            For Each picker In {form.dtStartBills, form.dtStartVendorCredits, form.dtStartInvAdjustment}
+                picker.Checked = True
+            Next
+            run.SelectLocation("Green Leaf Uptown")
+            run.ProcessThrough(Day2)
+            For Each box In {form.cbProcessReceipts, form.cbProcessBills, form.cbProcessVendorCredits, form.cbCashDrop, form.cbInvAdjustment}
+                box.Checked = True
+            Next
+            form.btnProcessSelected.PerformClick()
+            saved = run.SavedStore("Green Leaf Uptown")
+            Assert.Equal({Day2, Day2, Day2, Day2, Day2}, {saved.ReceiptLastProcessed, saved.BillLastProcessed, saved.BillCreditLastProcessed, saved.DropLastProcessed, saved.InvAdjustLastProcessed})
         End Using
     End Sub
 

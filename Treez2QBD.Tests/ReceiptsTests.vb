@@ -90,17 +90,24 @@ Public Class ReceiptsTests
     End Sub
 
     <Fact>
-    Public Sub UnmappedPaymentType_StopsTheDayAndKeepsTheDate()
-        Using run = Process(#11/2/2026#, #11/2/2026#, Sub(s) s.PaymentItemXref.RemoveAll(Function(p) p.TreezValue = "ACH"))
-            Assert.Empty(run.Transactions("SalesReceipt"))
-            Assert.Empty(run.Transactions("JournalEntry"))
-            Assert.Equal(#11/1/2026#, run.SavedStore(Downtown).ReceiptLastProcessed)
+    Public Sub UnmappedPaymentType_StopsTheDay_LaterDaysKeepTheDateBeforeIt_TheNextRunPostsIt()
+        ' 11/03 has ACH payments, 11/05 none.
+        Using run = Process(#11/3/2026#, #11/5/2026#, Sub(s) s.PaymentItemXref.RemoveAll(Function(p) p.TreezValue = "ACH"))
+            Assert.Equal({"2026-11-05"}, run.Transactions("SalesReceipt").Select(Function(x) x.<TxnDate>.Value))
+            Assert.Equal(#11/2/2026#, run.SavedStore(Downtown).ReceiptLastProcessed)
             Dim log = run.LogText()
-            Assert.Contains("Green Leaf Downtown Sales Receipt for " & #11/2/2026#.ToShortDateString & " is not created.", log)
+            Assert.Contains("Green Leaf Downtown Sales Receipt for " & #11/3/2026#.ToShortDateString & " is not created.", log)
             Assert.Contains("Treez Payment Type 'ACH' is processed and not mapped in the Payment settings.", log)
             Dim grid = Messages(run.Form.dgvSummary)
-            Assert.Contains("Processing Green Leaf Downtown Sales Receipt for " & #11/2/2026#.ToShortDateString, grid)
-            Assert.DoesNotContain(grid, Function(m) m.StartsWith("Sales Receipt processing completed"))
+            Assert.Contains("Processing Green Leaf Downtown Sales Receipt for " & #11/3/2026#.ToShortDateString, grid)
+            Assert.DoesNotContain("Sales Receipt processing completed for " & #11/3/2026#.ToShortDateString, grid)
+
+            TreezToQBMethodHelper.appSettings.TreezEntitySettings(0).PaymentItemXref.Add(Run.SampleSettings("").TreezEntitySettings(0).PaymentItemXref.Find(Function(p) p.TreezValue = "ACH"))
+            run.SelectLocation(Downtown)
+            run.ProcessThrough(#11/5/2026#)
+            run.Form.btnProcessReceipts.PerformClick()
+            Assert.Equal({"2026-11-03", "2026-11-05"}, run.Transactions("SalesReceipt").Select(Function(x) x.<TxnDate>.Value).OrderBy(Function(d) d))
+            Assert.Equal(#11/5/2026#, run.SavedStore(Downtown).ReceiptLastProcessed)
         End Using
     End Sub
 

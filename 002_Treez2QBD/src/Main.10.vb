@@ -606,7 +606,7 @@ Partial Public Class Main
 
                             ' Save the current date as last processed date in the settings file
                             ' Only save if date range has not been used manually
-                            If isSuccess And Not dtStartInvAdjustment.Checked Then
+                            If isSuccess And Not (cbSelectDates.Checked And dtStartInvAdjustment.Checked) Then
                                 ' Update Inventory Adjustment last processed date in app settings
                                 Dim entityQ = From entityData As TreezToQBClassHelper.TreezEntity In appSettings.TreezEntitySettings
                                               Where entityData Is entity
@@ -642,7 +642,8 @@ Partial Public Class Main
 
                         Catch ex As Exception
                             ' An exception for one day is logged, and the loop continues with the
-                            ' next day.
+                            ' next day; the last processed date no longer moves.
+                            isSuccess = False
                             msg = "Exception while processing inventory adjustment Journal Entries on " & currentDate.ToShortDateString & ". See logs for more information."
                             summaryErrorList.Add(entity.EntityName, entity.TreezAPIStoreID.Value.ToString, "Inv Adjustments", currentDate, msg)
                             LogEntry(logErrorFile, "Exception while processing inventory adjustment Journal Entries on " & currentDate.ToShortDateString & ": " & ex.Message, True)

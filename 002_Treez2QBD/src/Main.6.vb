@@ -30,6 +30,9 @@ Partial Public Class Main
             Dim receiptAdded As Boolean = False
             Dim creditMemoAdded As Boolean = False
             Dim journalEntryAdded As Boolean = False
+            ' Once a day of the run has failed, no later day of the run saves its date, so the next
+            ' run starts again at the failed day.
+            Dim isSuccess As Boolean = True
             Dim receiptTotal As Decimal = 0.0
             Dim paymentTotal As Decimal = 0.0
             Dim tipsTotal As Decimal = 0.0
@@ -1220,6 +1223,7 @@ Partial Public Class Main
                                             ' the saved last-processed date stays where it was.
                                             firstProcessDate = firstProcessDate.AddDays(1)
                                             salesReceiptAdded = False
+                                            isSuccess = False
 
                                             Continue While
                                         End If
@@ -1682,6 +1686,7 @@ Partial Public Class Main
                                                             CommonMethod.LogEntry(logFile, msg, False)
                                                         Else
                                                             journalEntryAdded = False
+                                                            isSuccess = False
                                                             msg = "QB SDK error adding the Sales Receipt. Code: " & qbResponse.StatusCode.ToString &
                                                                   " Message: " & qbResponse.StatusMessage
                                                             summaryList.Add(.EntityName, .TreezAPIStoreID.Value.ToString, "Sales Receipts", firstProcessDate, msg)
@@ -1692,6 +1697,7 @@ Partial Public Class Main
                                                         End If
                                                     Catch ex As Exception
                                                         journalEntryAdded = False
+                                                        isSuccess = False
                                                         msg = "QB SDK error adding the Journal Entry: " & ex.Message
                                                         summaryList.Add(.EntityName, .TreezAPIStoreID.Value.ToString, "Sales Receipts", firstProcessDate, msg)
                                                         CommonMethod.LogEntry(logFile, msg, False)
@@ -1716,10 +1722,11 @@ Partial Public Class Main
                                 ' the COGS journal entry are all in place for the day, and no
                                 ' manual start date is checked. A day with no tickets, with no
                                 ' consolidated cost lines, or with any failed step leaves it
-                                ' unchanged. Each qualifying day saves its own date, so after a
-                                ' multi-day run the stored value is the latest completed day in
-                                ' the range.
-                                If salesReceiptAdded And receiptAdded And creditMemoAdded And journalEntryAdded And Not dtStartReceipts.Checked Then
+                                ' unchanged, and a failed step stops every later day of the run from
+                                ' saving. Each qualifying day saves its own date, so after a
+                                ' multi-day run the stored value is the last day completed before any failure.
+                                If Not salesReceiptAdded Then isSuccess = False
+                                If isSuccess And receiptAdded And creditMemoAdded And journalEntryAdded And Not (cbSelectDates.Checked And dtStartReceipts.Checked) Then
                                     Dim selectedTreezEntity As IEnumerable(Of TreezEntity) = appSettings.TreezEntitySettings.Where(Function(x) x.EntityName = entity.EntityName)
 
                                     ' The settings copy is found by EntityName. With no match or
@@ -1749,7 +1756,8 @@ Partial Public Class Main
                                 End If
                             Catch ex As Exception
                                 ' An exception ends only the current day. The loop then goes on to
-                                ' the next date with the saved date unchanged.
+                                ' the next date, and the saved date no longer moves.
+                                isSuccess = False
                                 msg = "Exception while processing Sales Receipts on " & firstProcessDate.ToShortDateString & ". See logs for more information."
                                 summaryErrorList.Add(.EntityName, .TreezAPIStoreID.Value.ToString, "Sales Receipts", firstProcessDate, msg)
                                 CommonMethod.LogEntry(logErrorFile, "Exception while processing Sales Receipts on " & firstProcessDate.ToShortDateString & ": " & ex.Message, True)

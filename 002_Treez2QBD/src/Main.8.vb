@@ -498,8 +498,9 @@ Partial Public Class Main
                                                     billQuery.DateRangeFilter.ToTxnDate = dteStart
                                                 End If
 
-                                                billQuery.RefNumberFilter.FromRefNumber = billRefNumber
-                                                billQuery.RefNumberFilter.ToRefNumber = billRefNumber
+                                                ' The ref is looked up as it is posted below: a vendor invoice keeps its last 20 characters.
+                                                billQuery.RefNumberFilter.FromRefNumber = If(entity.BillTreezPORefNum.Value, billRefNumber, Strings.Right(billRefNumber, 20))
+                                                billQuery.RefNumberFilter.ToRefNumber = billQuery.RefNumberFilter.FromRefNumber
                                                 billQuery.IncludeLineItems = True
 
                                                 Dim foundBill As Boolean
@@ -834,7 +835,7 @@ Partial Public Class Main
                             End If
 
                             'Update Last Process Date
-                            If bAdded And bValidBill And Not dtStartBills.Checked Then    'Bill was added and not invalid
+                            If bAdded And bValidBill And Not (cbSelectDates.Checked And dtStartBills.Checked) Then    'Bill was added and not invalid
 
                                 'Update bill start data after vendor runs
                                 Dim matchingEntities = appSettings.TreezEntitySettings.Where(Function(x) x.EntityName = entity.EntityName)

@@ -568,7 +568,7 @@ Partial Public Class Main
                                                     'dont get vendor credit - if one already exists for the "reduced" filter criterias
                                                     Dim bc As New QBSDKHelper.VendorCreditQuery
                                                     ' An existing credit is looked for by QuickBooks
-                                                    ' vendor name and exact ref number.
+                                                    ' vendor name and ref number as it is posted below.
                                                     bc.EntityFilter.FullNameList.Add(QBVendorFullName)
                                                     'check if using the reduce filter
                                                     If Not entity.VendorCreditReducedFilter.HasValue OrElse entity.VendorCreditReducedFilter.Value = False Then
@@ -580,8 +580,8 @@ Partial Public Class Main
                                                         ' on any date counts.
                                                         bc.DateRangeFilter.ToTxnDate = VendorCreditProcessDate
                                                     End If
-                                                    bc.RefNumberFilter.FromRefNumber = TreezVendorCreditNumber
-                                                    bc.RefNumberFilter.ToRefNumber = TreezVendorCreditNumber
+                                                    bc.RefNumberFilter.FromRefNumber = If(entity.BillTreezPORefNum.Value, TreezVendorCreditNumber, Strings.Right(TreezVendorCreditNumber, 20))
+                                                    bc.RefNumberFilter.ToRefNumber = bc.RefNumberFilter.FromRefNumber
                                                     ' The class test below reads each credit's lines, so
                                                     ' the lines must be requested with the query.
                                                     bc.IncludeLineItems = True
@@ -937,10 +937,10 @@ Partial Public Class Main
                             End If
 
                             'set the last processed bill credit date
-                            If vendorCreditCreated And entityOK And Not dtStartVendorCredits.Checked Then
+                            If vendorCreditCreated And entityOK And Not (cbSelectDates.Checked And dtStartVendorCredits.Checked) Then
                                 ' The last processed date moves only when this day produced at
                                 ' least one credit, no error has been flagged in this call, and
-                                ' the start date picker is unchecked. entityOK is never reset
+                                ' no date range was selected. entityOK is never reset
                                 ' between days, so one flagged day keeps every later day of the
                                 ' run from moving the date. The next automatic run then starts
                                 ' again after the last day saved. A day that created nothing also
