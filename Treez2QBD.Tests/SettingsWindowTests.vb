@@ -164,6 +164,23 @@ Public Class SettingsWindowTests
                           End Sub)
         End Using
     End Sub
+
+    ''' <summary>The window closes from the General page before any store has been shown, with no error.</summary>
+    <Fact>
+    Public Sub ClosesBeforeAStoreIsChosen()
+        Dim errors As New List(Of Exception)
+        Dim record As Threading.ThreadExceptionEventHandler = Sub(sender, e) errors.Add(e.Exception)
+        Using run As New Run()
+            InWindow(run, Sub(window)
+                              Go(window, "General")
+                              AddHandler Application.ThreadException, record
+                              window.Close()
+                              RemoveHandler Application.ThreadException, record
+                              Assert.Empty(errors)
+                              Assert.True(window.IsDisposed)
+                          End Sub)
+        End Using
+    End Sub
 #End Region
 
 #Region "Rules"

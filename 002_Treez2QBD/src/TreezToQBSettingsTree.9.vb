@@ -318,7 +318,7 @@ Partial Public Class TreezToQBSettingsTree
 
     End Sub
     Private Sub txtProcessBuffer_Validated(sender As Object, e As System.EventArgs) Handles txtProcessBuffer.Validated
-        If initializing = False Then
+        If initializing = False AndAlso currentEntity IsNot Nothing Then
             ' Validated is raised only when Validating was not cancelled, so the text here is
             ' blank or a non-negative integer. Blank becomes "0".
             If String.IsNullOrEmpty(txtProcessBuffer.Text.Trim) Then
@@ -379,7 +379,7 @@ Partial Public Class TreezToQBSettingsTree
         End If
     End Sub
     Private Sub txtAPIStoreId_Validated(sender As Object, e As System.EventArgs) Handles txtAPIStoreId.Validated
-        If initializing = False Then
+        If initializing = False AndAlso currentEntity IsNot Nothing Then
             If String.IsNullOrEmpty(txtAPIStoreId.Text.Trim) = False Then
                 ' Convert.ToInt64 relies on Validating having accepted the text, since Validated
                 ' is not raised after a cancel.
