@@ -9,10 +9,6 @@ Imports Treez2QBD.TreezToQBClassHelper
 ''' entries, the cash-drop refresh. The user's choices are those of the fixture's sample store, so the store the
 ''' window writes can be compared with the one the job tests run on.
 ''' </summary>
-''' <remarks>
-''' Under Mono the grids raise no RowValidated, so a grid edit is committed by calling the window's handler as the
-''' grid would on leaving the row.
-''' </remarks>
 Public Class SettingsWindowTests
 
     Private Const Downtown As String = "Green Leaf Downtown"
@@ -80,10 +76,10 @@ Public Class SettingsWindowTests
                               window.tcEntity.SelectedTab = window.tcEntityCashDrop
                               Assert.Equal({"Cash Movement: Treez Cash Movement From/To Accounts refresh is compelted."}, Dialogs(Sub() window.btnCashDropRefresh.PerformClick()))
                               Assert.Equal(Rows(sample.CashDropXref, "TreezValue"), Grid(window.dgvDropXref).Select(Function(r) r.Split("|"c)(0)).OrderBy(Function(s) s))
-                              SetAccounts(window, window.dgvDropXref, sample.CashDropXref)
+                              SetAccounts(window.dgvDropXref, sample.CashDropXref)
                               window.tcEntity.SelectedTab = window.tcEntityInvAdjust
                               Dialogs(Sub() window.btnInvAdjustRefresh.PerformClick())
-                              SetAccounts(window, window.dgvInvAdjustXref, sample.InvAdjustXref)
+                              SetAccounts(window.dgvInvAdjustXref, sample.InvAdjustXref)
 
                               Dialogs(Sub() Run.CallPrivate(window, "lnkMapProducts_LinkClicked", window.lnkMapProducts, Nothing), AddressOf MapProducts)
                               Dialogs(Sub() Run.CallPrivate(window, "lnkMapPayments_LinkClicked", window.lnkMapPayments, Nothing), AddressOf MapPayments)
@@ -268,12 +264,12 @@ Public Class SettingsWindowTests
             If x Is Nothing Then
                 map.dgvProductMap.Rows.Remove(row)
             Else
-                row.Cells("QB Item").Value = x.QBItemListID
-                row.Cells("QB Inventory Asset").Value = x.QBInventoryAssetListID
-                row.Cells("QB Cost of Goods Sold").Value = x.QBCostOfGoodsSoldListID
-                row.Cells("QB COGS Adult").Value = x.QBCOGSAdultListID
-                row.Cells("QB COGS Medical").Value = x.QBCOGSMedicalListID
-                row.Cells("QB COGS 3rd Party").Value = x.QBCOGS3rdPartyListID
+                PickInCell(row.Cells("QB Item"), x.QBItemListID)
+                PickInCell(row.Cells("QB Inventory Asset"), x.QBInventoryAssetListID)
+                row.Cells("QB Cost of Goods Sold").Value = x.QBCostOfGoodsSoldListID ' hidden with the breakout
+                PickInCell(row.Cells("QB COGS Adult"), x.QBCOGSAdultListID)
+                PickInCell(row.Cells("QB COGS Medical"), x.QBCOGSMedicalListID)
+                PickInCell(row.Cells("QB COGS 3rd Party"), x.QBCOGS3rdPartyListID)
             End If
         Next
         map.btnUpdate.PerformClick()
@@ -287,9 +283,9 @@ Public Class SettingsWindowTests
         Dialogs(Sub() map.btnRefresh.PerformClick())
         For Each row In map.dgvPaymentItemMap.Rows.Cast(Of DataGridViewRow).Where(Function(r) Not r.IsNewRow)
             Dim x = sample.Find(Function(p) p.TreezValue = row.Cells(0).Value.ToString)
-            row.Cells("QB Payment Item").Value = x.QBPaymentItemListID
-            row.Cells("QB CM Offset Item").Value = x.QBPaymentOffsetListID
-            row.Cells("QB Fee Item").Value = x.QBProcessorFeeItemListID
+            PickInCell(row.Cells("QB Payment Item"), x.QBPaymentItemListID)
+            PickInCell(row.Cells("QB CM Offset Item"), x.QBPaymentOffsetListID)
+            PickInCell(row.Cells("QB Fee Item"), x.QBProcessorFeeItemListID)
             row.Cells("Deposit Cutoff").Value = x.DepositCutoff
         Next
         map.btnUpdate.PerformClick()
@@ -301,7 +297,7 @@ Public Class SettingsWindowTests
         map.dtStartDate.Value = #11/2/2026#
         Dialogs(Sub() map.btnRefresh.PerformClick())
         For Each row In map.dgvTaxItemMap.Rows.Cast(Of DataGridViewRow).Where(Function(r) Not r.IsNewRow)
-            row.Cells("QB Tax Item").Value = sample.TaxItemXref.Find(Function(t) t.TreezValue = row.Cells(0).Value.ToString).QBListID
+            PickInCell(row.Cells("QB Tax Item"), sample.TaxItemXref.Find(Function(t) t.TreezValue = row.Cells(0).Value.ToString).QBListID)
         Next
         map.cmbALExciseTaxItem.SelectedValue = sample.QBExciseALTaxItemID
         map.btnUpdate.PerformClick()
@@ -342,12 +338,23 @@ Public Class SettingsWindowTests
         Application.DoEvents()
     End Sub
 
-    ''' <summary>Gives each grid row the account the sample maps its Treez name to (matched ignoring case), then commits the rows.</summary>
-    Private Shared Sub SetAccounts(window As TreezToQBSettingsTree, grid As DataGridView, map As List(Of TreezXref))
+    ''' <summary>Picks in each grid row the account the sample maps its Treez name to (matched ignoring case).</summary>
+    Private Shared Sub SetAccounts(grid As DataGridView, map As List(Of TreezXref))
         For Each row In grid.Rows.Cast(Of DataGridViewRow).Where(Function(r) Not r.IsNewRow)
-            row.Cells(1).Value = map.Find(Function(x) x.TreezValue.ToUpper = row.Cells(0).Value.ToString.ToUpper).QBListID
+            PickInCell(row.Cells(1), map.Find(Function(x) x.TreezValue.ToUpper = row.Cells(0).Value.ToString.ToUpper).QBListID)
         Next
-        Run.CallPrivate(window, grid.Name & "_RowValidated", grid, New DataGridViewCellEventArgs(0, 0))
+    End Sub
+
+    ''' <summary>Picks the item of a value in a combo cell as a user does: in the grid's editing combo, then ends the edit.</summary>
+    Private Shared Sub PickInCell(cell As DataGridViewCell, value As String)
+        Dim grid = cell.DataGridView
+        grid.CurrentCell = cell
+        grid.BeginEdit(True)
+        ' Mono's first editing combo in a window makes the window's binding context, which moves the grid to its
+        ' first cell: the user clicks again.
+        If grid.EditingControl Is Nothing Then grid.CurrentCell = cell : grid.BeginEdit(True)
+        CType(grid.EditingControl, ComboBox).SelectedValue = value
+        grid.EndEdit()
     End Sub
 
     ''' <summary>"name|account" of each grid row, sorted.</summary>

@@ -101,6 +101,7 @@ Public Class PaymentItemMap
     ''' <summary>Save the grid values to the session settings.</summary>
     Private Sub btnUpdate_Click(sender As Object, e As EventArgs) Handles btnUpdate.Click
         'need to save the xref typelist
+        parentAppSettings.ComboTextsToValues(dgvPaymentItemMap)
         If ValidateGrid() Then
             Dim dgvTable As New List(Of TreezToQBClassHelper.PaymentXref)
             For Each row As DataGridViewRow In dgvPaymentItemMap.Rows

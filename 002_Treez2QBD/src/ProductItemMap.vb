@@ -112,6 +112,7 @@ Public Class ProductItemMap
     ''' <param name="sender">Button reference</param>
     ''' <param name="e">Array of method arguments determined from object invoking the method.</param>
     Private Sub btnUpdate_Click(sender As Object, e As EventArgs) Handles btnUpdate.Click
+        parentAppSettings.ComboTextsToValues(dgvProductMap)
         ' Nothing is saved and the form stays open when validation fails. ValidateGrid has already
         ' shown the message and focused the cell.
         If ValidateGrid() Then

@@ -57,6 +57,7 @@ Public Class TaxItemMap
         MessageBox.Show("Treez Tax Items refresh is completed.", "Treez Tax", MessageBoxButtons.OK)
     End Sub
     Private Sub btnUpdate_Click(sender As Object, e As EventArgs) Handles btnUpdate.Click
+        parentAppSettings.ComboTextsToValues(dgvTaxItemMap)
         If ValidateGrid() Then
             ' This local list is built fresh from the grid and assigned to currentEntity, not to
             ' the field of the same name.

@@ -87,9 +87,10 @@ Partial Public Class TreezToQBSettingsTree
 
     End Sub
 
-    Private Sub dgvDropXref_RowValidated(sender As Object, e As DataGridViewCellEventArgs) Handles dgvDropXref.RowValidated
-        ' After every committed row the whole list is rebuilt from the grid, so the entity mirrors
-        ' the grid, including deletions and reordering.
+    Private Sub dgvDropXref_RowValidated(sender As Object, e As DataGridViewCellEventArgs) Handles dgvDropXref.RowValidated, dgvDropXref.CellEndEdit
+        ' After every committed row, and every committed edit (Mono raises no RowValidated), the
+        ' whole list is rebuilt from the grid, so the entity mirrors the grid, including deletions
+        ' and reordering.
         If Not initializing Then currentEntity.CashDropXref = RefreshDropXref()
 
     End Sub
@@ -101,9 +102,10 @@ Partial Public Class TreezToQBSettingsTree
     ''' </summary>
     Private Function RefreshDropXref() As List(Of TreezToQBClassHelper.TreezXref)
         Dim newList As New List(Of TreezToQBClassHelper.TreezXref)
+        ComboTextsToValues(dgvDropXref)
         For Each row As DataGridViewRow In dgvDropXref.Rows
-            ' Do not add New row.
-            If Not row.IsNewRow Then
+            ' Do not add New row, nor a row still without its To/From value.
+            If Not row.IsNewRow AndAlso row.Cells(treezCashDropToFromIdx).Value IsNot Nothing Then
                 Dim xref As New TreezToQBClassHelper.TreezXref
                 xref.TreezValue = row.Cells(treezCashDropToFromIdx).Value.ToString.Trim
                 xref.QBListID = row.Cells(qbCashDropAcctIdx).Value.ToString
@@ -165,7 +167,7 @@ Partial Public Class TreezToQBSettingsTree
 
     End Sub
 
-    Private Sub dgvVendorXref_RowValidated(sender As Object, e As DataGridViewCellEventArgs) Handles dgvVendorXref.RowValidated
+    Private Sub dgvVendorXref_RowValidated(sender As Object, e As DataGridViewCellEventArgs) Handles dgvVendorXref.RowValidated, dgvVendorXref.CellEndEdit
         If Not initializing Then currentEntity.VendorXref = RefreshVendorXref()
 
     End Sub
@@ -176,6 +178,7 @@ Partial Public Class TreezToQBSettingsTree
     ''' </summary>
     Private Function RefreshVendorXref() As List(Of TreezToQBClassHelper.TreezXref)
         Dim newList As New List(Of TreezToQBClassHelper.TreezXref)
+        ComboTextsToValues(dgvVendorXref)
         For Each row As DataGridViewRow In dgvVendorXref.Rows
             ' Do not add New row.
             If Not row.IsNewRow Then
@@ -353,7 +356,7 @@ Partial Public Class TreezToQBSettingsTree
     End Sub
 
 
-    Private Sub dgvInvAdjustXref_RowValidated(sender As Object, e As DataGridViewCellEventArgs) Handles dgvInvAdjustXref.RowValidated
+    Private Sub dgvInvAdjustXref_RowValidated(sender As Object, e As DataGridViewCellEventArgs) Handles dgvInvAdjustXref.RowValidated, dgvInvAdjustXref.CellEndEdit
         If Not initializing Then currentEntity.InvAdjustXref = RefreshInvAdjustXref()
 
     End Sub
@@ -363,9 +366,10 @@ Partial Public Class TreezToQBSettingsTree
     ''' </summary>
     Private Function RefreshInvAdjustXref() As List(Of TreezToQBClassHelper.TreezXref)
         Dim newList As New List(Of TreezToQBClassHelper.TreezXref)
+        ComboTextsToValues(dgvInvAdjustXref)
         For Each row As DataGridViewRow In dgvInvAdjustXref.Rows
-            ' Do not add New row.
-            If Not row.IsNewRow Then
+            ' Do not add New row, nor a row still without its reason.
+            If Not row.IsNewRow AndAlso row.Cells(treezInvAdjustReasonIdx).Value IsNot Nothing Then
                 Dim xref As New TreezToQBClassHelper.TreezXref
                 xref.TreezValue = row.Cells(treezInvAdjustReasonIdx).Value.ToString.Trim
                 xref.QBListID = row.Cells(qbInvAdjustReasonAcctIdx).Value.ToString
@@ -379,6 +383,20 @@ Partial Public Class TreezToQBSettingsTree
         Return newList
 
     End Function
+
+    ''' <summary>
+    ''' Under Mono a grid combo cell commits the text its item shows ("1000 · Checking") rather
+    ''' than the item's ValueMember. A combo cell holding the shown text of an item, and no
+    ''' item's value, gets that item's value back; on Windows the cells hold values and are left.
+    ''' </summary>
+    Friend Sub ComboTextsToValues(grid As DataGridView)
+        Dim member = Function(item As Object, name As String) CStr(CallByName(item, name, CallType.Get))
+        For Each cell In grid.Rows.Cast(Of DataGridViewRow).SelectMany(Function(r) r.Cells.OfType(Of DataGridViewComboBoxCell))
+            Dim items = CType(cell.DataSource, IEnumerable).Cast(Of Object)
+            Dim shown = items.FirstOrDefault(Function(x) Equals(member(x, cell.DisplayMember), cell.Value))
+            If shown IsNot Nothing AndAlso Not items.Any(Function(x) Equals(member(x, cell.ValueMember), cell.Value)) Then cell.Value = member(shown, cell.ValueMember)
+        Next
+    End Sub
 
     Private Sub dgvInvAdjustXref_RowEnter(sender As Object, e As DataGridViewCellEventArgs) Handles dgvInvAdjustXref.RowEnter
         ' If a new row is being added, set default values.
