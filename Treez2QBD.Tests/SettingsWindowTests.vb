@@ -181,6 +181,30 @@ Public Class SettingsWindowTests
 
 #Region "Rules"
     ''' <summary>
+    ''' Update in the product map (after Refresh adds the missing product types) and in the payment map (with a saved
+    ''' row without its payment item) refuses a row left at &lt;Not Selected&gt;, with its message.
+    ''' </summary>
+    <Fact>
+    Public Sub MapRowLeftAtNotSelectedIsRefused()
+        Using run As New Run(Sub(s) s.TreezEntitySettings(0).PaymentItemXref(0).QBPaymentItemListID = "")
+            InWindow(run, Sub(window)
+                              Go(window, "POS Entity")
+                              window.lbEntity.SelectedIndex = 0
+                              Using products As New ProductItemMap, payments As New PaymentItemMap
+                                  products.LoadSettings(window)
+                                  payments.LoadSettings(window)
+                                  products.Show()
+                                  payments.Show()
+                                  products.btnRefresh.PerformClick()
+                                  Assert.Equal({": QuickBooks Item, Inventory Asset, and Cost of Goods Sold accounts must be selected"}, Dialogs(Sub() products.btnUpdate.PerformClick()))
+                                  Assert.Equal({": QuickBooks Payment Item, Deposit Account, and Offset Item must be selected"}, Dialogs(Sub() payments.btnUpdate.PerformClick()))
+                                  Assert.True(products.Visible And payments.Visible)
+                              End Using
+                          End Sub)
+        End Using
+    End Sub
+
+    ''' <summary>
     ''' Save refuses a log retention that is not a whole number above 0 and a shared folder that is empty (browsing
     ''' cancelled) or missing, each with its message, and writes nothing; a good one is saved. A new store beyond the
     ''' licence's store count is refused when its name is left.

@@ -158,8 +158,7 @@ Public Class PaymentItemMap
     ''' <summary>Fills the Payment Type cross-referencing grid.</summary>
     Private Sub SetupPaymentItemMapXrefGrid()
         ' The placeholders have an empty ListID so that an empty stored ID selects them in the
-        ' combo. ValidateGrid finds unselected cells by this "<Not Selected>" display text, so the
-        ' two strings must match.
+        ' combo, and ValidateGrid finds unselected cells by it.
         Dim defaultPaymentItem As New QBSDKHelperV2.QBSDKHelper.ItemPayment With {.ListID = "", .Name = "<Not Selected>"}
         Dim defaultPaymentCMOffsetItem As New QBSDKHelperV2.QBSDKHelper.ItemOtherCharge With {.ListID = "", .FullName = "<Not Selected>"}
         Dim defaultProcessorFeeItem As New QBSDKHelperV2.QBSDKHelper.ItemOtherCharge With {.ListID = "", .FullName = "<Not Selected>"}
@@ -420,11 +419,11 @@ Public Class PaymentItemMap
                 Dim foundKey As String = row.Cells(treezPaymentItemIdx).FormattedValue.ToString.Trim.ToUpper
                 ' The payment item and offset item are required. The fee item, cutoff and fee
                 ' amount are optional.
-                If dgvPaymentItemMap.Rows(rowIdx).Cells(qbPaymentItemIdx).FormattedValue = "<Not Selected>" _
-                    Or dgvPaymentItemMap.Rows(rowIdx).Cells(qbPaymentOffsetItemIdx).FormattedValue = "<Not Selected>" Then
+                If dgvPaymentItemMap.Rows(rowIdx).Cells(qbPaymentItemIdx).Value = "" _
+                    Or dgvPaymentItemMap.Rows(rowIdx).Cells(qbPaymentOffsetItemIdx).Value = "" Then
                     MessageBox.Show("QuickBooks Payment Item, Deposit Account, and Offset Item must be selected")
                     returnValue = False
-                    If dgvPaymentItemMap.Rows(rowIdx).Cells(qbPaymentItemIdx).FormattedValue = "<Not Selected>" Then
+                    If dgvPaymentItemMap.Rows(rowIdx).Cells(qbPaymentItemIdx).Value = "" Then
                         dgvPaymentItemMap.CurrentCell = dgvPaymentItemMap.Rows(rowIdx).Cells(qbPaymentItemIdx)
                         dgvPaymentItemMap.BeginEdit(True)
                     Else

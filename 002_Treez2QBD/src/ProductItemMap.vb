@@ -520,31 +520,31 @@ Public Class ProductItemMap
                 ' The product type is normalized once per row, for the duplicate comparison below.
                 Dim currentprodVal As String = dgvRow.Cells(treezProductIdx).FormattedValue.ToString.Trim.ToUpper
 
-                ' The check uses the displayed text, not the ListID, so it depends on the
-                ' placeholder's FullName being exactly "<Not Selected>". Required fields: item and
+                ' The check uses the ListID ("" for the placeholder), not the displayed text, which is
+                ' blank under Mono. Required fields: item and
                 ' asset are always required. COGS is required only without breakout. Adult and
                 ' Medical are required only with breakout. 3rd Party is required only with
                 ' breakout when grouping is "Medical 3rd Party". This must stay in step with which
                 ' columns SetupProductMapXrefGrid makes editable.
-                If dgvProductMap.Rows(rowIdx).Cells(qbItemIdx).FormattedValue = "<Not Selected>" Or
-                        dgvProductMap.Rows(rowIdx).Cells(qbInventoryAssetIdx).FormattedValue = "<Not Selected>" Or
+                If dgvProductMap.Rows(rowIdx).Cells(qbItemIdx).Value = "" Or
+                        dgvProductMap.Rows(rowIdx).Cells(qbInventoryAssetIdx).Value = "" Or
                         (parentAppSettings.currentEntity.BreakoutAdultMedical = Not True And
-                         dgvProductMap.Rows(rowIdx).Cells(qbCostOfGoodsSoldIdx).FormattedValue = "<Not Selected>") Or
+                         dgvProductMap.Rows(rowIdx).Cells(qbCostOfGoodsSoldIdx).Value = "") Or
                         (parentAppSettings.currentEntity.BreakoutAdultMedical And
-                         dgvProductMap.Rows(rowIdx).Cells(qbCOGSAdultIdx).FormattedValue = "<Not Selected>") Or
+                         dgvProductMap.Rows(rowIdx).Cells(qbCOGSAdultIdx).Value = "") Or
                         (parentAppSettings.currentEntity.BreakoutAdultMedical And
-                         dgvProductMap.Rows(rowIdx).Cells(qbCOGSMedicalIdx).FormattedValue = "<Not Selected>") Or
+                         dgvProductMap.Rows(rowIdx).Cells(qbCOGSMedicalIdx).Value = "") Or
                         (parentAppSettings.currentEntity.BreakoutAdultMedical And
                          parentAppSettings.currentEntity.GroupMedicalThirdPartyBy = "Medical 3rd Party" And
-                         dgvProductMap.Rows(rowIdx).Cells(qbCOGS3rdPartyIdx).FormattedValue = "<Not Selected>") Then
+                         dgvProductMap.Rows(rowIdx).Cells(qbCOGS3rdPartyIdx).Value = "") Then
                     MessageBox.Show("QuickBooks Item, Inventory Asset, and Cost of Goods Sold accounts must be selected")
                     isGridValid = False
                     ' The focus order matches the check order: item, asset, then the COGS field
                     ' for the current mode. The final Else assumes that only 3rd Party can remain.
-                    If dgvProductMap.Rows(rowIdx).Cells(qbItemIdx).FormattedValue = "<Not Selected>" Then
+                    If dgvProductMap.Rows(rowIdx).Cells(qbItemIdx).Value = "" Then
                         dgvProductMap.CurrentCell = dgvProductMap.Rows(rowIdx).Cells(qbItemIdx)
                         dgvProductMap.BeginEdit(True)
-                    ElseIf dgvProductMap.Rows(rowIdx).Cells(qbInventoryAssetIdx).FormattedValue = "<Not Selected>" Then
+                    ElseIf dgvProductMap.Rows(rowIdx).Cells(qbInventoryAssetIdx).Value = "" Then
                         dgvProductMap.CurrentCell = dgvProductMap.Rows(rowIdx).Cells(qbInventoryAssetIdx)
                         dgvProductMap.BeginEdit(True)
                     ElseIf parentAppSettings.currentEntity.BreakoutAdultMedical = Not True Then
@@ -552,10 +552,10 @@ Public Class ProductItemMap
                         dgvProductMap.CurrentCell = dgvProductMap.Rows(rowIdx).Cells(qbCostOfGoodsSoldIdx)
                         dgvProductMap.BeginEdit(True)
                     Else
-                        If dgvProductMap.Rows(rowIdx).Cells(qbCOGSAdultIdx).FormattedValue = "<Not Selected>" Then
+                        If dgvProductMap.Rows(rowIdx).Cells(qbCOGSAdultIdx).Value = "" Then
                             dgvProductMap.CurrentCell = dgvProductMap.Rows(rowIdx).Cells(qbCOGSAdultIdx)
                             dgvProductMap.BeginEdit(True)
-                        ElseIf dgvProductMap.Rows(rowIdx).Cells(qbCOGSMedicalIdx).FormattedValue = "<Not Selected>" Then
+                        ElseIf dgvProductMap.Rows(rowIdx).Cells(qbCOGSMedicalIdx).Value = "" Then
                             dgvProductMap.CurrentCell = dgvProductMap.Rows(rowIdx).Cells(qbCOGSMedicalIdx)
                             dgvProductMap.BeginEdit(True)
                         Else
