@@ -161,13 +161,15 @@ Public Class SettingsWindowTests
         End Using
     End Sub
 
-    ''' <summary>The window closes from the General page before any store has been shown, with no error.</summary>
+    ''' <summary>Before any store has been shown, the settings tree takes the focus and the window closes from the General
+    ''' page, with no error.</summary>
     <Fact>
     Public Sub ClosesBeforeAStoreIsChosen()
         Dim errors As New List(Of Exception)
         Dim record As Threading.ThreadExceptionEventHandler = Sub(sender, e) errors.Add(e.Exception)
         Using run As New Run()
             InWindow(run, Sub(window)
+                              window.tvSettings.Select()
                               Go(window, "General")
                               AddHandler Application.ThreadException, record
                               window.Close()

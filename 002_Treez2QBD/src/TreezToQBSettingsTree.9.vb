@@ -11,6 +11,8 @@ Partial Public Class TreezToQBSettingsTree
 
 #Region "Entity"
     Private Sub panEntity_Validating(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles panEntity.Validating
+        ' Mono validates the panel on the first click in the window, before any store is shown.
+        If currentEntity Is Nothing Then Exit Sub
         ' Despite its name, this flag is True while nothing differs and turns False once a change
         ' is found. The save prompt below fires only when it ends up False.
         Dim entitychanged As Boolean = False
