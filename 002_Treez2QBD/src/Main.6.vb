@@ -1720,7 +1720,7 @@ Partial Public Class Main
 
                                 ' The saved date moves only when the receipt, its credit memos and
                                 ' the COGS journal entry are all in place for the day, and no
-                                ' manual start date is checked. A day with no tickets, with no
+                                ' date range was selected. A day with no tickets, with no
                                 ' consolidated cost lines, or with any failed step leaves it
                                 ' unchanged, and a failed step stops every later day of the run from
                                 ' saving. Each qualifying day saves its own date, so after a
