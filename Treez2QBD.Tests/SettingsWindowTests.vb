@@ -161,6 +161,56 @@ Public Class SettingsWindowTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' With the Cash Drop tab shown, the store is updated and chosen again: an account picked in an existing row, and a row
+    ''' added through the grid's new row (its name typed, its account picked), reach the store, and Update saves both with
+    ''' their ListIDs.
+    ''' </summary>
+    <Fact>
+    Public Sub CashDropEditsAfterUpdateAndChoosingTheStoreAgainAreSaved()
+        Using run As New Run()
+            Dim safe = Run.ListID("Account", "Safe")
+            Dim checking = Run.ListID("Account", "Checking")
+            InWindow(run, Sub(window)
+                              Go(window, "POS Entity")
+                              window.lbEntity.SelectedIndex = 0
+                              window.tcEntity.SelectedTab = window.tcEntityCashDrop
+                              Dim grid = window.dgvDropXref
+                              Assert.Empty(Dialogs(Sub() window.btnEntityAddUpdate.PerformClick()))
+                              window.lbEntity.SelectedIndex = 0
+                              PickInCell(grid.Rows.Cast(Of DataGridViewRow).Single(Function(r) CStr(r.Cells(0).Value) = "Register 2").Cells(1), safe)
+                              Dim added = grid.NewRowIndex
+                              grid.CurrentCell = grid.Rows(added).Cells(0)
+                              grid.BeginEdit(True)
+                              grid.EditingControl.Text = "Register 12"
+                              PickInCell(grid.Rows(added).Cells(1), checking)
+                              Assert.Empty(Dialogs(Sub() window.btnEntityAddUpdate.PerformClick()))
+                          End Sub)
+            Dim saved = run.SavedStore(Downtown).CashDropXref
+            Assert.Equal({safe, checking}, {"Register 2", "Register 12"}.Select(Function(n) saved.Single(Function(x) x.TreezValue = n).QBListID))
+        End Using
+    End Sub
+
+    ''' <summary>A Cash Drop account cell whose editor is opened and left without a choice keeps its account, though another
+    ''' account was picked in the grid before.</summary>
+    <Fact>
+    Public Sub AccountCellOpenedAndLeftKeepsItsAccount()
+        Using run As New Run()
+            InWindow(run, Sub(window)
+                              Go(window, "POS Entity")
+                              window.lbEntity.SelectedIndex = 0
+                              window.tcEntity.SelectedTab = window.tcEntityCashDrop
+                              Dim grid = window.dgvDropXref
+                              Dim cell = Function(name As String) grid.Rows.Cast(Of DataGridViewRow).Single(Function(r) CStr(r.Cells(0).Value) = name).Cells(1)
+                              PickInCell(cell("Register 1"), Run.ListID("Account", "Checking"))
+                              grid.CurrentCell = cell("Safe")
+                              grid.BeginEdit(True)
+                              window.tcEntity.SelectedTab = window.tcEntityInvAdjust
+                              Assert.Equal(Run.ListID("Account", "Safe"), window.currentEntity.CashDropXref.Single(Function(x) x.TreezValue = "Safe").QBListID)
+                          End Sub)
+        End Using
+    End Sub
+
     ''' <summary>Before any store has been shown, the settings tree takes the focus and the window closes from the General
     ''' page, with no error.</summary>
     <Fact>

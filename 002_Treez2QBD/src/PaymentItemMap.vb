@@ -316,6 +316,9 @@ Public Class PaymentItemMap
             Dim cb As ComboBox = TryCast(e.Control, ComboBox)
             ' The editing font is forced to Regular, whatever the cell style's font is.
             If cb IsNot Nothing Then e.CellStyle.Font = New Font(Control.DefaultFont, FontStyle.Regular)
+            ' The editor starts on the cell's own value, as on Windows; Mono starts it on the last
+            ' one picked in the grid, which a cell left without a choice would then take.
+            If dgvPaymentItemMap.CurrentCell.Value IsNot Nothing Then cb.SelectedValue = dgvPaymentItemMap.CurrentCell.Value
             cb.DrawMode = DrawMode.OwnerDrawFixed
             AddHandler cb.DrawItem, AddressOf Cb_DrawItem
             AddHandler cb.DropDownClosed, AddressOf Cb_DropDownClosed

@@ -402,6 +402,9 @@ Public Class ProductItemMap
                 ' is.
                 e.CellStyle.Font = New System.Drawing.Font(Windows.Forms.Control.DefaultFont, FontStyle.Regular)
             End If
+            ' The editor starts on the cell's own value, as on Windows; Mono starts it on the last
+            ' one picked in the grid, which a cell left without a choice would then take.
+            If dgvProductMap.CurrentCell.Value IsNot Nothing Then cb.SelectedValue = dgvProductMap.CurrentCell.Value
             ' Owner drawing is needed for DrawItem to fire, and DrawItem is what shows the
             ' full-name tooltip.
             cb.DrawMode = DrawMode.OwnerDrawFixed

@@ -176,6 +176,9 @@ Public Class TaxItemMap
             If comboBox IsNot Nothing Then
                 e.CellStyle.Font = New Font(System.Windows.Forms.Control.DefaultFont, FontStyle.Regular)
             End If
+            ' The editor starts on the cell's own value, as on Windows; Mono starts it on the last
+            ' one picked in the grid, which a cell left without a choice would then take.
+            If dgvTaxItemMap.CurrentCell.Value IsNot Nothing Then comboBox.SelectedValue = dgvTaxItemMap.CurrentCell.Value
             ' Owner drawing lets Cb_DrawItem show a tooltip for the hovered item.
             comboBox.DrawMode = DrawMode.OwnerDrawFixed
             AddHandler comboBox.DrawItem, AddressOf Cb_DrawItem

@@ -126,6 +126,7 @@ Partial Public Class TreezToQBSettingsTree
             If dgvDropXref.Rows(e.RowIndex).IsNewRow Then
                 ' Seeding an empty string keeps the account cell from being Nothing, so a row
                 ' committed without a choice fails the blank-account check.
+                ColumnListToCell(dgvDropXref.Rows(e.RowIndex).Cells(qbCashDropAcctIdx))
                 dgvDropXref.Rows(e.RowIndex).Cells(qbCashDropAcctIdx).Value = ""
             End If
         End If
@@ -387,14 +388,16 @@ Partial Public Class TreezToQBSettingsTree
     ''' <summary>
     ''' Under Mono a grid combo cell commits the text its item shows ("1000 · Checking") rather
     ''' than the item's ValueMember. A combo cell holding the shown text of an item, and no
-    ''' item's value, gets that item's value back; on Windows the cells hold values and are left.
+    ''' item's value, gets that item's value back; on Windows the cells hold values and are left. The list and its
+    ''' members are read from the column, where every grid sets them (Mono can leave the new row's cell without them).
     ''' </summary>
     Friend Sub ComboTextsToValues(grid As DataGridView)
         Dim member = Function(item As Object, name As String) CStr(CallByName(item, name, CallType.Get))
         For Each cell In grid.Rows.Cast(Of DataGridViewRow).SelectMany(Function(r) r.Cells.OfType(Of DataGridViewComboBoxCell))
-            Dim items = CType(cell.DataSource, IEnumerable).Cast(Of Object)
-            Dim shown = items.FirstOrDefault(Function(x) Equals(member(x, cell.DisplayMember), cell.Value))
-            If shown IsNot Nothing AndAlso Not items.Any(Function(x) Equals(member(x, cell.ValueMember), cell.Value)) Then cell.Value = member(shown, cell.ValueMember)
+            Dim column = CType(cell.OwningColumn, DataGridViewComboBoxColumn)
+            Dim items = CType(column.DataSource, IEnumerable).Cast(Of Object)
+            Dim shown = items.FirstOrDefault(Function(x) Equals(member(x, column.DisplayMember), cell.Value))
+            If shown IsNot Nothing AndAlso Not items.Any(Function(x) Equals(member(x, column.ValueMember), cell.Value)) Then cell.Value = member(shown, column.ValueMember)
         Next
     End Sub
 
@@ -402,10 +405,22 @@ Partial Public Class TreezToQBSettingsTree
         ' If a new row is being added, set default values.
         If Not initializing Then
             If dgvInvAdjustXref.Rows(e.RowIndex).IsNewRow Then
+                ColumnListToCell(dgvInvAdjustXref.Rows(e.RowIndex).Cells(qbInvAdjustReasonAcctIdx))
                 dgvInvAdjustXref.Rows(e.RowIndex).Cells(qbInvAdjustReasonAcctIdx).Value = ""
             End If
         End If
 
+    End Sub
+
+    ''' <summary>
+    ''' Gives the new row's combo cell its column's list and members. Under Mono a grid whose columns
+    ''' are rebuilt while it is shown keeps a new row without them, and its editor offers nothing.
+    ''' </summary>
+    Private Sub ColumnListToCell(cell As DataGridViewComboBoxCell)
+        Dim column = CType(cell.OwningColumn, DataGridViewComboBoxColumn)
+        cell.DisplayMember = column.DisplayMember
+        cell.ValueMember = column.ValueMember
+        cell.DataSource = column.DataSource
     End Sub
 
     Private Sub lnkMapProducts_LinkClicked(sender As Object, e As LinkLabelLinkClickedEventArgs) Handles lnkMapProducts.LinkClicked

@@ -230,6 +230,9 @@ Partial Public Class TreezToQBSettingsTree
                 ' Puts the editing combo back to the regular default font.
                 e.CellStyle.Font = New Font(DefaultFont, FontStyle.Regular)
             End If
+            ' The editor starts on the cell's own account, as on Windows; Mono starts it on the
+            ' last one picked in the grid, which a cell left without a choice would then take.
+            If dgvDropXref.CurrentCell.Value IsNot Nothing Then comboBox.SelectedValue = dgvDropXref.CurrentCell.Value
 
             ' OwnerDrawFixed is what makes the combo raise DrawItem. Without it Cb_DrawItem never
             ' runs and no hover tip appears.
@@ -317,6 +320,7 @@ Partial Public Class TreezToQBSettingsTree
             If comboBox IsNot Nothing Then
                 e.CellStyle.Font = New Font(DefaultFont, FontStyle.Regular)
             End If
+            If dgvInvAdjustXref.CurrentCell.Value IsNot Nothing Then comboBox.SelectedValue = dgvInvAdjustXref.CurrentCell.Value
 
             comboBox.DrawMode = DrawMode.OwnerDrawFixed
             AddHandler comboBox.DrawItem, AddressOf Cb_DrawItem
@@ -420,6 +424,7 @@ Partial Public Class TreezToQBSettingsTree
             If comboBox IsNot Nothing Then
                 e.CellStyle.Font = New Font(DefaultFont, FontStyle.Regular)
             End If
+            If dgvVendorXref.CurrentCell.Value IsNot Nothing Then comboBox.SelectedValue = dgvVendorXref.CurrentCell.Value
 
             comboBox.DrawMode = DrawMode.OwnerDrawFixed
             AddHandler comboBox.DrawItem, AddressOf Cb_DrawItem
