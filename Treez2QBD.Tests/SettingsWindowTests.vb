@@ -426,9 +426,6 @@ Public Class SettingsWindowTests
         Dim grid = cell.DataGridView
         grid.CurrentCell = cell
         grid.BeginEdit(True)
-        ' Mono's first editing combo in a window makes the window's binding context, which moves the grid to its
-        ' first cell: the user clicks again.
-        If grid.EditingControl Is Nothing Then grid.CurrentCell = cell : grid.BeginEdit(True)
         CType(grid.EditingControl, ComboBox).SelectedValue = value
         grid.EndEdit()
     End Sub

@@ -19,6 +19,9 @@ Public Class PaymentItemMap
     ''' <summary>Loads the grid with the information from session settings</summary>
     Friend Sub LoadSettings(appSettings As TreezToQBSettingsTree)
         parentAppSettings = appSettings
+        ' Under Mono the first editing combo in this window would make the window's binding context,
+        ' and that ends its edit with the item's type name in the cell, so the context is made first.
+        BindingContext = New BindingContext
         ' Must be set before the next line, which reads it back to compute the start date.
         txtDaysForward.Text = 30
         ' Start date is the first day of a window ending yesterday. With 30 days it is today minus

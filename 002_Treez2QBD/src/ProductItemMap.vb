@@ -32,6 +32,9 @@ Public Class ProductItemMap
         ' This must be called before the form is shown. Every other method reads
         ' parentAppSettings.
         parentAppSettings = appSettings
+        ' Under Mono the first editing combo in this window would make the window's binding context,
+        ' and that ends its edit with the item's type name in the cell, so the context is made first.
+        BindingContext = New BindingContext
         ' The grid must be built before LoadCurrentItems, which fills it using the column indices
         ' set here.
         Call Me.SetupProductMapXrefGrid()
