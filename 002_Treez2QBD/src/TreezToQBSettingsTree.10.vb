@@ -388,8 +388,9 @@ Partial Public Class TreezToQBSettingsTree
     ''' <summary>
     ''' Under Mono a grid combo cell commits the text its item shows ("1000 · Checking") rather
     ''' than the item's ValueMember. A combo cell holding the shown text of an item, and no
-    ''' item's value, gets that item's value back; on Windows the cells hold values and are left. The list and its
-    ''' members are read from the column, where every grid sets them (Mono can leave the new row's cell without them).
+    ''' item's value, gets that item's value back; on Windows the cells hold values and are left.
+    ''' The list and its members are read from the column, where every grid sets them (Mono can
+    ''' leave the new row's cell without them).
     ''' </summary>
     Friend Sub ComboTextsToValues(grid As DataGridView)
         Dim member = Function(item As Object, name As String) CStr(CallByName(item, name, CallType.Get))
