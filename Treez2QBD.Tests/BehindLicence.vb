@@ -231,6 +231,21 @@ Friend Class Run
     End Function
 #End Region
 
+    ''' <summary>Runs show; each modal window that opens meanwhile is handed to answer once.</summary>
+    Public Shared Sub AnswerDialogs(show As Action, answer As Action(Of Form))
+        Dim answered As New List(Of Form)
+        Using timer As New System.Windows.Forms.Timer With {.Interval = 50}
+            AddHandler timer.Tick, Sub()
+                                       For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) x.Modal AndAlso x.Visible AndAlso Not answered.Contains(x)).ToList()
+                                           answered.Add(f)
+                                           answer(f)
+                                       Next
+                                   End Sub
+            timer.Start()
+            show()
+        End Using
+    End Sub
+
 #Region "Private members of the forms"
     Public Shared Sub SetField(target As Object, name As String, value As Object)
         FindField(target.GetType(), name).SetValue(target, value)

@@ -132,4 +132,28 @@ Public Class ExcelHelperTests
 		End Using
 	End Sub
 
+	''' <summary>
+	''' Close closes the workbook, saved or not, and quits Excel; Open afterwards starts Excel again. Cancelling OpenFrom
+	''' closes the workbook that was open.
+	''' </summary>
+	<Fact>
+	Public Sub Close_QuitsExcel_OpenAfterCloseStartsItAgain_CancelledOpenFromCloses()
+		Dim bookFile As String = Path.Combine(folder, "Book.xlsx")
+		Using wb As New XLWorkbook
+			wb.AddWorksheet("Sheet1")
+			wb.SaveAs(bookFile)
+		End Using
+		Dim exApp As New ZALROVIOExcel
+		Dim excel = exApp.xlApp
+		exApp.Close()
+		Assert.Throws(Of Runtime.InteropServices.COMException)(Sub() excel.Workbooks.Add())
+
+		exApp.Open(bookFile)
+		Assert.True(exApp.Success, exApp.ExtendedMessage)
+		excel = exApp.xlApp
+		Run.AnswerDialogs(Sub() exApp.OpenFrom(folder), Sub(dialog) dialog.DialogResult = DialogResult.Cancel)
+		Assert.Equal("OpenFrom cancelled", exApp.Message)
+		Assert.Throws(Of Runtime.InteropServices.COMException)(Sub() excel.Workbooks.Add())
+	End Sub
+
 End Class

@@ -54,8 +54,7 @@ Public Class ZALROVIOExcel
 			DeleteSheet("Sheet2", blnReportStatus)
 			DeleteSheet("Sheet3", blnReportStatus)
 
-			' An empty FullName marks an unsaved workbook. Save then needs an explicit name, and
-			' Close skips closing the workbook and quitting.
+			' An empty FullName marks an unsaved workbook. Save then needs an explicit name.
 			FullName = ""
 
 		Catch ex As Exception
@@ -163,6 +162,7 @@ Public Class ZALROVIOExcel
 		End If
 
 		If Success = False Then
+			If xlApp IsNot Nothing AndAlso xlWorkBook Is Nothing Then xlApp.Quit()
 			xlApp = Nothing
 			xlWorkBook = Nothing
 			xlWorkSheet = Nothing
@@ -206,12 +206,9 @@ Public Class ZALROVIOExcel
 
 		End If
 
-		' Cancelling also clears the references of any workbook that was already open.
+		' Cancelling also closes any workbook that was already open and clears its references.
 		If Success = False Then
-			xlApp = Nothing
-			xlWorkBook = Nothing
-			xlWorkSheet = Nothing
-			FullName = ""
+			Close()
 		End If
 	End Sub
 
@@ -340,23 +337,23 @@ Public Class ZALROVIOExcel
 		'make sure you call xlApp.Quit(), that is what releases the file only if the workbook is open
 
 		If Not xlWorkBook Is Nothing Then
-			' Close(False) discards unsaved changes. The workbook is closed and the application
-			' quit only when FullName is set.
-			If String.IsNullOrEmpty(FullName) = False Then
-				Try
-					'	Need to close missing file name
-					xlWorkBook.Close(False)
-				Catch ex As Exception
-					Dim i As Integer = 1
-				Finally
-					xlApp.Quit()
-				End Try
-			End If
+			' Close(False) discards unsaved changes, also those of a workbook never saved.
+			Try
+				xlWorkBook.Close(False)
+			Catch ex As Exception
+				Dim i As Integer = 1
+			Finally
+				xlApp.Quit()
+			End Try
 		End If
 
 		releaseObject(xlApp)
 		releaseObject(xlWorkBook)
 		releaseObject(xlWorkSheet)
+		' Released wrappers are not used again: a later Open starts a new application.
+		xlApp = Nothing
+		xlWorkBook = Nothing
+		xlWorkSheet = Nothing
 
 		FullName = ""
 
@@ -823,16 +820,16 @@ Public Class ZALROVIOExcel
 		' 	Returns column header letter based on index value
 		Dim rtnVal As String = ""
 
-		' Converts a 1-based column index to letters, covering one or two letters. Example: 28
-		' gives mdl = 27 Mod 26 = 1 ("B") and quot = 27 / 26 truncated = 1 ("A"), so the result is
-		' "AB". 26 gives "Z" and 27 gives "AA".
+		' Converts a 1-based column index to letters; the letters before the last are those of quot.
+		' Example: 28 gives mdl = 27 Mod 26 = 1 ("B") and quot = 27 / 26 truncated = 1 ("A"), so the
+		' result is "AB". 26 gives "Z", 27 gives "AA" and 703 gives "AAA".
 		Dim mdl As Integer = (colIdx - 1) Mod 26
 		rtnVal = Chr(65 + mdl).ToString
 
 		Dim extra As String = ""
 		Dim quot As Integer = CInt(Decimal.Truncate((colIdx - 1) / 26))
 		If quot > 0 Then
-			extra = Chr(65 + quot - 1).ToString
+			extra = GetExcelColumn(quot)
 		End If
 
 		rtnVal = extra & rtnVal

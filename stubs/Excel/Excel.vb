@@ -26,6 +26,7 @@ End Enum
 Public Class Application
 
 	Private ReadOnly _workbooks As Workbooks
+	Private _quit As Boolean
 
 	Public Sub New()
 		_workbooks = New Workbooks(Me)
@@ -40,8 +41,10 @@ Public Class Application
 	''' <summary>The workbook last added, opened or activated.</summary>
 	Friend Property ActiveWorkbook As Workbook
 
+	''' <summary>Throws once the application has quit, as a quit Excel's server is gone.</summary>
 	Public ReadOnly Property Workbooks As Workbooks
 		Get
+			If _quit Then Throw New COMException("The RPC server is unavailable.", &H800706BA)
 			Return _workbooks
 		End Get
 	End Property
@@ -62,11 +65,12 @@ Public Class Application
 		End Get
 	End Property
 
-	''' <summary>Closes every workbook without saving, as Excel does with alerts off.</summary>
+	''' <summary>Closes every workbook without saving, as Excel does with alerts off, and ends the application.</summary>
 	Public Sub Quit()
 		For Each wb As Workbook In _workbooks.List.ToArray()
 			wb.Close(False)
 		Next
+		_quit = True
 	End Sub
 
 End Class
