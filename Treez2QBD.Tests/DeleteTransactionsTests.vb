@@ -21,13 +21,15 @@ Public Class DeleteTransactionsTests
     ''' <summary>
     ''' Every kind ticked, Downtown, 11/03 through 11/05: what the program posted for the Downtown class in that range
     ''' goes (receipts, "Sales COGS", marked bills and vendor credits, "Treez EOD", "TreezInvAdj"), each deletion logged;
-    ''' Uptown's, 11/02's and a manual "Treez EOD" without a class stay. Then the receipts job posts 11/03 again.
+    ''' Uptown's (also a marked bill and credit with only item lines), 11/02's and a manual "Treez EOD" without a class
+    ''' stay. Then the receipts job posts 11/03 again.
     ''' </summary>
     <Fact>
     Public Sub DeleteRemovesWhatTheStorePostedInTheRangeAndNothingElse()
         Using run As New Run()
             PostEveryJob(run)
             Dim manualID = PostManualEntry(run, "Treez EOD", FirstDay)
+            ExpenseLinesToItemLines(run, "Uptown")
             Dim before = AllTransactions(run)
             Dim logStart = run.LogText().Length
             Dim fileShown As String = Nothing
@@ -64,6 +66,24 @@ Public Class DeleteTransactionsTests
             run.Form.btnProcessReceipts.PerformClick()
             Dim reposted = run.Transactions("SalesReceipt").Where(Function(t) PostedFor(t, "Downtown") AndAlso CDate(t.Element("TxnDate").Value) = FirstDay)
             Assert.Single(reposted)
+        End Using
+    End Sub
+
+    ''' <summary>A query that fails (the company file is gone) is shown and logged; nothing is said to be deleted.</summary>
+    <Fact>
+    Public Sub AFailedQueryIsShownAndLogged()
+        Using run As New Run()
+            run.OpenMain()
+            Dim shown = UseDeleteWindow(run, Sub(w)
+                                                 SelectStore(w, Downtown)
+                                                 IO.File.Delete(run.CompanyFile)
+                                                 w.cbBills.Checked = True
+                                                 w.btnProcess.PerformClick()
+                                             End Sub)
+
+            Dim failure = "Exception error finding the Bills to delete, none is deleted." & vbLf & vbLf & "Could not open the specified QuickBooks company data file."
+            Assert.Equal({failure, "Processing is completed."}, shown)
+            Assert.Contains(failure, IO.File.ReadAllText(TreezToQBMethodHelper.logErrorFile))
         End Using
     End Sub
 
@@ -128,6 +148,36 @@ Public Class DeleteTransactionsTests
     End Sub
 #End Region
 
+#Region "FileSelect"
+    ''' <summary>
+    ''' The file selection, which nothing opens, as a caller would open it: the folder picked in the browser lists its
+    ''' company files; closing the window with its close box before Continue cancels the selection.
+    ''' </summary>
+    <Fact>
+    Public Sub FileSelectClosedWithItsCloseBoxIsCancelled()
+        Using run As New Run(), dialog As New FileSelect
+            Global.Treez2QBD.My.MySettings.Default.LastBrowsedFolder = run.Folder
+            Dim listed As New List(Of String)
+            Run.AnswerDialogs(Sub()
+                                  dialog.LoadSettings("Green Leaf Downtown")
+                                  dialog.ShowDialog()
+                              End Sub,
+                              Sub(f)
+                                  If f Is dialog Then
+                                      listed.AddRange(dialog.lstFileList.Items.Cast(Of String))
+                                      f.Close()
+                                  Else
+                                      f.DialogResult = DialogResult.OK
+                                  End If
+                              End Sub)
+
+            Assert.Equal({run.CompanyFile}, listed)
+            Assert.True(dialog.isCancelled)
+            Assert.Equal("", dialog.SelectedFile)
+        End Using
+    End Sub
+#End Region
+
 #Region "Helpers"
     ''' <summary>Both stores through 11/05, each job's button in turn, as a user runs them.</summary>
     Private Shared Sub PostEveryJob(run As Run)
@@ -157,6 +207,18 @@ Public Class DeleteTransactionsTests
         Assert.True(response.isValidResponse)
         Return entry.TxnID
     End Function
+
+    ''' <summary>Turns the expense lines of the class's first bill and vendor credit in the range into item lines.</summary>
+    Private Shared Sub ExpenseLinesToItemLines(run As Run, className As String)
+        Dim company = XDocument.Load(run.CompanyFile)
+        For Each kind In {"BillRet", "VendorCreditRet"}
+            Dim txn = company.Root.Element("Transactions").Elements(kind).First(Function(t) InRange(t) AndAlso PostedFor(t, className))
+            For Each line In txn.Elements("ExpenseLineRet").ToList()
+                line.Name = "ItemLineRet"
+            Next
+        Next
+        company.Save(run.CompanyFile)
+    End Sub
 
     ''' <summary>Every transaction in the run's company file, as its qbXML Ret element.</summary>
     Private Shared Function AllTransactions(run As Run) As List(Of XElement)

@@ -217,6 +217,13 @@ Public Class MainWindowTests
     End Sub
 #End Region
 
+#Region "Common methods"
+    <Fact>
+    Public Sub ParseCSVRecDropsTheQuotesAroundAField()
+        Assert.Equal({"Green Leaf, Downtown", "101", "Downtown"}, ParseCSVRec("""Green Leaf, Downtown"",101,""Downtown"""))
+    End Sub
+#End Region
+
 #Region "Helpers"
     Private Shared Function Locations(form As Main) As IEnumerable(Of String)
         Return form.cmbSelectLocation.Items.Cast(Of TreezEntity).Select(Function(x) x.EntityName).ToList()

@@ -276,10 +276,11 @@ Public Module CommonMethod
         Dim tmpStr As String
         Dim embeddedIdx As Integer
 
-        ' With no delimiter left, the whole rest is the last field and fullString is emptied,
-        ' which ends the caller's loop.
+        ' With no delimiter left, the whole rest is the last field, without the double quotes around
+        ' it, and fullString is emptied, which ends the caller's loop.
         If (fullString.IndexOf(primaryDelim) < 0) Then
             RetStr = fullString
+            If RetStr.Length > 1 AndAlso RetStr.StartsWith(secondaryDelim) AndAlso RetStr.EndsWith(secondaryDelim) Then RetStr = RetStr.Substring(1, RetStr.Length - 2)
             fullString = ""
         Else
             ' Quote handling applies only when the field starts with secondaryDelim. A quote

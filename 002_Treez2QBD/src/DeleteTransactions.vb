@@ -102,8 +102,8 @@ Public Class DeleteTransactions
         cmbSelectLocation.SelectedIndex = 0
 
         ' if only one entity, select your assigned location
-        If treezEntityList.Count = 1 Then
-            Dim treezEntity As TreezToQBClassHelper.TreezEntity = cmbSelectLocation.SelectedItem
+        If treezEntityList.Count = 2 Then
+            Dim treezEntity As TreezToQBClassHelper.TreezEntity = treezEntityList(1)
             Dim qbfileinfoList = appSettings.QBFileInfoList.Where(Function(t) t.QBPathOrRealm = treezEntity.QBFullFileName)
             If qbfileinfoList.Count = 1 Then
                 Dim selectedQBFileInfo = qbfileinfoList.Single
@@ -323,6 +323,17 @@ Public Class DeleteTransactions
         Call RegularCursor()
     End Sub
 
+    ''' <summary>
+    ''' A query or filter that throws leaves its kind with nothing to delete: the user is told why
+    ''' and the error is logged.
+    ''' </summary>
+    Private Sub QueryException(txnType As String, ex As Exception)
+        msg = "Exception error finding the " & txnType & " to delete, none is deleted." & vbLf & vbLf & ex.Message
+        MessageBox.Show(msg, "Exception Error")
+        LogEntry(logFile, msg, False)
+        LogEntry(logErrorFile, msg, True)
+    End Sub
+
     Private Sub RegularCursor()
         UseWaitCursor = False
         Cursor = Cursors.Default
@@ -386,8 +397,9 @@ Public Class DeleteTransactions
             End If
         Catch ex As Exception
             ' Any exception while querying or filtering empties the list, so no receipt is
-            ' deleted.
+            ' deleted, and is shown and logged.
             salesReceiptList = New List(Of QBSDKHelperV2.QBSDKHelper.SalesReceipt)
+            QueryException("Sales Receipts", ex)
         End Try
 
         If salesReceiptList.Count > 0 Then
@@ -479,7 +491,6 @@ Public Class DeleteTransactions
 
                     ' check whether bill has formats of right class
                     For Each billLine In bill.LineExpenseList
-                        ' A bill with no expense lines passes this check and stays in the list.
                         If billLine.ClassRef.ListID = classID Then
                             ' do nothing
                         Else
@@ -488,10 +499,13 @@ Public Class DeleteTransactions
                             Exit For    ' if any class line not match then bill has to be deleted
                         End If
                     Next
+                    ' A bill with no expense lines has no class of this location and is left.
+                    If bill.LineExpenseList.Count = 0 Then billList.RemoveAt(x)
                 Next
             End If
         Catch ex As Exception
             billList = New List(Of QBSDKHelperV2.QBSDKHelper.Bill)
+            QueryException("Bills", ex)
         End Try
 
         If billList.Count > 0 Then
@@ -588,10 +602,13 @@ Public Class DeleteTransactions
                             Exit For    ' if any class line not match then bill has to be deleted
                         End If
                     Next
+                    ' A credit with no expense lines has no class of this location and is left.
+                    If creditMemo.LineExpenseList.Count = 0 Then creditMemoList.RemoveAt(x)
                 Next
             End If
         Catch ex As Exception
             creditMemoList = New List(Of QBSDKHelperV2.QBSDKHelper.VendorCredit)
+            QueryException("Vendor Credits", ex)
         End Try
 
         If creditMemoList.Count > 0 Then
@@ -695,8 +712,9 @@ Public Class DeleteTransactions
 
         Catch ex As Exception
             ' Any exception while querying or filtering empties the list, so nothing is deleted
-            ' for this kind.
+            ' for this kind, and is shown and logged.
             journalEntryList = New List(Of QBSDKHelperV2.QBSDKHelper.JournalEntry)
+            QueryException(txnType & " Journal Entries", ex)
         End Try
 
         If journalEntryList.Count > 0 Then

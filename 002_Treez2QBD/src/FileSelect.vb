@@ -74,7 +74,9 @@ Partial Public Class FileSelect
                     My.Settings.LastBrowsedFolder = folderPath
                     My.Settings.Save()
 
-                    _isCancelled = False
+                    ' Until Continue is clicked the selection counts as cancelled, so closing the
+                    ' window with its close box cancels it too.
+                    _isCancelled = True
 
                 Else
                     'If the Cancel button was clicked, set the return
