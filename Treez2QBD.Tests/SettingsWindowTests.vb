@@ -1,5 +1,6 @@
 Imports System.IO
 Imports System.Reflection
+Imports System.Xml.Linq
 Imports Newtonsoft.Json.Linq
 Imports Treez2QBD.TreezToQBClassHelper
 
@@ -378,6 +379,81 @@ Public Class SettingsWindowTests
         map.cmbALExciseTaxItem.SelectedValue = sample.QBExciseALTaxItemID
         map.btnUpdate.PerformClick()
     End Sub
+#End Region
+
+#Region "Map window lists and rows"
+    ''' <summary>
+    ''' On a company file without payment, other-charge or non-inventory items, the three map windows open on the
+    ''' store with &lt;Not Selected&gt; as the only choice of those lists.
+    ''' </summary>
+    <Fact>
+    Public Sub MapsOpenOnACompanyFileWithoutTheirItems()
+        Using run As New Run()
+            KeepItems(run)
+            InMaps(run, Sub(window, products, payments, taxes)
+                            Assert.Equal({"<Not Selected>"}, Choices(products.dgvProductMap.Rows(0).Cells("QB Item")))
+                            For Each column In {"QB Payment Item", "QB CM Offset Item", "QB Fee Item"}
+                                Assert.Equal({"<Not Selected>"}, Choices(payments.dgvPaymentItemMap.Rows(0).Cells(column)))
+                            Next
+                            Assert.Equal({"<Not Selected>"}, Choices(taxes.dgvTaxItemMap.Rows(0).Cells("QB Tax Item")))
+                        End Sub)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' On a company file with one item of each of those kinds, the maps offer &lt;Not Selected&gt; before it, and the
+    ''' tax map saves that item as the store's arms-length excise item.
+    ''' </summary>
+    <Fact>
+    Public Sub MapsOfferNotSelectedBeforeTheOnlyItem()
+        Using run As New Run(Sub(s) s.TreezEntitySettings(0).TaxItemXref.RemoveAll(Function(x) Not x.IsALExciseTax))
+            KeepItems(run, "Cash Payment", "Flower", "Excise Tax")
+            InMaps(run, Sub(window, products, payments, taxes)
+                            Assert.Equal({"<Not Selected>", "Flower"}, Choices(products.dgvProductMap.Rows(0).Cells("QB Item")))
+                            Assert.Equal({"<Not Selected>", "Cash Payment"}, Choices(payments.dgvPaymentItemMap.Rows(0).Cells("QB Payment Item")))
+                            Assert.Equal({"<Not Selected>", "Excise Tax"}, Choices(taxes.dgvTaxItemMap.Rows(0).Cells("QB Tax Item")))
+                            Assert.Empty(Dialogs(Sub() taxes.btnUpdate.PerformClick()))
+                            Assert.Equal(Run.ListID("ItemOtherCharge", "Excise Tax"), window.currentEntity.QBExciseALTaxItemID)
+                        End Sub)
+        End Using
+    End Sub
+
+    ''' <summary>Leaves in the run's company file, of its payment, non-inventory and other-charge items, only the named ones.</summary>
+    Private Shared Sub KeepItems(run As Run, ParamArray names As String())
+        Dim company = XDocument.Load(run.CompanyFile)
+        company.Root.Element("Lists").Elements().Where(Function(x) {"ItemPayment", "ItemNonInventory", "ItemOtherCharge"}.Contains(x.Name.LocalName) AndAlso
+                                                           Not names.Contains(x.@Name)).Remove()
+        company.Save(run.CompanyFile)
+    End Sub
+
+    ''' <summary>Opens the three map windows on the first store of the settings window and runs body on them.</summary>
+    Private Shared Sub InMaps(run As Run, body As Action(Of TreezToQBSettingsTree, ProductItemMap, PaymentItemMap, TaxItemMap))
+        InWindow(run, Sub(window)
+                          Go(window, "POS Entity")
+                          window.lbEntity.SelectedIndex = 0
+                          Using products As New ProductItemMap, payments As New PaymentItemMap, taxes As New TaxItemMap
+                              products.LoadSettings(window)
+                              payments.LoadSettings(window)
+                              taxes.LoadSettings(window)
+                              products.Show()
+                              payments.Show()
+                              taxes.Show()
+                              body(window, products, payments, taxes)
+                          End Using
+                      End Sub)
+    End Sub
+
+    ''' <summary>The texts a combo cell's editing combo offers.</summary>
+    Private Shared Function Choices(cell As DataGridViewCell) As String()
+        Dim grid = cell.DataGridView
+        grid.CurrentCell = cell
+        grid.BeginEdit(True)
+        Dim combo = CType(grid.EditingControl, ComboBox)
+        Dim texts = combo.Items.Cast(Of Object).Select(Function(x) combo.GetItemText(x)).ToArray()
+        grid.CancelEdit()
+        grid.EndEdit()
+        Return texts
+    End Function
 #End Region
 
 #Region "Helpers"

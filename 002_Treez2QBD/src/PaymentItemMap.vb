@@ -166,29 +166,23 @@ Public Class PaymentItemMap
         Dim defaultPaymentCMOffsetItem As New QBSDKHelperV2.QBSDKHelper.ItemOtherCharge With {.ListID = "", .FullName = "<Not Selected>"}
         Dim defaultProcessorFeeItem As New QBSDKHelperV2.QBSDKHelper.ItemOtherCharge With {.ListID = "", .FullName = "<Not Selected>"}
 
-        If parentAppSettings.qbPaymentItemList.Count <> 1 Then
-            ' These lists live in the shared settings and are sorted and changed in place. The
-            ' name check keeps a second placeholder from being inserted when the form is opened
-            ' again.
-            If parentAppSettings.qbPaymentItemList(0).Name <> defaultPaymentItem.Name Then
-                parentAppSettings.qbPaymentItemList.Sort(New Comparison(Of QBSDKHelperV2.QBSDKHelper.ItemPayment)(Function(x As QBSDKHelperV2.QBSDKHelper.ItemPayment,
-                                            y As QBSDKHelperV2.QBSDKHelper.ItemPayment) x.Name.CompareTo(y.Name)))
-                parentAppSettings.qbPaymentItemList.Insert(0, defaultPaymentItem)
-            End If
+        ' These lists live in the shared settings and are sorted and changed in place. The name
+        ' check keeps a second placeholder from being inserted when the form is opened again; an
+        ' empty list gets the placeholder as its only entry.
+        If parentAppSettings.qbPaymentItemList.Count = 0 OrElse parentAppSettings.qbPaymentItemList(0).Name <> defaultPaymentItem.Name Then
+            parentAppSettings.qbPaymentItemList.Sort(New Comparison(Of QBSDKHelperV2.QBSDKHelper.ItemPayment)(Function(x As QBSDKHelperV2.QBSDKHelper.ItemPayment,
+                                        y As QBSDKHelperV2.QBSDKHelper.ItemPayment) x.Name.CompareTo(y.Name)))
+            parentAppSettings.qbPaymentItemList.Insert(0, defaultPaymentItem)
         End If
-        If parentAppSettings.qbPaymentOffsetItemList.Count <> 1 Then
-            If parentAppSettings.qbPaymentOffsetItemList(0).FullName <> defaultPaymentCMOffsetItem.FullName Then
-                parentAppSettings.qbPaymentOffsetItemList.Sort(New Comparison(Of QBSDKHelperV2.QBSDKHelper.ItemOtherCharge)(Function(x As QBSDKHelperV2.QBSDKHelper.ItemOtherCharge,
-                                            y As QBSDKHelperV2.QBSDKHelper.ItemOtherCharge) x.FullName.CompareTo(y.FullName)))
-                parentAppSettings.qbPaymentOffsetItemList.Insert(0, defaultPaymentCMOffsetItem)
-            End If
+        If parentAppSettings.qbPaymentOffsetItemList.Count = 0 OrElse parentAppSettings.qbPaymentOffsetItemList(0).FullName <> defaultPaymentCMOffsetItem.FullName Then
+            parentAppSettings.qbPaymentOffsetItemList.Sort(New Comparison(Of QBSDKHelperV2.QBSDKHelper.ItemOtherCharge)(Function(x As QBSDKHelperV2.QBSDKHelper.ItemOtherCharge,
+                                        y As QBSDKHelperV2.QBSDKHelper.ItemOtherCharge) x.FullName.CompareTo(y.FullName)))
+            parentAppSettings.qbPaymentOffsetItemList.Insert(0, defaultPaymentCMOffsetItem)
         End If
-        If parentAppSettings.qbProcessorFeesItemList.Count <> 1 Then
-            If parentAppSettings.qbProcessorFeesItemList(0).FullName <> defaultProcessorFeeItem.FullName Then
-                parentAppSettings.qbProcessorFeesItemList.Sort(New Comparison(Of QBSDKHelperV2.QBSDKHelper.ItemOtherCharge)(Function(x As QBSDKHelperV2.QBSDKHelper.ItemOtherCharge,
-                                            y As QBSDKHelperV2.QBSDKHelper.ItemOtherCharge) x.FullName.CompareTo(y.FullName)))
-                parentAppSettings.qbProcessorFeesItemList.Insert(0, defaultProcessorFeeItem)
-            End If
+        If parentAppSettings.qbProcessorFeesItemList.Count = 0 OrElse parentAppSettings.qbProcessorFeesItemList(0).FullName <> defaultProcessorFeeItem.FullName Then
+            parentAppSettings.qbProcessorFeesItemList.Sort(New Comparison(Of QBSDKHelperV2.QBSDKHelper.ItemOtherCharge)(Function(x As QBSDKHelperV2.QBSDKHelper.ItemOtherCharge,
+                                        y As QBSDKHelperV2.QBSDKHelper.ItemOtherCharge) x.FullName.CompareTo(y.FullName)))
+            parentAppSettings.qbProcessorFeesItemList.Insert(0, defaultProcessorFeeItem)
         End If
 
         treezPaymentItemXRefList = New List(Of TreezToQBClassHelper.PaymentXref)

@@ -172,37 +172,36 @@ Public Class ProductItemMap
         notSelectedAcct.ListID = ""
         notSelectedAcct.FullName = "<Not Selected>"
 
-        ' The placeholder is inserted only when the first entry is not already "<Not Selected>".
-        ' These lists belong to the parent settings and keep the insertion after the form closes,
-        ' so reopening the form must not add a second placeholder. Sorting happens before the
-        ' insert so the placeholder stays at index 0. A list with exactly one entry is left
-        ' unsorted and gets no placeholder.
-        If parentAppSettings.qbNonInventoryItemList.Count <> 1 AndAlso parentAppSettings.qbNonInventoryItemList(0).FullName <> notSelectedItemNInv.FullName Then
+        ' The placeholder is inserted only when the list is empty or its first entry is not already
+        ' "<Not Selected>". These lists belong to the parent settings and keep the insertion after
+        ' the form closes, so reopening the form must not add a second placeholder. Sorting happens
+        ' before the insert so the placeholder stays at index 0.
+        If parentAppSettings.qbNonInventoryItemList.Count = 0 OrElse parentAppSettings.qbNonInventoryItemList(0).FullName <> notSelectedItemNInv.FullName Then
             parentAppSettings.qbNonInventoryItemList.Sort(Function(x, y) x.FullName.CompareTo(y.FullName))
             parentAppSettings.qbNonInventoryItemList.Insert(0, notSelectedItemNInv)
         End If
 
-        If parentAppSettings.qbInvAssetAccountList.Count <> 1 AndAlso parentAppSettings.qbInvAssetAccountList(0).FullName <> notSelectedAcct.FullName Then
+        If parentAppSettings.qbInvAssetAccountList.Count = 0 OrElse parentAppSettings.qbInvAssetAccountList(0).FullName <> notSelectedAcct.FullName Then
             parentAppSettings.qbInvAssetAccountList.Sort(Function(x, y) x.FullName.CompareTo(y.FullName))
             parentAppSettings.qbInvAssetAccountList.Insert(0, notSelectedAcct)
         End If
 
-        If parentAppSettings.qbCOGSAccountList.Count <> 1 AndAlso parentAppSettings.qbCOGSAccountList(0).FullName <> notSelectedAcct.FullName Then
+        If parentAppSettings.qbCOGSAccountList.Count = 0 OrElse parentAppSettings.qbCOGSAccountList(0).FullName <> notSelectedAcct.FullName Then
             parentAppSettings.qbCOGSAccountList.Sort(Function(x, y) x.FullName.CompareTo(y.FullName))
             parentAppSettings.qbCOGSAccountList.Insert(0, notSelectedAcct)
         End If
 
-        If parentAppSettings.qbCOGSAdultAccountList.Count <> 1 AndAlso parentAppSettings.qbCOGSAdultAccountList(0).FullName <> notSelectedAcct.FullName Then
+        If parentAppSettings.qbCOGSAdultAccountList.Count = 0 OrElse parentAppSettings.qbCOGSAdultAccountList(0).FullName <> notSelectedAcct.FullName Then
             parentAppSettings.qbCOGSAdultAccountList.Sort(Function(x, y) x.FullName.CompareTo(y.FullName))
             parentAppSettings.qbCOGSAdultAccountList.Insert(0, notSelectedAcct)
         End If
 
-        If parentAppSettings.qbCOGSMedicalAccountList.Count <> 1 AndAlso parentAppSettings.qbCOGSMedicalAccountList(0).FullName <> notSelectedAcct.FullName Then
+        If parentAppSettings.qbCOGSMedicalAccountList.Count = 0 OrElse parentAppSettings.qbCOGSMedicalAccountList(0).FullName <> notSelectedAcct.FullName Then
             parentAppSettings.qbCOGSMedicalAccountList.Sort(Function(x, y) x.FullName.CompareTo(y.FullName))
             parentAppSettings.qbCOGSMedicalAccountList.Insert(0, notSelectedAcct)
         End If
 
-        If parentAppSettings.qbCOGS3rdPartyAccountList.Count <> 1 AndAlso parentAppSettings.qbCOGS3rdPartyAccountList(0).FullName <> notSelectedAcct.FullName Then
+        If parentAppSettings.qbCOGS3rdPartyAccountList.Count = 0 OrElse parentAppSettings.qbCOGS3rdPartyAccountList(0).FullName <> notSelectedAcct.FullName Then
             parentAppSettings.qbCOGS3rdPartyAccountList.Sort(Function(x, y) x.FullName.CompareTo(y.FullName))
             parentAppSettings.qbCOGS3rdPartyAccountList.Insert(0, notSelectedAcct)
         End If

@@ -91,8 +91,8 @@ Public Class TaxItemMap
         emptyItemOffSetCharge.FullName = "<Not Selected>"
         Dim tempQBTaxItemChargeList As List(Of QBSDKHelper.ItemOtherCharge)
         ' qbTaxItemList is sorted and given the placeholder in place, so later opens of this form
-        ' find it at index 0 and skip this step. A one-item list is left as it is.
-        If parentAppSettings.qbTaxItemList.Count = 1 OrElse parentAppSettings.qbTaxItemList(0).FullName = emptyItemOffSetCharge.FullName Then
+        ' find it at index 0 and skip this step. An empty list gets the placeholder alone.
+        If parentAppSettings.qbTaxItemList.Count > 0 AndAlso parentAppSettings.qbTaxItemList(0).FullName = emptyItemOffSetCharge.FullName Then
             'Do nothing already in place
         Else
             parentAppSettings.qbTaxItemList.Sort(Function(x, y) x.FullName.CompareTo(y.FullName))
