@@ -418,6 +418,27 @@ Public Class SettingsWindowTests
         End Using
     End Sub
 
+    ''' <summary>
+    ''' A row added in the product map with its item and accounts picked but no product type is refused on Update, with
+    ''' its message.
+    ''' </summary>
+    <Fact>
+    Public Sub ProductRowWithoutItsTypeIsRefused()
+        Using run As New Run()
+            Dim flower = run.Settings.TreezEntitySettings(0).ProductXref(0)
+            InMaps(run, Sub(window, products, payments, taxes)
+                            Dim added = products.dgvProductMap.Rows(products.dgvProductMap.NewRowIndex)
+                            PickInCell(added.Cells("QB Item"), flower.QBItemListID)
+                            PickInCell(added.Cells("QB Inventory Asset"), flower.QBInventoryAssetListID)
+                            For Each column In {"QB COGS Adult", "QB COGS Medical", "QB COGS 3rd Party"}
+                                PickInCell(added.Cells(column), flower.QBCOGSAdultListID)
+                            Next
+                            Assert.Equal({": The Treez Product Type cannot be blank"}, Dialogs(Sub() products.btnUpdate.PerformClick()))
+                            Assert.True(products.Visible)
+                        End Sub)
+        End Using
+    End Sub
+
     ''' <summary>Leaves in the run's company file, of its payment, non-inventory and other-charge items, only the named ones.</summary>
     Private Shared Sub KeepItems(run As Run, ParamArray names As String())
         Dim company = XDocument.Load(run.CompanyFile)

@@ -78,7 +78,7 @@ Public Class ProductItemMap
                         If Not dgr.IsNewRow Then
                             ' Matching ignores case and surrounding spaces, so a category already
                             ' in the grid is not added twice.
-                            If prodName.Trim.ToUpper = dgr.Cells(treezProductIdx).Value.ToString.Trim.ToUpper Then
+                            If prodName.Trim.ToUpper = dgr.Cells(treezProductIdx).FormattedValue.ToString.Trim.ToUpper Then
                                 posCatFound = True
                                 Exit For
                             End If
@@ -525,13 +525,20 @@ Public Class ProductItemMap
                 ' The product type is normalized once per row, for the duplicate comparison below.
                 Dim currentprodVal As String = dgvRow.Cells(treezProductIdx).FormattedValue.ToString.Trim.ToUpper
 
+                ' A row added in the grid may have no product type, and is refused before its
+                ' choices are checked.
                 ' The check uses the ListID ("" for the placeholder), not the displayed text, which is
                 ' blank under Mono. Required fields: item and
                 ' asset are always required. COGS is required only without breakout. Adult and
                 ' Medical are required only with breakout. 3rd Party is required only with
                 ' breakout when grouping is "Medical 3rd Party". This must stay in step with which
                 ' columns SetupProductMapXrefGrid makes editable.
-                If dgvProductMap.Rows(rowIdx).Cells(qbItemIdx).Value = "" Or
+                If String.IsNullOrEmpty(currentprodVal) Then
+                    MessageBox.Show("The Treez Product Type cannot be blank")
+                    isGridValid = False
+                    dgvProductMap.CurrentCell = dgvProductMap.Rows(rowIdx).Cells(treezProductIdx)
+                    dgvProductMap.BeginEdit(True)
+                ElseIf dgvProductMap.Rows(rowIdx).Cells(qbItemIdx).Value = "" Or
                         dgvProductMap.Rows(rowIdx).Cells(qbInventoryAssetIdx).Value = "" Or
                         (parentAppSettings.currentEntity.BreakoutAdultMedical = Not True And
                          dgvProductMap.Rows(rowIdx).Cells(qbCostOfGoodsSoldIdx).Value = "") Or
