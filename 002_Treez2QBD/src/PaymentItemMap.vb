@@ -317,6 +317,9 @@ Public Class PaymentItemMap
             ' one picked in the grid, which a cell left without a choice would then take.
             If dgvPaymentItemMap.CurrentCell.Value IsNot Nothing Then cb.SelectedValue = dgvPaymentItemMap.CurrentCell.Value
             cb.DrawMode = DrawMode.OwnerDrawFixed
+            ' The grid reuses its editing combo, so the handlers of an earlier edit are taken off first.
+            RemoveHandler cb.DrawItem, AddressOf Cb_DrawItem
+            RemoveHandler cb.DropDownClosed, AddressOf Cb_DropDownClosed
             AddHandler cb.DrawItem, AddressOf Cb_DrawItem
             AddHandler cb.DropDownClosed, AddressOf Cb_DropDownClosed
         End If

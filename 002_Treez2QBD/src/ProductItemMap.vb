@@ -410,6 +410,9 @@ Public Class ProductItemMap
             ' Owner drawing is needed for DrawItem to fire, and DrawItem is what shows the
             ' full-name tooltip.
             cb.DrawMode = DrawMode.OwnerDrawFixed
+            ' The grid reuses its editing combo, so the handlers of an earlier edit are taken off first.
+            RemoveHandler cb.DrawItem, AddressOf Cb_DrawItem
+            RemoveHandler cb.DropDownClosed, AddressOf Cb_DropDownClosed
             AddHandler cb.DrawItem, AddressOf Cb_DrawItem
             AddHandler cb.DropDownClosed, AddressOf Cb_DropDownClosed
         End If

@@ -181,6 +181,9 @@ Public Class TaxItemMap
             If dgvTaxItemMap.CurrentCell.Value IsNot Nothing Then comboBox.SelectedValue = dgvTaxItemMap.CurrentCell.Value
             ' Owner drawing lets Cb_DrawItem show a tooltip for the hovered item.
             comboBox.DrawMode = DrawMode.OwnerDrawFixed
+            ' The grid reuses its editing combo, so the handlers of an earlier edit are taken off first.
+            RemoveHandler comboBox.DrawItem, AddressOf Cb_DrawItem
+            RemoveHandler comboBox.DropDownClosed, AddressOf Cb_DropDownClosed
             AddHandler comboBox.DrawItem, AddressOf Cb_DrawItem
             AddHandler comboBox.DropDownClosed, AddressOf Cb_DropDownClosed
         End If
@@ -322,8 +325,9 @@ Public Class TaxItemMap
             Dim currentItem = comboBox.Items(e.Index)
             Dim itemText = comboBox.GetItemText(currentItem)
             e.DrawBackground()
-            Dim brush = New SolidBrush(e.ForeColor)
-            e.Graphics.DrawString(itemText, e.Font, brush, e.Bounds)
+            Using brush = New SolidBrush(e.ForeColor)
+                e.Graphics.DrawString(itemText, e.Font, brush, e.Bounds)
+            End Using
             ' Unlike Cb_DrawItem, this shows the tooltip for every item drawn, not only the
             ' focused one.
             ToolTip1.Show(itemText, comboBox, 2000)
