@@ -277,7 +277,7 @@ Public Class PaymentItemMap
                         dgvPaymentItemMap.Rows(rowIdx).Cells(qbProcessorFeeItemIdx).Value = defaultProcessorFeeItem.ListID
                     End If
                 End If
-                dgvPaymentItemMap.Rows(colIdx).Cells(depositCutoffIdx).Value = treezPaymentItem.DepositCutoff
+                dgvPaymentItemMap.Rows(rowIdx).Cells(depositCutoffIdx).Value = treezPaymentItem.DepositCutoff
                 If Not treezPaymentItem.FeeAmount.HasValue Then
                     dgvPaymentItemMap.Rows(rowIdx).Cells(treezFeeAmountIdx).Value = String.Empty
                 Else
