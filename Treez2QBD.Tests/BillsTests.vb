@@ -88,6 +88,24 @@ Public Class BillsTests
     End Sub
 
     <Fact>
+    Public Sub NextDayOpeningWithTheLastVendorAndRef_GetsItsOwnBillOrCredit()
+        ' Sunrise Distribution's last order (or return) of 11/03 comes again, alone, on 11/04.
+        For Each job In {("purchaseOrders", "receivedAt", "PO-101-1004", False, "Bill"), ("vendorReturns", "returnedAt", "RT-101-2002", True, "VendorCredit")}
+            Using run As New Run()
+                run.ServeChangedData(101, Sub(d)
+                                              Dim again = d(job.Item1).Single(Function(o) o.Value(Of String)("poNumber") = job.Item3).DeepClone()
+                                              again(job.Item2) = "2026-11-04T10:00:00"
+                                              CType(d(job.Item1), JArray).Add(again)
+                                          End Sub)
+                run.OpenMain()
+                Process(run, Downtown, job.Item4, #11/4/2026#)
+
+                Assert.Equal({"2026-11-03", "2026-11-04"}, run.Transactions(job.Item5).Where(Function(t) t.<RefNumber>.Value = job.Item3).Select(Function(t) t.<TxnDate>.Value))
+            End Using
+        Next
+    End Sub
+
+    <Fact>
     Public Sub MissingAmount_MarksTheBillInvalidAndReportsIt()
         ' On 11/05 one line of Downtown's only purchase order has no unit cost: Treez sends -1.
         Using run As New Run(Sub(s) s.TreezEntitySettings(0).BillLastProcessed = #11/4/2026#)

@@ -121,9 +121,11 @@ Partial Public Class Main
                         lblStatus.Refresh()
 
                         ' Per-day reset. bValidBill is not reset here, so once any day in this run
-                        ' clears it, no later day moves BillLastProcessed either.
-                        ' previousVendorName, previousBillRefNumber and previousItemName are also
-                        ' not reset and carry over from the previous day.
+                        ' clears it, no later day moves BillLastProcessed either. The previous
+                        ' vendor and ref are cleared too, so the day's first line always opens a
+                        ' bill, even with the vendor and ref of the previous day's last bill.
+                        previousVendorName = ""
+                        previousBillRefNumber = Nothing
                         bill = Nothing
                         l_BillExpenseLine = Nothing
                         billExpList = New List(Of QBSDKHelper.BillExpenseLine)

@@ -36,7 +36,7 @@ Partial Public Class Main
         Dim TreezXref As TreezToQBClassHelper.TreezXref
 
         ' CurrVendorCredit and QBVendorCreditNumber together form the key of the credit group
-        ' being built. They are not part of the per-day reset.
+        ' being built. They are part of the per-day reset.
         Dim CurrVendorCredit As String = ""
         Dim QBVendorFullName As String = ""
         Dim vendorKey As String = ""
@@ -139,7 +139,9 @@ Partial Public Class Main
                         lblStatus.Refresh()
 
                         ' Per-day state is cleared so that amounts and a pending credit never
-                        ' cross into the next day.
+                        ' cross into the next day, and the day's first row always starts a group.
+                        CurrVendorCredit = ""
+                        QBVendorCreditNumber = Nothing
                         VendorCredit = Nothing
                         ExpenseLine = Nothing
                         ExciseLines = New List(Of QBSDKHelperV2.QBSDKHelper.VendorCreditExpenseLine)
