@@ -88,6 +88,19 @@ Public Class BillsTests
     End Sub
 
     <Fact>
+    Public Sub VendorThatCannotBeAdded_KeepsOutItsOwnBillOnly()
+        ' On 11/02 Downtown's second vendor has the name of the QuickBooks customer Treez Sales, so it cannot be added.
+        Using run As New Run()
+            run.ServeChangedData(101, Sub(d) d("purchaseOrders").Single(Function(o) o.Value(Of String)("poNumber") = "PO-101-1002")("vendor") = "Treez Sales")
+            run.OpenMain()
+            Process(run, Downtown, False, #11/2/2026#)
+
+            Assert.Equal("Emerald Farms PO-101-1001", VendorAndRef(run.Transactions("Bill").Single()))
+            Assert.Contains("Vendor 'Treez Sales' is not in QuickBooks And could not be added.", Messages(run, "summaryErrorList"))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub NextDayOpeningWithTheLastVendorAndRef_GetsItsOwnBillOrCredit()
         ' Sunrise Distribution's last order (or return) of 11/03 comes again, alone, on 11/04.
         For Each job In {("purchaseOrders", "receivedAt", "PO-101-1004", False, "Bill"), ("vendorReturns", "returnedAt", "RT-101-2002", True, "VendorCredit")}

@@ -403,13 +403,13 @@ Partial Public Class Main
                                                     Try
 
                                                         Dim vendorQuery As New QBSDKHelper.VendorQuery()
-                                                        vendorQuery.FullNameList.Add(vendorFullName)
-                                                        vendor = vendorQuery.QuerySingle(qbconn, qbResponse)
+                                                        vendorQuery.FullNameList.Add(bill.VendorRef.FullName)
 
-                                                        ' vendorFullName at this point holds the incoming
-                                                        ' line's vendor. An empty Name from this query drops
-                                                        ' the pending bill and clears both flags.
-                                                        If String.IsNullOrEmpty(vendor.Name) Then   ' Bill not added
+                                                        ' The pending bill's own vendor is looked up, and
+                                                        ' vendor keeps the incoming line's vendor for the new
+                                                        ' bill. An empty Name from this query drops the
+                                                        ' pending bill and clears both flags.
+                                                        If String.IsNullOrEmpty(vendorQuery.QuerySingle(qbconn, qbResponse).Name) Then   ' Bill not added
                                                             msg = "Vendor '" & bill.VendorRef.FullName & "' is not in QuickBooks. Bill Ref '" & bill.RefNumber & "' is not added"
                                                             summaryList.Add(entity.EntityName, entity.TreezAPIStoreID.Value.ToString, "Bills", dteStart, msg)
                                                             summaryErrorList.Add(entity.EntityName, entity.TreezAPIStoreID.Value.ToString, "Bills", dteStart, msg)

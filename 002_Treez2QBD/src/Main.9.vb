@@ -434,14 +434,13 @@ Partial Public Class Main
 
                                                     'write Vendor Credit
                                                     Try
-                                                        ' The vendor is looked up again just before writing,
-                                                        ' and a vendor not found keeps the credit out and
-                                                        ' flags the run. The result also feeds the header
-                                                        ' step for the new group, which reads Vendor.Name.
+                                                        ' The credit's own vendor is looked up again just
+                                                        ' before writing, and a vendor not found keeps the
+                                                        ' credit out and flags the run. Vendor keeps the new
+                                                        ' row's vendor for the header step of the new group.
                                                         Dim vq As New QBSDKHelper.VendorQuery
-                                                        vq.FullNameList.Add(QBVendorFullName)
-                                                        Vendor = vq.QuerySingle(qbconn, qbResponse)
-                                                        If String.IsNullOrEmpty(Vendor.Name) Then
+                                                        vq.FullNameList.Add(VendorCredit.VendorRef.FullName)
+                                                        If String.IsNullOrEmpty(vq.QuerySingle(qbconn, qbResponse).Name) Then
                                                             'if vendor does not exists - do not add the Vendor Credit
                                                             '20b2b
                                                             msg = String.Concat("Vendor '", VendorCredit.VendorRef.FullName, "' is not in QuickBooks. Credit Ref '", VendorCredit.RefNumber, "' is not added")
