@@ -161,7 +161,7 @@ Public Class BillsTests
     End Sub
 
     <Fact>
-    Public Sub RunAgain_FindsAVendorInvoiceRefOfMoreThan20ByItsPostedLast20()
+    Public Sub VendorInvoiceRefOfMoreThan20_IsPostedAsItsLast20WithTheWholeInTheMemo_AndFoundByThemOnRunAgain()
         Using run As New Run(Sub(s) s.TreezEntitySettings(0).BillTreezPORefNum = False)
             run.ServeChangedData(101, Sub(d)
                                           d("purchaseOrders").Single(Function(o) o.Value(Of String)("poNumber") = "PO-101-1001")("externalId") = "EMERALD-FARMS-INV-2026-005521"
@@ -172,8 +172,11 @@ Public Class BillsTests
                 Process(run, Downtown, credits, #11/2/2026#, #11/2/2026#)
             Next
 
-            Assert.Equal({"Emerald Farms ARMS-INV-2026-005521", "Sunrise Distribution PO-101-1002"}, run.Transactions("Bill").Select(AddressOf VendorAndRef).OrderBy(Function(x) x))
-            Assert.Equal("Emerald Farms RMS-RETURN-2026-0014", VendorAndRef(run.Transactions("VendorCredit").Single()))
+            Dim withMemo = Function(t As XElement) VendorAndRef(t) & " | " & t.<Memo>.Value
+            Assert.Equal({"Emerald Farms ARMS-INV-2026-005521 | (TreezVendorInvoice) Full Vendor Invoice EMERALD-FARMS-INV-2026-005521, Internal ID: PO-101-1001",
+                          "Sunrise Distribution PO-101-1002 | "}, run.Transactions("Bill").Select(withMemo).OrderBy(Function(x) x))
+            Assert.Equal("Emerald Farms RMS-RETURN-2026-0014 | (TreezVendorCredit) Full Vendor Invoice EMERALD-FARMS-RETURN-2026-0014, Internal ID: RT-101-2001",
+                         withMemo(run.Transactions("VendorCredit").Single()))
         End Using
     End Sub
 #End Region

@@ -563,14 +563,14 @@ Partial Public Class Main
                                                         Else
                                                             ' A ref over 20 characters keeps only its last 20 in
                                                             ' RefNumber. Example: a 25-character vendor invoice
-                                                            ' keeps characters 6 to 25. Only when billRefNumber
-                                                            ' equals billMemo does the memo carry the full ref.
-                                                            ' Otherwise the memo carries the full billMemo. The
+                                                            ' keeps characters 6 to 25, and the memo carries the
+                                                            ' full ref, then billMemo when there is one. When the
+                                                            ' two are the same, the memo carries it once. The
                                                             ' PO-ref branch above never shortens the ref.
                                                             If billRefNumber.Length > 20 Then
                                                                 Dim strMemo As String
                                                                 strMemo = "(TreezVendorInvoice) "
-                                                                If billRefNumber = billMemo Then
+                                                                If billRefNumber <> billMemo Then
                                                                     strMemo = strMemo & "Full Vendor Invoice " & billRefNumber
                                                                     If Not String.IsNullOrEmpty(billMemo) Then
                                                                         strMemo = strMemo & ", Internal ID: " & billMemo

@@ -665,12 +665,12 @@ Partial Public Class Main
                                                                     'object to build detail memo
                                                                     SummaryMemo = "(TreezVendorCredit) "
                                                                     ' In this branch the number is the Vendor Invoice
-                                                                    ' and the internal ID is the PO number. They are
-                                                                    ' equal only when both fields hold the same text.
-                                                                    ' When they differ, only the internal ID goes into
-                                                                    ' the memo, and if it is empty the memo is just the
-                                                                    ' prefix.
-                                                                    If TreezVendorCreditNumber = TreezVendorCreditInternalID Then
+                                                                    ' (or the PO number when there is none) and the
+                                                                    ' internal ID is the PO number (or empty). The memo
+                                                                    ' keeps the full number, then the internal ID when
+                                                                    ' there is one. When both hold the same text, the
+                                                                    ' memo carries it once.
+                                                                    If TreezVendorCreditNumber <> TreezVendorCreditInternalID Then
                                                                         SummaryMemo = String.Concat(SummaryMemo, "Full Vendor Invoice ", TreezVendorCreditNumber)
                                                                         If Not String.IsNullOrEmpty(TreezVendorCreditInternalID) Then SummaryMemo = String.Concat(SummaryMemo, ", Internal ID: ", TreezVendorCreditInternalID)
                                                                     Else
