@@ -30,8 +30,9 @@ Partial Public Class Main
 
         ' bill and l_BillExpenseLine are the bill and expense line being built. The previous*
         ' variables hold the vendor, ref and item of that bill. bProcessed means the current bill
-        ' has no invalid line. bValidBill means nothing in the whole run was invalid. bAdded means
-        ' the current day added at least one bill.
+        ' has no invalid line and its lookup of an existing bill did not fail. bValidBill means
+        ' nothing in the whole run was invalid. bAdded means the current day added at least one
+        ' bill.
         Dim bill As QBSDKHelper.Bill = Nothing
         Dim l_BillExpenseLine As QBSDKHelper.BillExpenseLine = Nothing
         Dim billExpList As New List(Of QBSDKHelper.BillExpenseLine)
@@ -372,9 +373,9 @@ Partial Public Class Main
                                             ' Process Bill
                                             If String.IsNullOrEmpty(previousVendorName) Or previousVendorName <> Genericthing.Vendor Or (previousBillRefNumber Is Nothing OrElse previousBillRefNumber <> billRefNumber) Then
                                                 ' The pending bill is sent only if one was built and
-                                                ' none of its lines cleared bProcessed. Otherwise
-                                                ' its lines are dropped, and bProcessed is set back
-                                                ' to True for the new bill further down.
+                                                ' neither its lookup nor its lines cleared bProcessed.
+                                                ' Otherwise its lines are dropped, and bProcessed is
+                                                ' set back to True for the new bill further down.
                                                 If Not bill Is Nothing And bProcessed Then
 
                                                     ' A pending expense line whose summed amount is zero
@@ -516,9 +517,9 @@ Partial Public Class Main
                                                 ' are cleared.
                                                 If Not String.IsNullOrEmpty(billRefNumber) Then
 
-                                                    ' Any exception from the query is swallowed and
-                                                    ' leaves foundBill False, so the bill is then built
-                                                    ' as if none existed.
+                                                    ' An exception from the query is reported and clears
+                                                    ' both flags: the bill may exist, so the one built
+                                                    ' below is not sent.
                                                     Try
                                                         Dim bills = billQuery.QueryList(qbconn, qbResponse)
                                                         If bills.Count > 0 Then
@@ -541,6 +542,12 @@ Partial Public Class Main
                                                             Next
                                                         End If
                                                     Catch ex As Exception
+                                                        msg = "Bill not added. Exception error while looking for Bill Ref '" & billRefNumber & "' in QuickBooks. See logs for more information."
+                                                        summaryList.Add(entity.EntityName, entity.TreezAPIStoreID.Value.ToString, "Bills", dteStart, msg)
+                                                        summaryErrorList.Add(entity.EntityName, entity.TreezAPIStoreID.Value.ToString, "Bills", dteStart, msg)
+                                                        LogEntry(logErrorFile, "Exception while looking for Bill Ref " & billRefNumber & " on " & dteStart.ToShortDateString() & ": " & ex.Message, True)
+                                                        bValidBill = False
+                                                        bProcessed = False
                                                     End Try
 
                                                     ' Process the bill if not found.

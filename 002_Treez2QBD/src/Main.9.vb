@@ -411,7 +411,8 @@ Partial Public Class Main
                                                 ' next to each other, or a returning vendor and
                                                 ' number start a second group. The credit being
                                                 ' built is written only while process is true. A
-                                                ' blank vendor, a missing ref, a vendor not found in
+                                                ' failed lookup of an existing credit, a blank
+                                                ' vendor, a missing ref, a vendor not found in
                                                 ' QuickBooks or a write exception since the header
                                                 ' was built drops that whole credit.
                                                 If Not VendorCredit Is Nothing And process Then
@@ -595,9 +596,9 @@ Partial Public Class Main
                                                         'look through all line items for a line with the same class
 
                                                         Try
-                                                            ' A failed query is swallowed and leaves creditFound
-                                                            ' false, so the credit is built as though none
-                                                            ' existed in QuickBooks.
+                                                            ' A failed query is reported and clears process:
+                                                            ' the credit may exist, so the one built below is
+                                                            ' not written.
                                                             Dim vendorCreditList As List(Of QBSDKHelper.VendorCredit) = bc.QueryList(qbconn, qbResponse)
                                                             If vendorCreditList.Count > 0 Then
                                                                 ' A credit found by vendor and ref counts as already
@@ -641,7 +642,12 @@ Partial Public Class Main
                                                                 Next
                                                             End If
                                                         Catch ex As Exception
-
+                                                            msg = String.Concat("Vendor Credit not added. Exception error while looking for Vendor Credit Ref '", TreezVendorCreditNumber, "' in QuickBooks. See logs for more information.")
+                                                            summaryList.Add(entity.EntityName, entity.TreezAPIStoreID.Value.ToString, "Vendor Credits", VendorCreditProcessDate, msg)
+                                                            summaryErrorList.Add(entity.EntityName, entity.TreezAPIStoreID.Value.ToString, "Vendor Credits", VendorCreditProcessDate, msg)
+                                                            CommonMethod.LogEntry(logErrorFile, String.Concat("Exception while looking for Vendor Credit Ref ", TreezVendorCreditNumber, " on ", VendorCreditProcessDate.ToShortDateString, ": ", ex.Message), True)
+                                                            entityOK = False
+                                                            process = False
                                                         End Try
 
                                                         ' Vendor holds the result of the most recent vendor
