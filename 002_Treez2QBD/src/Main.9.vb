@@ -879,6 +879,7 @@ Partial Public Class Main
                                                     CommonMethod.LogEntry(logErrorFile, String.Concat("Error Code: ", qbResponse.StatusCode.ToString, ", Message: ", qbResponse.StatusMessage), True)
                                                 End If
                                             Else
+                                                msg = String.Concat("Vendor '", VendorCredit.VendorRef.FullName, "', Vendor Credit Ref '", VendorCredit.RefNumber, "' is not added in QuickBooks. The adjusted Vendor Credit Amount Is $0.00")
                                                 summaryList.Add(entity.EntityName, entity.TreezAPIStoreID.Value.ToString, "Vendor Credits", VendorCreditProcessDate, msg)
                                                 summaryErrorList.Add(entity.EntityName, entity.TreezAPIStoreID.Value.ToString, "Vendor Credits", VendorCreditProcessDate, msg)
                                                 CommonMethod.LogEntry(logFile, String.Concat("Vendor ", VendorCredit.VendorRef.FullName, ", Vendor Credit ", VendorCredit.RefNumber, " on ", VendorCreditProcessDate.ToShortDateString, " is not added in QuickBooks. The adjusted Vendor Credit Amount Is $0.00"), False)
