@@ -147,6 +147,27 @@ Public Class ReceiptsTests
             Assert.DoesNotContain(posted, Function(l) l.Contains("Total Sales Adjustment"))
         End Using
     End Sub
+
+    <Fact>
+    Public Sub ItemGrouping_ReturnsPostToTheCustomerTypesReturnItem()
+        Using run = Process(#11/3/2026#, #11/3/2026#, Sub(s) s.GroupAdultMedicalBy = "Item",
+                            Sub(r)
+                                ' The per-type items that grouping by item looks up by name.
+                                Dim doc = XDocument.Load(r.CompanyFile)
+                                Dim id = 1
+                                For Each c In {"Adult Use", "Medical Use", "Medical 3rd Party"}
+                                    For Each item In {("ItemOtherCharge", "Returns "), ("ItemDiscount", "Discount "), ("ItemOtherCharge", "Card Fees ")}
+                                        doc.Root.Element("Lists").Add(New XElement(item.Item1, New XAttribute("ListID", "9000000" & id & "-1767276000"), New XAttribute("Name", item.Item2 & c)))
+                                        id += 1
+                                    Next
+                                Next
+                                doc.Save(r.CompanyFile)
+                            End Sub)
+            Dim returns = Lines(run.Transactions("SalesReceipt").Single()).Select(Function(l) l.Split("|"c)).Where(Function(l) l(1).StartsWith("Returns ")).ToList
+            Assert.NotEmpty(returns)
+            Assert.All(returns, Sub(l) Assert.Equal(l(1), l(0)))
+        End Using
+    End Sub
 #End Region
 
 #Region "Helpers"

@@ -716,7 +716,9 @@ Partial Public Class Main
 
                                                         End Try
 
-                                                        salesReceiptReturnLineItemRefInfo.ListID = .QBReturnItemID
+                                                        ' The configured return item stands in only when no
+                                                        ' per-type item was found.
+                                                        If String.IsNullOrEmpty(salesReceiptReturnLineItemRefInfo.FullName) Then salesReceiptReturnLineItemRefInfo.ListID = .QBReturnItemID
                                                     Else
                                                         salesReceiptReturnLineItemRefInfo.ListID = .QBReturnItemID
                                                     End If
