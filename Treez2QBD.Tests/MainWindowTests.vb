@@ -215,6 +215,26 @@ Public Class MainWindowTests
             Assert.Equal(Kinds.Select(Function(k) "101 " & k).Concat({"202 Sales Receipt"}), Started(run))
         End Using
     End Sub
+
+    ''' <summary>
+    ''' A store whose company file does not open is reported, from a category's own button and from Process Selected,
+    ''' and "&lt;Process All&gt;" goes on with the next store; the summaries show and the cursor comes back.
+    ''' </summary>
+    <Fact>
+    Public Sub ACompanyFileThatDoesNotOpenIsReportedAndTheNextStoreRuns()
+        Using run As New Run(Sub(s) s.TreezEntitySettings(0).QBFullFileName = Path.Combine(Path.GetTempPath(), "Missing.QBW"))
+            Dim form = run.OpenMain()
+            For Each click In {(form.btnProcessReceipts, Day2), (form.btnProcessSelected, Day3)}
+                run.SelectLocation("<Process All>")
+                run.ProcessThrough(click.Item2)
+                form.cbProcessReceipts.Checked = True
+                click.Item1.PerformClick()
+                Assert.Equal(click.Item2, run.SavedStore("Green Leaf Uptown").ReceiptLastProcessed)
+                Assert.Equal({"Green Leaf Downtown"}, form.dgvSummaryError.Rows.Cast(Of DataGridViewRow).Select(Function(r) CStr(r.Cells(0).Value)))
+                Assert.False(form.UseWaitCursor)
+            Next
+        End Using
+    End Sub
 #End Region
 
 #Region "Common methods"

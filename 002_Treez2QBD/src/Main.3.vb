@@ -106,7 +106,13 @@ Partial Public Class Main
     ''' bills, vendor credits, cash movements, inventory adjustments. It does not close the file.
     ''' </summary>
     Private Sub ProcessSelected(entity As TreezToQBClassHelper.TreezEntity)
-        OpenQBFile(entity.QBFullFileName)
+        ' A file that does not open is recorded like a failed category, and no category runs.
+        Try
+            OpenQBFile(entity.QBFullFileName)
+        Catch ex As Exception
+            ProcessingError(ex, "Error opening the QuickBooks file", entity, "QuickBooks File")
+            Exit Sub
+        End Try
         If cbProcessReceipts.Checked Then
             'Sale Receipt
             msg = "-- Sales Receipt Processing is started for Treez Store " & entity.TreezAPIStoreID.ToString & " --"
@@ -173,9 +179,9 @@ Partial Public Class Main
     End Sub
 
     ''' <summary>
-    ''' Records one failed category. It shows a dialog unless hideGUI is set, adds a row to both
-    ''' summary lists and writes the message to the main log. The error log also gets the stack
-    ''' trace.
+    ''' Records one failed category or company file. It shows a dialog unless hideGUI is set, adds a
+    ''' row to both summary lists and writes the message to the main log. The error log also gets
+    ''' the stack trace.
     ''' </summary>
     Private Sub ProcessingError(ex As Exception, basicMsg As String, entity As TreezToQBClassHelper.TreezEntity, process As String)
         If Not hideGUI Then
@@ -200,8 +206,8 @@ Partial Public Class Main
     End Sub
 
     ''' <summary>
-    ''' Same flow as Process Selected, but for Sales Receipts only. Exceptions from these calls are
-    ''' not routed through ProcessingError.
+    ''' Same flow as Process Selected, but for Sales Receipts only. A store whose file does not open
+    ''' or whose processing throws is recorded by ProcessingError, and the next store still runs.
     ''' </summary>
     Private Sub btnProcessReceipts_Click(sender As Object, e As EventArgs) Handles btnProcessReceipts.Click
         summaryList = New CommonClass.SummaryList
@@ -215,8 +221,12 @@ Partial Public Class Main
         If cmbSelectLocation.SelectedIndex > processAllCount Then
             msg = "-- Sales Receipt Processing is started for Treez Store " & CType(cmbSelectLocation.SelectedItem, TreezToQBClassHelper.TreezEntity).TreezAPIStoreID.ToString & " --"
             CommonMethod.LogEntry(TreezToQBMethodHelper.logFile, msg, False)
-            OpenQBFile(CType(cmbSelectLocation.SelectedItem, TreezToQBClassHelper.TreezEntity).QBFullFileName)
-            ProcessReceipts(CType(cmbSelectLocation.SelectedItem, TreezToQBClassHelper.TreezEntity))
+            Try
+                OpenQBFile(CType(cmbSelectLocation.SelectedItem, TreezToQBClassHelper.TreezEntity).QBFullFileName)
+                ProcessReceipts(CType(cmbSelectLocation.SelectedItem, TreezToQBClassHelper.TreezEntity))
+            Catch ex As Exception
+                ProcessingError(ex, "Error processing Sales Receipts", CType(cmbSelectLocation.SelectedItem, TreezToQBClassHelper.TreezEntity), "Sales Receipts")
+            End Try
             ' In single-store mode the file is closed inside this branch. In loop mode it is
             ' closed after the loop.
             CloseQBFile()
@@ -246,9 +256,12 @@ Partial Public Class Main
                     CommonMethod.LogEntry(TreezToQBMethodHelper.logFile, msg, False)
                     ' Each eligible store opens its own file. The close happens once, after the
                     ' loop.
-                    OpenQBFile(CType(cmbSelectLocation.Items(i), TreezToQBClassHelper.TreezEntity).QBFullFileName)
-
-                    ProcessReceipts(CType(cmbSelectLocation.Items(i), TreezToQBClassHelper.TreezEntity))
+                    Try
+                        OpenQBFile(CType(cmbSelectLocation.Items(i), TreezToQBClassHelper.TreezEntity).QBFullFileName)
+                        ProcessReceipts(CType(cmbSelectLocation.Items(i), TreezToQBClassHelper.TreezEntity))
+                    Catch ex As Exception
+                        ProcessingError(ex, "Error processing Sales Receipts", CType(cmbSelectLocation.Items(i), TreezToQBClassHelper.TreezEntity), "Sales Receipts")
+                    End Try
                 End If
             Next
             CloseQBFile()
@@ -298,8 +311,12 @@ Partial Public Class Main
         If cmbSelectLocation.SelectedIndex > processAllCount Then
             msg = "-- Bills Processing is started for Treez Store " & CType(cmbSelectLocation.SelectedItem, TreezToQBClassHelper.TreezEntity).TreezAPIStoreID.ToString & " --"
             CommonMethod.LogEntry(TreezToQBMethodHelper.logFile, msg, False)
-            OpenQBFile(CType(cmbSelectLocation.SelectedItem, TreezToQBClassHelper.TreezEntity).QBFullFileName)
-            ProcessBills(CType(cmbSelectLocation.SelectedItem, TreezToQBClassHelper.TreezEntity))
+            Try
+                OpenQBFile(CType(cmbSelectLocation.SelectedItem, TreezToQBClassHelper.TreezEntity).QBFullFileName)
+                ProcessBills(CType(cmbSelectLocation.SelectedItem, TreezToQBClassHelper.TreezEntity))
+            Catch ex As Exception
+                ProcessingError(ex, "Error processing Bills", CType(cmbSelectLocation.SelectedItem, TreezToQBClassHelper.TreezEntity), "Bills")
+            End Try
             CloseQBFile()
         Else
             For i As Integer = entityStart To cmbSelectLocation.Items.Count - 1
@@ -323,9 +340,12 @@ Partial Public Class Main
 
                     msg = "-- Bills Processing is started for Treez Store " & CType(cmbSelectLocation.Items(i), TreezToQBClassHelper.TreezEntity).TreezAPIStoreID.ToString & " --"
                     CommonMethod.LogEntry(TreezToQBMethodHelper.logFile, msg, False)
-                    OpenQBFile(CType(cmbSelectLocation.Items(i), TreezToQBClassHelper.TreezEntity).QBFullFileName)
-
-                    ProcessBills(CType(cmbSelectLocation.Items(i), TreezToQBClassHelper.TreezEntity))
+                    Try
+                        OpenQBFile(CType(cmbSelectLocation.Items(i), TreezToQBClassHelper.TreezEntity).QBFullFileName)
+                        ProcessBills(CType(cmbSelectLocation.Items(i), TreezToQBClassHelper.TreezEntity))
+                    Catch ex As Exception
+                        ProcessingError(ex, "Error processing Bills", CType(cmbSelectLocation.Items(i), TreezToQBClassHelper.TreezEntity), "Bills")
+                    End Try
                 End If
             Next
             CloseQBFile()
@@ -376,8 +396,12 @@ Partial Public Class Main
         If cmbSelectLocation.SelectedIndex > processAllCount Then
             msg = "-- Vendor Credits Processing is started for Treez Store " & CType(cmbSelectLocation.SelectedItem, TreezToQBClassHelper.TreezEntity).TreezAPIStoreID.ToString & " --"
             CommonMethod.LogEntry(TreezToQBMethodHelper.logFile, msg, False)
-            OpenQBFile(CType(cmbSelectLocation.SelectedItem, TreezToQBClassHelper.TreezEntity).QBFullFileName)
-            ProcessVendorCredits(CType(cmbSelectLocation.SelectedItem, TreezToQBClassHelper.TreezEntity))
+            Try
+                OpenQBFile(CType(cmbSelectLocation.SelectedItem, TreezToQBClassHelper.TreezEntity).QBFullFileName)
+                ProcessVendorCredits(CType(cmbSelectLocation.SelectedItem, TreezToQBClassHelper.TreezEntity))
+            Catch ex As Exception
+                ProcessingError(ex, "Error processing Vendor Credits", CType(cmbSelectLocation.SelectedItem, TreezToQBClassHelper.TreezEntity), "Vendor Credits")
+            End Try
             CloseQBFile()
         Else
             For i As Integer = entityStart To cmbSelectLocation.Items.Count - 1
@@ -401,9 +425,12 @@ Partial Public Class Main
 
                     msg = "-- Vendor Credits Processing is started for Treez Store " & CType(cmbSelectLocation.Items(i), TreezToQBClassHelper.TreezEntity).TreezAPIStoreID.ToString & " --"
                     CommonMethod.LogEntry(TreezToQBMethodHelper.logFile, msg, False)
-                    OpenQBFile(CType(cmbSelectLocation.Items(i), TreezToQBClassHelper.TreezEntity).QBFullFileName)
-
-                    ProcessVendorCredits(CType(cmbSelectLocation.Items(i), TreezToQBClassHelper.TreezEntity))
+                    Try
+                        OpenQBFile(CType(cmbSelectLocation.Items(i), TreezToQBClassHelper.TreezEntity).QBFullFileName)
+                        ProcessVendorCredits(CType(cmbSelectLocation.Items(i), TreezToQBClassHelper.TreezEntity))
+                    Catch ex As Exception
+                        ProcessingError(ex, "Error processing Vendor Credits", CType(cmbSelectLocation.Items(i), TreezToQBClassHelper.TreezEntity), "Vendor Credits")
+                    End Try
                 End If
             Next
             CloseQBFile()
@@ -461,8 +488,12 @@ Partial Public Class Main
         If cmbSelectLocation.SelectedIndex > processAllCount Then
             msg = "-- Cash Drop Processing is started for Treez Store " & CType(cmbSelectLocation.SelectedItem, TreezToQBClassHelper.TreezEntity).TreezAPIStoreID.ToString & " --"
             CommonMethod.LogEntry(TreezToQBMethodHelper.logFile, msg, False)
-            OpenQBFile(CType(cmbSelectLocation.SelectedItem, TreezToQBClassHelper.TreezEntity).QBFullFileName)
-            ProcessCashMovements(CType(cmbSelectLocation.SelectedItem, TreezToQBClassHelper.TreezEntity))
+            Try
+                OpenQBFile(CType(cmbSelectLocation.SelectedItem, TreezToQBClassHelper.TreezEntity).QBFullFileName)
+                ProcessCashMovements(CType(cmbSelectLocation.SelectedItem, TreezToQBClassHelper.TreezEntity))
+            Catch ex As Exception
+                ProcessingError(ex, "Error processing Cash Movements", CType(cmbSelectLocation.SelectedItem, TreezToQBClassHelper.TreezEntity), "Cash Movement")
+            End Try
             CloseQBFile()
         Else
             For i As Integer = entityStart To cmbSelectLocation.Items.Count - 1
@@ -486,9 +517,12 @@ Partial Public Class Main
 
                     msg = "-- Cash Drop Processing is started for Treez Store " & CType(cmbSelectLocation.Items(i), TreezToQBClassHelper.TreezEntity).TreezAPIStoreID.ToString & " --"
                     CommonMethod.LogEntry(TreezToQBMethodHelper.logFile, msg, False)
-                    OpenQBFile(CType(cmbSelectLocation.Items(i), TreezToQBClassHelper.TreezEntity).QBFullFileName)
-
-                    ProcessCashMovements(CType(cmbSelectLocation.Items(i), TreezToQBClassHelper.TreezEntity))
+                    Try
+                        OpenQBFile(CType(cmbSelectLocation.Items(i), TreezToQBClassHelper.TreezEntity).QBFullFileName)
+                        ProcessCashMovements(CType(cmbSelectLocation.Items(i), TreezToQBClassHelper.TreezEntity))
+                    Catch ex As Exception
+                        ProcessingError(ex, "Error processing Cash Movements", CType(cmbSelectLocation.Items(i), TreezToQBClassHelper.TreezEntity), "Cash Movement")
+                    End Try
 
                 End If
             Next
@@ -536,8 +570,12 @@ Partial Public Class Main
         If cmbSelectLocation.SelectedIndex > processAllCount Then
             msg = "-- Inventory Adjustments Processing is started for Treez Store " & CType(cmbSelectLocation.SelectedItem, TreezToQBClassHelper.TreezEntity).TreezAPIStoreID.ToString & " --"
             CommonMethod.LogEntry(TreezToQBMethodHelper.logFile, msg, False)
-            OpenQBFile(CType(cmbSelectLocation.SelectedItem, TreezToQBClassHelper.TreezEntity).QBFullFileName)
-            ProcessInventoryAdjustments(CType(cmbSelectLocation.SelectedItem, TreezToQBClassHelper.TreezEntity))
+            Try
+                OpenQBFile(CType(cmbSelectLocation.SelectedItem, TreezToQBClassHelper.TreezEntity).QBFullFileName)
+                ProcessInventoryAdjustments(CType(cmbSelectLocation.SelectedItem, TreezToQBClassHelper.TreezEntity))
+            Catch ex As Exception
+                ProcessingError(ex, "Error processing Inventory Adjustments", CType(cmbSelectLocation.SelectedItem, TreezToQBClassHelper.TreezEntity), "Inv Adjustments")
+            End Try
             CloseQBFile()
         Else
             For i As Integer = entityStart To cmbSelectLocation.Items.Count - 1
@@ -561,9 +599,12 @@ Partial Public Class Main
 
                     msg = "-- Inventory Adjustments Processing is started for Treez Store " & CType(cmbSelectLocation.Items(i), TreezToQBClassHelper.TreezEntity).TreezAPIStoreID.ToString & " --"
                     CommonMethod.LogEntry(TreezToQBMethodHelper.logFile, msg, False)
-                    OpenQBFile(CType(cmbSelectLocation.Items(i), TreezToQBClassHelper.TreezEntity).QBFullFileName)
-
-                    ProcessInventoryAdjustments(CType(cmbSelectLocation.Items(i), TreezToQBClassHelper.TreezEntity))
+                    Try
+                        OpenQBFile(CType(cmbSelectLocation.Items(i), TreezToQBClassHelper.TreezEntity).QBFullFileName)
+                        ProcessInventoryAdjustments(CType(cmbSelectLocation.Items(i), TreezToQBClassHelper.TreezEntity))
+                    Catch ex As Exception
+                        ProcessingError(ex, "Error processing Inventory Adjustments", CType(cmbSelectLocation.Items(i), TreezToQBClassHelper.TreezEntity), "Inv Adjustments")
+                    End Try
                 End If
             Next
             CloseQBFile()
