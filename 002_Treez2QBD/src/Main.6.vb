@@ -575,7 +575,8 @@ Partial Public Class Main
                                                     ' per-type discount item. Its name is the configured
                                                     ' discount item's full name plus the customer type.
                                                     ' Any SDK exception during either lookup is
-                                                    ' swallowed.
+                                                    ' swallowed, and when no per-type item is found the
+                                                    ' configured discount item stands in.
                                                     If productGroupby = 1 And productGroupType = "Item" Then
                                                         qbInventoryItemListID = .QBDiscountItemID
                                                         Dim salesReceiptInventoryLineItem As New QBSDKHelper.ItemDiscount
@@ -612,6 +613,7 @@ Partial Public Class Main
                                                         Catch ex As Exception
 
                                                         End Try
+                                                        If String.IsNullOrEmpty(salesReceiptDiscountLineItemRefInfo.ListID) Then salesReceiptDiscountLineItemRefInfo.ListID = .QBDiscountItemID
 
                                                     Else
                                                         salesReceiptDiscountLineItemRefInfo.ListID = .QBDiscountItemID
