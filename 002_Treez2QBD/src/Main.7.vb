@@ -88,7 +88,7 @@ Partial Public Class Main
                     LogEntry(logFile, msg, False)
                     ' The summary and log entries get the short text. Only the returned message
                     ' carries the extra "See logs" suffix.
-                    msg += " See logs for more information. " & "Sales Receipt not added for " & txnDate.ToShortDateString & "."
+                    msg += " See logs for more information."
                     If Not hideGUI Then MessageBox.Show("Treez Tax '" & treezTax.Area_Tax_Name & "' is not mapped." & vbLf &
                                                         "Update Settings and reprocess Sales Receipts." & vbLf &
                                                         "Sales Receipt not added for " & txnDate.ToShortDateString & ".")
