@@ -96,6 +96,8 @@ Partial Public Class Main
 
             Do Until runOK
 
+                ' A retry closes the workbook of the failed save before starting again.
+                If exApp IsNot Nothing Then exApp.Close()
                 exApp = New ExcelHelper.ZALROVIOExcel
 
                 ' excel file exists?
