@@ -349,6 +349,7 @@ Partial Public Class Main
 
                             editSettingsDialog.LoadSettings(SelectedTreezLocation, True)
                             editSettingsDialog.ShowDialog()
+                            editSettingsDialog.Dispose()
 
                             'updating the appSettings object here handles a bug where the EditSettings dialog is accessed from the menu, but a setting with a drop down list is reset
                             If String.IsNullOrEmpty(My.Settings.CommonDataFolder) Then
