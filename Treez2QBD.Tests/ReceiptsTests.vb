@@ -112,6 +112,15 @@ Public Class ReceiptsTests
     End Sub
 
     <Fact>
+    Public Sub UnmappedExciseTax_PostsNoReceiptAndKeepsTheDate()
+        Using run = Process(#11/3/2026#, #11/3/2026#, Sub(s) s.TaxItemXref.RemoveAll(Function(t) t.TreezValue = "Excise Tax"))
+            Assert.Empty(run.Transactions("SalesReceipt"))
+            Assert.Equal(#11/2/2026#, run.SavedStore(Downtown).ReceiptLastProcessed)
+            Assert.Contains("Treez Tax 'Excise Tax' is not mapped.", run.LogText())
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub NegativePaymentDay_AddsAnOffsetCreditMemo()
         ' Without a deposit cutoff the whole ACH day is one break, and its total is negative.
         Using run = Process(#11/3/2026#, #11/3/2026#, Sub(s) s.PaymentItemXref.Find(Function(p) p.TreezValue = "ACH").DepositCutoff = "")

@@ -1088,7 +1088,10 @@ Partial Public Class Main
                                                                                Math.Round(taxRecord.Tax_Charged.Value, 2), receiptTotal,
                                                                                totalTreezSales,
                                                                                addedSalesReceiptLineItem, entity, firstProcessDate, False)
-                                                                If Not String.IsNullOrEmpty(ExciseTaxAddedOK) Then taxesAdded = True
+                                                                If Not String.IsNullOrEmpty(ExciseTaxAddedOK) Then
+                                                                    taxesAdded = True
+                                                                    salesReceiptAdded = False
+                                                                End If
                                                             Else
                                                                 If Not Math.Round(exciseTaxALTotal, 2) = 0 Then
                                                                     Dim exciseALTaxLine As Boolean = True
@@ -1097,7 +1100,10 @@ Partial Public Class Main
                                                                                    Math.Round(exciseTaxALTotal, 2), receiptTotal,
                                                                                    totalTreezSales,
                                                                                    addedSalesReceiptLineItem, entity, firstProcessDate, exciseALTaxLine)
-                                                                    If Not String.IsNullOrEmpty(ExciseTaxAddedOK) Then taxesAdded = True
+                                                                    If Not String.IsNullOrEmpty(ExciseTaxAddedOK) Then
+                                                                        taxesAdded = True
+                                                                        salesReceiptAdded = False
+                                                                    End If
                                                                 End If
 
                                                                 If Not Math.Round(exciseTaxTotal, 2) = 0 Then
@@ -1106,7 +1112,10 @@ Partial Public Class Main
                                                                                    Math.Round(exciseTaxTotal, 2), receiptTotal,
                                                                                    totalTreezSales,
                                                                                    addedSalesReceiptLineItem, entity, firstProcessDate, False)
-                                                                    If Not String.IsNullOrEmpty(ExciseTaxAddedOK) Then taxesAdded = True
+                                                                    If Not String.IsNullOrEmpty(ExciseTaxAddedOK) Then
+                                                                        taxesAdded = True
+                                                                        salesReceiptAdded = False
+                                                                    End If
                                                                 End If
                                                             End If
                                                         End If
