@@ -957,6 +957,7 @@ Partial Public Class Main
                                                         Catch ex As Exception
 
                                                         End Try
+                                                        If String.IsNullOrEmpty(salesReceiptNonInventoryLineItemRefInfo.ListID) Then salesReceiptNonInventoryLineItemRefInfo.ListID = .QBNonInvFeesItemID
 
                                                     Else
                                                         salesReceiptNonInventoryLineItemRefInfo.ListID = .QBNonInvFeesItemID
