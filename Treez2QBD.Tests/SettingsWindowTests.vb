@@ -302,6 +302,25 @@ Public Class SettingsWindowTests
     End Sub
 
     ''' <summary>
+    ''' A store name pasted with a word processor's line break (a vertical tab, which XML cannot hold) fails the save with
+    ''' its message, and the settings file keeps what it held.
+    ''' </summary>
+    <Fact>
+    Public Sub FailedSaveKeepsTheSettingsFile()
+        Using run As New Run()
+            Dim settingsFile = Path.Combine(run.Folder, TreezToQBMethodHelper.QBApp & ".XML")
+            Dim written = File.ReadAllText(settingsFile)
+            InWindow(run, Sub(window)
+                              Go(window, "POS Entity")
+                              window.lbEntity.SelectedIndex = 0
+                              window.txtEntityName.Text = "Green Leaf" & vbVerticalTab & "Downtown"
+                              Assert.Equal({"Settings File Save Error: Error saving the updated Settings data"}, Dialogs(Sub() window.btnEntityAddUpdate.PerformClick()))
+                          End Sub)
+            Assert.Equal(written, File.ReadAllText(settingsFile))
+        End Using
+    End Sub
+
+    ''' <summary>
     ''' Refresh on the Cash Drop tab adds each from/to name of the store's cash drawers and movements in the Treez data
     ''' that the grid lacks (a name differing only in case is not added again), with no account; the rows already
     ''' mapped keep theirs.

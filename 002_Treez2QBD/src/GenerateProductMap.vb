@@ -196,9 +196,7 @@ Public Class GenerateProductMap
                 TreezToQBMethodHelper.strXMLAppSettingsFullFileName = CommonMethod.BuildFullFilename(My.Settings.CommonDataFolder, My.Settings.SettingsXMLFileName, "\")
 
                 Try
-                    If System.IO.File.Exists(TreezToQBMethodHelper.strXMLAppSettingsFullFileName) Then
-                        System.IO.File.Delete(TreezToQBMethodHelper.strXMLAppSettingsFullFileName)
-                    End If
+                    ' Save replaces the old file only once the new one is written.
                     TreezToQBMethodHelper.appSettings.Save(TreezToQBMethodHelper.strXMLAppSettingsFullFileName)
                     ' Reloading from the folder makes the in-memory settings match what was just
                     ' written. Later entities are still read from the old objects.

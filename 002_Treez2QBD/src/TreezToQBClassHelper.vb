@@ -76,11 +76,13 @@ Public Class TreezToQBClassHelper
         Public Sub Save(ByVal FullFileName As String)
             Dim errorMessage As String
             Try
+                ' The new version is written beside the old one, which is replaced only once the
+                ' write has succeeded; a failed write leaves the old file as it was.
+                Serialize(Of AppSettings)(Me, FullFileName & ".new")
                 If File.Exists(FullFileName) Then
                     File.Delete(FullFileName)
                 End If
-
-                Serialize(Of AppSettings)(Me, FullFileName)
+                File.Move(FullFileName & ".new", FullFileName)
 
             Catch ex As Exception
                 ' Any failure, the delete included, is rethrown as a plain Exception whose message
@@ -100,11 +102,11 @@ Public Class TreezToQBClassHelper
             ' CloseOutput makes closing the writer also close the stream it writes to.
             xws.CloseOutput = True
 
-            Dim xw As XmlWriter = XmlWriter.Create(sConfigFilePath, xws)
-
-            xs.Serialize(xw, obj)
-            xw.Flush()
-            xw.Close()
+            ' Using closes the file also when the write fails, so a later save can write it again.
+            Using xw As XmlWriter = XmlWriter.Create(sConfigFilePath, xws)
+                xs.Serialize(xw, obj)
+                xw.Flush()
+            End Using
         End Sub
         Private Function Deserialize(Of T)(ByVal xml As String) As T
 

@@ -121,11 +121,8 @@ Partial Public Class TreezToQBSettingsTree
             'Save the new settings to the selected file. (Full path and filename).
             strXMLAppSettingsFullFileName = Path.Combine(txtSharedFolder.Text, My.Settings.SettingsXMLFileName)
             Try
-                'Delete the old version of the file before saving the latest update.
-                If File.Exists(strXMLAppSettingsFullFileName) Then
-                    File.Delete(strXMLAppSettingsFullFileName)
-                End If
-                'Save the New settings file
+                'Save the New settings file. Save replaces the old version only once the new one
+                'is written.
                 newAppSettings.Save(strXMLAppSettingsFullFileName)
                 'Reload the appsetings file or collection after deleting the file and saving the new version to ensure the current collection is loaded.
                 appSettings = New AppSettings(My.Settings.CommonDataFolder)
