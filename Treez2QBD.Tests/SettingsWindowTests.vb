@@ -230,6 +230,18 @@ Public Class SettingsWindowTests
                           End Sub)
         End Using
     End Sub
+
+    ''' <summary>With no shared folder set up yet, the start opens the settings window with its General page alone.</summary>
+    <Fact>
+    Public Sub IncompleteSetupOpensTheSettingsWithTheGeneralPageAlone()
+        Using run As New Run()
+            Global.Treez2QBD.My.MySettings.Default.CommonDataFolder = ""
+            Dim pages As List(Of String) = Nothing
+            Dim shown = Dialogs(Sub() run.OpenMain(), Sub(dialog) pages = CType(dialog, TreezToQBSettingsTree).tvSettings.Nodes(0).Nodes.Cast(Of TreeNode).Select(Function(n) n.Text).ToList())
+            Assert.Equal({"Incomplete Setup: The setup process is incomplete. Do you want to complete the setup?", "Treez To QuickBooks Desktop Settings"}, shown)
+            Assert.Equal({"General"}, pages)
+        End Using
+    End Sub
 #End Region
 
 #Region "Rules"

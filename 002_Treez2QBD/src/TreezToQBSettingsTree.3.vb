@@ -69,7 +69,8 @@ Partial Public Class TreezToQBSettingsTree
                     Next
                 End If
 
-                For Each n As TreeNode In tvSettings.Nodes(0).Nodes
+                ' A copy of the child nodes is walked, so each removal shifts no node still to visit.
+                For Each n As TreeNode In tvSettings.Nodes(0).Nodes.Cast(Of TreeNode).ToList()
                     If n.Text <> "General" Then
                         n.Remove()
                     End If
