@@ -270,9 +270,9 @@ Public Class SettingsWindowTests
     End Sub
 
     ''' <summary>
-    ''' Save refuses a log retention that is not a whole number above 0 and a shared folder that is empty (browsing
-    ''' cancelled) or missing, each with its message, and writes nothing; a good one is saved. A new store beyond the
-    ''' licence's store count is refused when its name is left.
+    ''' Save refuses a log retention that is not a whole number above 0 and a shared folder that is empty or missing,
+    ''' each with its message, and writes nothing; a good one is saved. Browsing for the folder and cancelling keeps the
+    ''' folder shown. A new store beyond the licence's store count is refused when its name is left.
     ''' </summary>
     <Fact>
     Public Sub RefusedFolderRetentionAndStoreBeyondTheLicence()
@@ -300,7 +300,7 @@ Public Class SettingsWindowTests
 
                               Go(window, "General")
                               Assert.Single(Dialogs(Sub() window.btnBrowseSharedFolder.PerformClick()))
-                              Assert.Equal("", window.txtSharedFolder.Text)
+                              Assert.Equal(run.Folder, window.txtSharedFolder.Text)
                               written = File.ReadAllText(settingsFile)
                               For Each folder In {"", Path.Combine(run.Folder, "missing")}
                                   window.txtSharedFolder.Text = folder

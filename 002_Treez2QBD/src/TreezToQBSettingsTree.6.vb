@@ -26,12 +26,11 @@ Partial Public Class TreezToQBSettingsTree
                 If fldrResult = DialogResult.OK Then
                     'Save the full path and make it the global value.
                     defaultSharedFolderPath = fldrSearch.SelectedPath
+                    txtSharedFolder.Text = defaultSharedFolderPath
                 Else
-                    ' Cancelling also blanks the text box. That fires TextChanged and marks
-                    ' the data changed, and a save then fails the blank-folder check.
+                    ' Cancelling leaves the folder shown as it was.
                     defaultSharedFolderPath = ""
                 End If
-                txtSharedFolder.Text = defaultSharedFolderPath
             Catch iox As AccessViolationException
                 ' Rethrowing with only the stack trace means the outer message box shows that
                 ' trace as its message text.
