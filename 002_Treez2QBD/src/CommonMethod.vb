@@ -342,21 +342,23 @@ Public Module CommonMethod
     ''' </summary>
     Public Function Deserialize(Of T)(ByVal xml As String) As T
         Dim xmlserial As XmlSerializer = New XmlSerializer(GetType(T))
-        Dim fs As New FileStream(xml, FileMode.Open)
-        Dim tr As New Xml.XmlTextReader(fs)
-        ' Leaves the reader with no resolver, so external resources the file refers to are not
-        ' fetched.
-        tr.XmlResolver = Nothing
+        ' The file is only read, and Using closes it also when the content throws.
+        Using fs As New FileStream(xml, FileMode.Open, FileAccess.Read)
+            Dim tr As New Xml.XmlTextReader(fs)
+            ' Leaves the reader with no resolver, so external resources the file refers to are not
+            ' fetched.
+            tr.XmlResolver = Nothing
 
-        ' CanDeserialize checks that the root element matches T. On a mismatch the default of T is
-        ' returned instead of an exception.
-        If xmlserial.CanDeserialize(tr) Then
-            Dim tmpReadObj As Object = CType(xmlserial.Deserialize(tr), T)
+            ' CanDeserialize checks that the root element matches T. On a mismatch the default of T is
+            ' returned instead of an exception.
+            If xmlserial.CanDeserialize(tr) Then
+                Dim tmpReadObj As Object = CType(xmlserial.Deserialize(tr), T)
+                tr.Close()
+                Return tmpReadObj
+            End If
             tr.Close()
-            Return tmpReadObj
-        End If
-        tr.Close()
-        Return Nothing
+            Return Nothing
+        End Using
     End Function
 
     Public Sub LogEntry(ByVal logFilename As String, ByVal logMessage As String, Optional ByVal errorLog As Boolean = False)

@@ -112,25 +112,27 @@ Public Class TreezToQBClassHelper
 
             Dim xs As New XmlSerializer(GetType(T))
             ' FileMode.Open throws if the file is missing. The settings constructor checks
-            ' File.Exists before calling this.
-            Dim fs As New FileStream(xml, FileMode.Open)
-            Dim xtr As New XmlTextReader(fs)
-            ' With DTDs prohibited, a file containing a DOCTYPE raises an XmlException instead of
-            ' having its entity declarations processed.
-            xtr.DtdProcessing = DtdProcessing.Prohibit
+            ' File.Exists before calling this. The file is only read, and Using closes it also
+            ' when the content throws.
+            Using fs As New FileStream(xml, FileMode.Open, FileAccess.Read)
+                Dim xtr As New XmlTextReader(fs)
+                ' With DTDs prohibited, a file containing a DOCTYPE raises an XmlException instead of
+                ' having its entity declarations processed.
+                xtr.DtdProcessing = DtdProcessing.Prohibit
 
-            ' CanDeserialize only checks that the root element fits the type. Malformed content
-            ' below it still throws from Deserialize and is not caught here, so the error reaches
-            ' whoever called New(sharedFolder).
-            If xs.CanDeserialize(xtr) Then
-                Deserialize = CType(xs.Deserialize(xtr), T)
-                xtr.Close()
-            Else
-                ' The reader is closed on this path as well, so the file handle is released
-                ' whether or not the content fits.
-                xtr.Close()
-                Deserialize = Nothing
-            End If
+                ' CanDeserialize only checks that the root element fits the type. Malformed content
+                ' below it still throws from Deserialize and is not caught here, so the error reaches
+                ' whoever called New(sharedFolder).
+                If xs.CanDeserialize(xtr) Then
+                    Deserialize = CType(xs.Deserialize(xtr), T)
+                    xtr.Close()
+                Else
+                    ' The reader is closed on this path as well, so the file handle is released
+                    ' whether or not the content fits.
+                    xtr.Close()
+                    Deserialize = Nothing
+                End If
+            End Using
 
         End Function
 #End Region
