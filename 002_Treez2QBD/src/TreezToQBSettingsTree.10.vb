@@ -468,11 +468,14 @@ Partial Public Class TreezToQBSettingsTree
 
             'Using the DrawString method, draw each item in the combo box.
             e.DrawBackground()
-            Dim solidBrush As New SolidBrush(e.ForeColor)
-            e.Graphics.DrawString(strItemText, e.Font, solidBrush, e.Bounds)
+            Using solidBrush As New SolidBrush(e.ForeColor)
+                e.Graphics.DrawString(strItemText, e.Font, solidBrush, e.Bounds)
+            End Using
             'display tooltip when item goes deeply into the dropdown 
-            'and is "cut off" of the combo
-            ToolTip1.Show(strItemText, cmb, 2000)
+            'and is "cut off" of the combo, for the highlighted item of the open list
+            If (e.State And DrawItemState.Selected) = DrawItemState.Selected AndAlso cmb.DroppedDown Then
+                ToolTip1.Show(strItemText, cmb, 2000)
+            End If
         End If
 
     End Sub

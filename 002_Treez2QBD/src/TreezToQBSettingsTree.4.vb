@@ -139,7 +139,7 @@ Partial Public Class TreezToQBSettingsTree
 
                             Else
                                 lbQBFiles.SelectedIndex = -1
-                                btnQBDelete.Enabled = True
+                                btnQBDelete.Enabled = False
 
                                 btnQBSaveFiles.Enabled = True
                             End If

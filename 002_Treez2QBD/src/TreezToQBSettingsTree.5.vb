@@ -25,6 +25,7 @@ Partial Public Class TreezToQBSettingsTree
             If IsNothing(qbconn.CurrentQBCompanyFileName) Then
                 If lbQBFiles.SelectedIndex >= 0 Then
                     connInfo.UseCurrentOpenQBFile = False
+                    qbconn.Close()
                     qbconn = New QBSDKHelperV2.QBSDKHelper.QBConnection
                     Dim qbCompQuery2 As New QBSDKHelperV2.QBSDKHelper.CompanyQuery
                     qbComp = qbCompQuery2.GetCompany(qbconn, qbResponse)
@@ -69,7 +70,7 @@ Partial Public Class TreezToQBSettingsTree
                             End If
                         End If
                     Catch ex As Exception
-
+                        MessageBox.Show("Cannot read the open QuickBooks file." & vbLf & vbLf & ex.Message, "File Open Error")
                     End Try
                 Else
                     UpdateDeskTopScreenFields()
@@ -88,6 +89,7 @@ Partial Public Class TreezToQBSettingsTree
                 lblQBFileStatus.Refresh()
                 connInfo.UseCurrentOpenQBFile = useCurrentOpenQBFile
                 connInfo.QbFileAndPath = txtQBPathOrRealm.Text
+                qbconn.Close()
                 qbconn = New QBSDKHelperV2.QBSDKHelper.QBConnection
                 Try
                     qbconn.Open(connInfo)

@@ -94,14 +94,11 @@ Partial Public Class TreezToQBSettingsTree
             'Get All the latest appsettings. Needed for detecting the changed shared folder and saving to the new location. 
             appFolder = My.Settings.CommonDataFolder
             ' This reads the file from the folder saved before this edit, and it must run
-            ' before the next line overwrites CommonDataFolder. The fallback connections and
+            ' before CommonDataFolder is overwritten below. The fallback connections and
             ' entities below then come from the old folder's file and get written into the new
             ' folder. Reading after the overwrite would look in the new folder, which may hold
             ' no settings file yet.
             appSettings = New AppSettings(My.Settings.CommonDataFolder)
-            My.Settings.CommonDataFolder = txtSharedFolder.Text.Trim()
-            'Save the settings file.
-            My.Settings.Save()
             'Only update the Connections if they have changed.
             If qbFileInfoList Is Nothing Then
                 newAppSettings.QBFileInfoList = appSettings.QBFileInfoList
@@ -118,11 +115,15 @@ Partial Public Class TreezToQBSettingsTree
                 newAppSettings.TreezEntitySettings = entitySettingsList
             End If
             'Save the new settings to the selected file. (Full path and filename).
-            strXMLAppSettingsFullFileName = Path.Combine(txtSharedFolder.Text, My.Settings.SettingsXMLFileName)
+            strXMLAppSettingsFullFileName = Path.Combine(txtSharedFolder.Text.Trim(), My.Settings.SettingsXMLFileName)
             Try
                 'Save the New settings file. Save replaces the old version only once the new one
                 'is written.
                 newAppSettings.Save(strXMLAppSettingsFullFileName)
+                ' The folder setting moves to the new folder only once its settings file is written.
+                My.Settings.CommonDataFolder = txtSharedFolder.Text.Trim()
+                'Save the settings file.
+                My.Settings.Save()
                 'Reload the appsetings file or collection after deleting the file and saving the new version to ensure the current collection is loaded.
                 appSettings = New AppSettings(My.Settings.CommonDataFolder)
                 dataChanged = False

@@ -255,7 +255,7 @@ Partial Public Class TreezToQBSettingsTree
         End If
         'check for changes
         If entitychanged = False Then
-            If atMaxEntity = False And MessageBox.Show("Entity changes have been made. Do you want to " & actionText & "  the changes?", "Unsaved changes", MessageBoxButtons.YesNo) = DialogResult.Yes Then
+            If atMaxEntity = False AndAlso MessageBox.Show("Entity changes have been made. Do you want to " & actionText & "  the changes?", "Unsaved changes", MessageBoxButtons.YesNo) = DialogResult.Yes Then
                 ' An empty result means validation passed. Any text is shown to the user and
                 ' blocks the save.
                 Dim resultWarningText = ValidateSettings("Entity")
@@ -288,7 +288,8 @@ Partial Public Class TreezToQBSettingsTree
                     e.Cancel = True
                 End If
             Else
-                ' Declining the prompt drops the pending edits through ResetEntity without saving.
+                ' Declining the prompt, or leaving at the store limit (no prompt then), drops the
+                ' pending edits through ResetEntity without saving.
                 ResetEntity()
             End If
         End If
