@@ -218,6 +218,8 @@ Partial Public Class TreezToQBSettingsTree
 
         initializing = hold
 
+        ' The grid is set up again for each store, so its handler is taken off before it is added.
+        RemoveHandler dgvDropXref.EditingControlShowing, AddressOf dgvDropXref_EditingControlShowing
         AddHandler dgvDropXref.EditingControlShowing, AddressOf dgvDropXref_EditingControlShowing
         dgvDropXref.ClearSelection()
     End Sub
@@ -238,6 +240,9 @@ Partial Public Class TreezToQBSettingsTree
             ' OwnerDrawFixed is what makes the combo raise DrawItem. Without it Cb_DrawItem never
             ' runs and no hover tip appears.
             comboBox.DrawMode = DrawMode.OwnerDrawFixed
+            ' The grid reuses its editing combo, so the handlers of an earlier edit are taken off first.
+            RemoveHandler comboBox.DrawItem, AddressOf Cb_DrawItem
+            RemoveHandler comboBox.DropDownClosed, AddressOf Cb_DropDownClosed
             AddHandler comboBox.DrawItem, AddressOf Cb_DrawItem
             AddHandler comboBox.DropDownClosed, AddressOf Cb_DropDownClosed
         End If
@@ -308,6 +313,8 @@ Partial Public Class TreezToQBSettingsTree
 
         initializing = hold
 
+        ' The grid is set up again for each store, so its handler is taken off before it is added.
+        RemoveHandler dgvInvAdjustXref.EditingControlShowing, AddressOf dgvInvAdjustXref_EditingControlShowing
         AddHandler dgvInvAdjustXref.EditingControlShowing, AddressOf dgvInvAdjustXref_EditingControlShowing
         dgvInvAdjustXref.ClearSelection()
 
@@ -324,6 +331,9 @@ Partial Public Class TreezToQBSettingsTree
             If dgvInvAdjustXref.CurrentCell.Value IsNot Nothing Then comboBox.SelectedValue = dgvInvAdjustXref.CurrentCell.Value
 
             comboBox.DrawMode = DrawMode.OwnerDrawFixed
+            ' The grid reuses its editing combo, so the handlers of an earlier edit are taken off first.
+            RemoveHandler comboBox.DrawItem, AddressOf Cb_DrawItem
+            RemoveHandler comboBox.DropDownClosed, AddressOf Cb_DropDownClosed
             AddHandler comboBox.DrawItem, AddressOf Cb_DrawItem
             AddHandler comboBox.DropDownClosed, AddressOf Cb_DropDownClosed
         End If
@@ -412,6 +422,8 @@ Partial Public Class TreezToQBSettingsTree
 
         initializing = hold
 
+        ' The grid is set up again for each store, so its handler is taken off before it is added.
+        RemoveHandler dgvVendorXref.EditingControlShowing, AddressOf dgvVendorXref_EditingControlShowing
         AddHandler dgvVendorXref.EditingControlShowing, AddressOf dgvVendorXref_EditingControlShowing
         dgvVendorXref.ClearSelection()
 
@@ -428,6 +440,9 @@ Partial Public Class TreezToQBSettingsTree
             If dgvVendorXref.CurrentCell.Value IsNot Nothing Then comboBox.SelectedValue = dgvVendorXref.CurrentCell.Value
 
             comboBox.DrawMode = DrawMode.OwnerDrawFixed
+            ' The grid reuses its editing combo, so the handlers of an earlier edit are taken off first.
+            RemoveHandler comboBox.DrawItem, AddressOf Cb_DrawItem
+            RemoveHandler comboBox.DropDownClosed, AddressOf Cb_DropDownClosed
             AddHandler comboBox.DrawItem, AddressOf Cb_DrawItem
             AddHandler comboBox.DropDownClosed, AddressOf Cb_DropDownClosed
         End If
