@@ -206,6 +206,19 @@ Partial Public Class Main
     End Sub
 
     ''' <summary>
+    ''' Opens the store's company file and runs one category on it. A file that does not open or a
+    ''' category that throws is recorded by ProcessingError, so the caller goes on with the next store.
+    ''' </summary>
+    Private Sub ProcessStore(entity As TreezToQBClassHelper.TreezEntity, process As Action(Of TreezToQBClassHelper.TreezEntity), basicMsg As String, processName As String)
+        Try
+            OpenQBFile(entity.QBFullFileName)
+            process(entity)
+        Catch ex As Exception
+            ProcessingError(ex, basicMsg, entity, processName)
+        End Try
+    End Sub
+
+    ''' <summary>
     ''' Same flow as Process Selected, but for Sales Receipts only. A store whose file does not open
     ''' or whose processing throws is recorded by ProcessingError, and the next store still runs.
     ''' </summary>
@@ -221,12 +234,7 @@ Partial Public Class Main
         If cmbSelectLocation.SelectedIndex > processAllCount Then
             msg = "-- Sales Receipt Processing is started for Treez Store " & CType(cmbSelectLocation.SelectedItem, TreezToQBClassHelper.TreezEntity).TreezAPIStoreID.ToString & " --"
             CommonMethod.LogEntry(TreezToQBMethodHelper.logFile, msg, False)
-            Try
-                OpenQBFile(CType(cmbSelectLocation.SelectedItem, TreezToQBClassHelper.TreezEntity).QBFullFileName)
-                ProcessReceipts(CType(cmbSelectLocation.SelectedItem, TreezToQBClassHelper.TreezEntity))
-            Catch ex As Exception
-                ProcessingError(ex, "Error processing Sales Receipts", CType(cmbSelectLocation.SelectedItem, TreezToQBClassHelper.TreezEntity), "Sales Receipts")
-            End Try
+            ProcessStore(CType(cmbSelectLocation.SelectedItem, TreezToQBClassHelper.TreezEntity), AddressOf ProcessReceipts, "Error processing Sales Receipts", "Sales Receipts")
             ' In single-store mode the file is closed inside this branch. In loop mode it is
             ' closed after the loop.
             CloseQBFile()
@@ -256,12 +264,7 @@ Partial Public Class Main
                     CommonMethod.LogEntry(TreezToQBMethodHelper.logFile, msg, False)
                     ' Each eligible store opens its own file. The close happens once, after the
                     ' loop.
-                    Try
-                        OpenQBFile(CType(cmbSelectLocation.Items(i), TreezToQBClassHelper.TreezEntity).QBFullFileName)
-                        ProcessReceipts(CType(cmbSelectLocation.Items(i), TreezToQBClassHelper.TreezEntity))
-                    Catch ex As Exception
-                        ProcessingError(ex, "Error processing Sales Receipts", CType(cmbSelectLocation.Items(i), TreezToQBClassHelper.TreezEntity), "Sales Receipts")
-                    End Try
+                    ProcessStore(CType(cmbSelectLocation.Items(i), TreezToQBClassHelper.TreezEntity), AddressOf ProcessReceipts, "Error processing Sales Receipts", "Sales Receipts")
                 End If
             Next
             CloseQBFile()
@@ -311,12 +314,7 @@ Partial Public Class Main
         If cmbSelectLocation.SelectedIndex > processAllCount Then
             msg = "-- Bills Processing is started for Treez Store " & CType(cmbSelectLocation.SelectedItem, TreezToQBClassHelper.TreezEntity).TreezAPIStoreID.ToString & " --"
             CommonMethod.LogEntry(TreezToQBMethodHelper.logFile, msg, False)
-            Try
-                OpenQBFile(CType(cmbSelectLocation.SelectedItem, TreezToQBClassHelper.TreezEntity).QBFullFileName)
-                ProcessBills(CType(cmbSelectLocation.SelectedItem, TreezToQBClassHelper.TreezEntity))
-            Catch ex As Exception
-                ProcessingError(ex, "Error processing Bills", CType(cmbSelectLocation.SelectedItem, TreezToQBClassHelper.TreezEntity), "Bills")
-            End Try
+            ProcessStore(CType(cmbSelectLocation.SelectedItem, TreezToQBClassHelper.TreezEntity), AddressOf ProcessBills, "Error processing Bills", "Bills")
             CloseQBFile()
         Else
             For i As Integer = entityStart To cmbSelectLocation.Items.Count - 1
@@ -340,12 +338,7 @@ Partial Public Class Main
 
                     msg = "-- Bills Processing is started for Treez Store " & CType(cmbSelectLocation.Items(i), TreezToQBClassHelper.TreezEntity).TreezAPIStoreID.ToString & " --"
                     CommonMethod.LogEntry(TreezToQBMethodHelper.logFile, msg, False)
-                    Try
-                        OpenQBFile(CType(cmbSelectLocation.Items(i), TreezToQBClassHelper.TreezEntity).QBFullFileName)
-                        ProcessBills(CType(cmbSelectLocation.Items(i), TreezToQBClassHelper.TreezEntity))
-                    Catch ex As Exception
-                        ProcessingError(ex, "Error processing Bills", CType(cmbSelectLocation.Items(i), TreezToQBClassHelper.TreezEntity), "Bills")
-                    End Try
+                    ProcessStore(CType(cmbSelectLocation.Items(i), TreezToQBClassHelper.TreezEntity), AddressOf ProcessBills, "Error processing Bills", "Bills")
                 End If
             Next
             CloseQBFile()
@@ -396,12 +389,7 @@ Partial Public Class Main
         If cmbSelectLocation.SelectedIndex > processAllCount Then
             msg = "-- Vendor Credits Processing is started for Treez Store " & CType(cmbSelectLocation.SelectedItem, TreezToQBClassHelper.TreezEntity).TreezAPIStoreID.ToString & " --"
             CommonMethod.LogEntry(TreezToQBMethodHelper.logFile, msg, False)
-            Try
-                OpenQBFile(CType(cmbSelectLocation.SelectedItem, TreezToQBClassHelper.TreezEntity).QBFullFileName)
-                ProcessVendorCredits(CType(cmbSelectLocation.SelectedItem, TreezToQBClassHelper.TreezEntity))
-            Catch ex As Exception
-                ProcessingError(ex, "Error processing Vendor Credits", CType(cmbSelectLocation.SelectedItem, TreezToQBClassHelper.TreezEntity), "Vendor Credits")
-            End Try
+            ProcessStore(CType(cmbSelectLocation.SelectedItem, TreezToQBClassHelper.TreezEntity), AddressOf ProcessVendorCredits, "Error processing Vendor Credits", "Vendor Credits")
             CloseQBFile()
         Else
             For i As Integer = entityStart To cmbSelectLocation.Items.Count - 1
@@ -425,12 +413,7 @@ Partial Public Class Main
 
                     msg = "-- Vendor Credits Processing is started for Treez Store " & CType(cmbSelectLocation.Items(i), TreezToQBClassHelper.TreezEntity).TreezAPIStoreID.ToString & " --"
                     CommonMethod.LogEntry(TreezToQBMethodHelper.logFile, msg, False)
-                    Try
-                        OpenQBFile(CType(cmbSelectLocation.Items(i), TreezToQBClassHelper.TreezEntity).QBFullFileName)
-                        ProcessVendorCredits(CType(cmbSelectLocation.Items(i), TreezToQBClassHelper.TreezEntity))
-                    Catch ex As Exception
-                        ProcessingError(ex, "Error processing Vendor Credits", CType(cmbSelectLocation.Items(i), TreezToQBClassHelper.TreezEntity), "Vendor Credits")
-                    End Try
+                    ProcessStore(CType(cmbSelectLocation.Items(i), TreezToQBClassHelper.TreezEntity), AddressOf ProcessVendorCredits, "Error processing Vendor Credits", "Vendor Credits")
                 End If
             Next
             CloseQBFile()
@@ -488,12 +471,7 @@ Partial Public Class Main
         If cmbSelectLocation.SelectedIndex > processAllCount Then
             msg = "-- Cash Drop Processing is started for Treez Store " & CType(cmbSelectLocation.SelectedItem, TreezToQBClassHelper.TreezEntity).TreezAPIStoreID.ToString & " --"
             CommonMethod.LogEntry(TreezToQBMethodHelper.logFile, msg, False)
-            Try
-                OpenQBFile(CType(cmbSelectLocation.SelectedItem, TreezToQBClassHelper.TreezEntity).QBFullFileName)
-                ProcessCashMovements(CType(cmbSelectLocation.SelectedItem, TreezToQBClassHelper.TreezEntity))
-            Catch ex As Exception
-                ProcessingError(ex, "Error processing Cash Movements", CType(cmbSelectLocation.SelectedItem, TreezToQBClassHelper.TreezEntity), "Cash Movement")
-            End Try
+            ProcessStore(CType(cmbSelectLocation.SelectedItem, TreezToQBClassHelper.TreezEntity), AddressOf ProcessCashMovements, "Error processing Cash Movements", "Cash Movement")
             CloseQBFile()
         Else
             For i As Integer = entityStart To cmbSelectLocation.Items.Count - 1
@@ -517,12 +495,7 @@ Partial Public Class Main
 
                     msg = "-- Cash Drop Processing is started for Treez Store " & CType(cmbSelectLocation.Items(i), TreezToQBClassHelper.TreezEntity).TreezAPIStoreID.ToString & " --"
                     CommonMethod.LogEntry(TreezToQBMethodHelper.logFile, msg, False)
-                    Try
-                        OpenQBFile(CType(cmbSelectLocation.Items(i), TreezToQBClassHelper.TreezEntity).QBFullFileName)
-                        ProcessCashMovements(CType(cmbSelectLocation.Items(i), TreezToQBClassHelper.TreezEntity))
-                    Catch ex As Exception
-                        ProcessingError(ex, "Error processing Cash Movements", CType(cmbSelectLocation.Items(i), TreezToQBClassHelper.TreezEntity), "Cash Movement")
-                    End Try
+                    ProcessStore(CType(cmbSelectLocation.Items(i), TreezToQBClassHelper.TreezEntity), AddressOf ProcessCashMovements, "Error processing Cash Movements", "Cash Movement")
 
                 End If
             Next
@@ -570,12 +543,7 @@ Partial Public Class Main
         If cmbSelectLocation.SelectedIndex > processAllCount Then
             msg = "-- Inventory Adjustments Processing is started for Treez Store " & CType(cmbSelectLocation.SelectedItem, TreezToQBClassHelper.TreezEntity).TreezAPIStoreID.ToString & " --"
             CommonMethod.LogEntry(TreezToQBMethodHelper.logFile, msg, False)
-            Try
-                OpenQBFile(CType(cmbSelectLocation.SelectedItem, TreezToQBClassHelper.TreezEntity).QBFullFileName)
-                ProcessInventoryAdjustments(CType(cmbSelectLocation.SelectedItem, TreezToQBClassHelper.TreezEntity))
-            Catch ex As Exception
-                ProcessingError(ex, "Error processing Inventory Adjustments", CType(cmbSelectLocation.SelectedItem, TreezToQBClassHelper.TreezEntity), "Inv Adjustments")
-            End Try
+            ProcessStore(CType(cmbSelectLocation.SelectedItem, TreezToQBClassHelper.TreezEntity), AddressOf ProcessInventoryAdjustments, "Error processing Inventory Adjustments", "Inv Adjustments")
             CloseQBFile()
         Else
             For i As Integer = entityStart To cmbSelectLocation.Items.Count - 1
@@ -599,12 +567,7 @@ Partial Public Class Main
 
                     msg = "-- Inventory Adjustments Processing is started for Treez Store " & CType(cmbSelectLocation.Items(i), TreezToQBClassHelper.TreezEntity).TreezAPIStoreID.ToString & " --"
                     CommonMethod.LogEntry(TreezToQBMethodHelper.logFile, msg, False)
-                    Try
-                        OpenQBFile(CType(cmbSelectLocation.Items(i), TreezToQBClassHelper.TreezEntity).QBFullFileName)
-                        ProcessInventoryAdjustments(CType(cmbSelectLocation.Items(i), TreezToQBClassHelper.TreezEntity))
-                    Catch ex As Exception
-                        ProcessingError(ex, "Error processing Inventory Adjustments", CType(cmbSelectLocation.Items(i), TreezToQBClassHelper.TreezEntity), "Inv Adjustments")
-                    End Try
+                    ProcessStore(CType(cmbSelectLocation.Items(i), TreezToQBClassHelper.TreezEntity), AddressOf ProcessInventoryAdjustments, "Error processing Inventory Adjustments", "Inv Adjustments")
                 End If
             Next
             CloseQBFile()
