@@ -134,7 +134,8 @@ Public Class ExcelHelperTests
 
 	''' <summary>
 	''' Close closes the workbook, saved or not, and quits Excel; Open afterwards starts Excel again. Cancelling OpenFrom
-	''' closes the workbook that was open.
+	''' closes the workbook that was open, and so does an Open that fails after New's blank workbook, as the summary
+	''' spreadsheet opens the day's workbook.
 	''' </summary>
 	<Fact>
 	Public Sub Close_QuitsExcel_OpenAfterCloseStartsItAgain_CancelledOpenFromCloses()
@@ -153,6 +154,14 @@ Public Class ExcelHelperTests
 		excel = exApp.xlApp
 		Run.AnswerDialogs(Sub() exApp.OpenFrom(folder), Sub(dialog) dialog.DialogResult = DialogResult.Cancel)
 		Assert.Equal("OpenFrom cancelled", exApp.Message)
+		Assert.Throws(Of Runtime.InteropServices.COMException)(Sub() excel.Workbooks.Add())
+
+		Dim corruptFile As String = Path.Combine(folder, "Processing.xlsx")
+		File.WriteAllText(corruptFile, "not a workbook")
+		exApp = New ZALROVIOExcel
+		excel = exApp.xlApp
+		exApp.Open(corruptFile, True)
+		Assert.False(exApp.Success)
 		Assert.Throws(Of Runtime.InteropServices.COMException)(Sub() excel.Workbooks.Add())
 	End Sub
 

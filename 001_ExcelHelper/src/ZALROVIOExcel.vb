@@ -163,6 +163,8 @@ Public Class ZALROVIOExcel
 
 		If Success = False Then
 			If xlApp IsNot Nothing AndAlso xlWorkBook Is Nothing Then xlApp.Quit()
+			' A workbook still held, such as the blank one of New, is closed unsaved and Excel quits with it.
+			If xlWorkBook IsNot Nothing Then Close()
 			xlApp = Nothing
 			xlWorkBook = Nothing
 			xlWorkSheet = Nothing
