@@ -405,18 +405,12 @@ Partial Public Class Main
             entityStart -= 1
         End If
 
-        If includeAutoProcess Then
+        ' The count here already includes the "process all" entry when it was added, so with a
+        ' single real entity the automated entry is left out too.
+        If includeAutoProcess AndAlso treezEntityList.Count > 1 Then
             treezEntity1 = New TreezToQBClassHelper.TreezEntity
             treezEntity1.EntityName = processAutomatedVerbiage
-
-            ' The count here already includes the "process all" entry when it was added. With a
-            ' single real entity the automated entry is left out too, and the counters move again.
-            If treezEntityList.Count > 1 Then
-                treezEntityList.Insert(0, treezEntity1)
-            Else
-                processAllCount -= 1
-                entityStart -= 1
-            End If
+            treezEntityList.Insert(0, treezEntity1)
         Else
             ' The automated entry is left out, so the counters move one slot earlier.
             processAllCount -= 1
