@@ -7,7 +7,7 @@ set -euo pipefail
 cd "$(dirname "$0")/.."
 PORT=${PORT:-18765}
 dotnet build Treez2QBD.sln -nologo -v q
-out=002_Treez2QBD/src/bin/Debug/net48
+out=Treez2QBD/bin/Debug/net48
 ws=stubs/WebService/bin/Debug/net48
 mono "$ws/WebService.exe" "$PORT" "$ws/Data" &
 trap 'kill $! 2>/dev/null' EXIT
