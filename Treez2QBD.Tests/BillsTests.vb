@@ -5,7 +5,7 @@ Imports Newtonsoft.Json.Linq
 Imports Treez2QBD.TreezToQBClassHelper
 
 ''' <summary>
-''' Process Bills and Process Vendor Credits (Main.8.vb, Main.9.vb) behind the licence check: bills and vendor credits
+''' Process Bills and Process Vendor Credits (Main.Bills.vb, Main.VendorCredits.vb) behind the licence check: bills and vendor credits
 ''' in the sample company file, checked against the purchase orders and returns of the Treez sample data.
 ''' </summary>
 Public Class BillsTests

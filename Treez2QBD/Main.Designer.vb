@@ -616,4 +616,55 @@ Partial Class Main
         PerformLayout()
     End Sub
 
+    Friend WithEvents AppMenuStrip As MenuStrip
+    Friend WithEvents menuFile As ToolStripMenuItem
+    Friend WithEvents menuFileSettingsTree As ToolStripMenuItem
+    Friend WithEvents menuFileExit As ToolStripMenuItem
+    Friend WithEvents HelpToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents HelpAboutMenuItem As ToolStripMenuItem
+    Friend WithEvents btnExit As Button
+    Friend WithEvents lblStatus As Label
+    Friend WithEvents panSelection As Panel
+    Friend WithEvents cmbSelectLocation As ComboBox
+    Friend WithEvents btnProcessReceipts As Button
+    Friend WithEvents lblQBFileStatus As Label
+    Friend WithEvents btnProcessBills As Button
+    Friend WithEvents btnCashDrop As Button
+    Friend WithEvents lblDropProcessed As Label
+    Friend WithEvents lblBillsProcessed As Label
+    Friend WithEvents lblReceiptsProcessed As Label
+    Friend WithEvents lblLastProcessed As Label
+    Friend WithEvents lblVendorCreditsProcessed As Label
+    Friend WithEvents btnProcessVendorCredits As Button
+    Friend WithEvents lblInvAdjustmentProcessed As Label
+    Friend WithEvents btnInvAdjustment As Button
+    Friend WithEvents btnProcessSelected As Button
+    Friend WithEvents cbProcessSelected As CheckBox
+    Friend WithEvents cbInvAdjustment As CheckBox
+    Friend WithEvents cbCashDrop As CheckBox
+    Friend WithEvents cbProcessVendorCredits As CheckBox
+    Friend WithEvents cbProcessBills As CheckBox
+    Friend WithEvents cbProcessReceipts As CheckBox
+    Friend WithEvents dtStartInvAdjustment As DateTimePicker
+    Friend WithEvents dtStartCashDrop As DateTimePicker
+    Friend WithEvents dtStartVendorCredits As DateTimePicker
+    Friend WithEvents dtStartBills As DateTimePicker
+    Friend WithEvents lblSelectDates As Label
+    Friend WithEvents dtStartReceipts As DateTimePicker
+    Friend WithEvents HelpReleaseNoteMenuItem As ToolStripMenuItem
+    Friend WithEvents cbSelectDates As CheckBox
+    Friend WithEvents HelpViewLogsMenuItem As ToolStripMenuItem
+    Friend WithEvents dtEndReceipts As DateTimePicker
+    Friend WithEvents lblStartDate As Label
+    Friend WithEvents dtEndInvAdjustment As DateTimePicker
+    Friend WithEvents dtEndCashDrop As DateTimePicker
+    Friend WithEvents dtEndVendorCredits As DateTimePicker
+    Friend WithEvents dtEndBills As DateTimePicker
+    Friend WithEvents lblEndDate As Label
+    Friend WithEvents lblProcessSummary As Label
+    Friend WithEvents dgvSummary As DataGridView
+    Friend WithEvents SaveFileDialog1 As SaveFileDialog
+    Friend WithEvents lblProcessErrorSummary As Label
+    Friend WithEvents dgvSummaryError As DataGridView
+    Friend WithEvents lnkViewLogs As LinkLabel
 End Class

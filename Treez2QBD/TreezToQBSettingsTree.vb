@@ -164,4 +164,18 @@ Partial Public Class TreezToQBSettingsTree
     ''' ArgumentOutOfRangeException.
     ''' </summary>
     Private defaultProcessDate As Date
+
+#Region "Cash Drop Controls"
+
+
+#End Region
+
+#Region "Inventory Adjustment Controls"
+
+#End Region
+
+#Region "Treez API"
+
+#End Region
+
 End Class

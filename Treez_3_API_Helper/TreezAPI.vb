@@ -3,7 +3,7 @@
 ''' an HTTP GET of {domain}/treez/{resource}?store={id}&amp;... answered with JSON; the sandbox flag travels as
 ''' sandbox=true. No Treez credentials are passed: the web service holds them per store. A non-success answer throws
 ''' with the service's message (callers catch per day); only isValidTreezAPIConnection turns an unknown store (404)
-''' into False. The data classes are in TreezAPI.2.vb.
+''' into False. The data classes are in TreezAPI.Data.vb.
 ''' </summary>
 Public Class TreezAPI
 
