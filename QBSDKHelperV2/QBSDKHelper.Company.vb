@@ -75,24 +75,4 @@ Partial Public Class QBSDKHelper
     End Class
 #End Region
 
-#Region "Types the program imports but does not use"
-    Public Class CustomerJob
-        Public Property ListID As String
-        Public Property FullName As String
-    End Class
-
-    Public Class Item
-        Public Property ListID As String
-        Public Property FullyQualifiedName As String
-    End Class
-
-    Public Class Receipt
-        Public Property TxnID As String
-    End Class
-
-    Public Class SalesOrder
-        Public Property TxnID As String
-    End Class
-#End Region
-
 End Class

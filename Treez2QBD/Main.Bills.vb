@@ -1,13 +1,10 @@
 Imports System.IO
 Imports System.Management
 Imports System.Security.Cryptography
-Imports ACSIEncryption
 Imports APIHelper
 Imports ExcelHelper
 Imports QBSDKHelperV2
 Imports Treez_3_API_Helper
-Imports TreezToQBClassHelper
-Imports TreezToQBMethodHelper
 
 Partial Public Class Main
     Inherits Form

@@ -4,10 +4,6 @@ Imports APIHelper
 Imports ExcelHelper
 Imports QBSDKHelperV2
 Imports QBSDKHelperV2.QBSDKHelper
-Imports QBSDKHelperV2.QBSDKHelper.CustomerJob
-Imports QBSDKHelperV2.QBSDKHelper.Item
-Imports QBSDKHelperV2.QBSDKHelper.Receipt
-Imports QBSDKHelperV2.QBSDKHelper.SalesOrder
 Imports QBSDKHelperV2.QBSDKHelper.SalesReceipt
 
 Partial Public Class Main

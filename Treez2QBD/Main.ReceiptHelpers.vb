@@ -3,7 +3,6 @@ Imports ZALROVIOEncryption
 Imports ApplicationUpdater
 Imports Microsoft.VisualBasic.ApplicationServices
 Imports QBSDKHelperV2.QBSDKHelper
-Imports Treez2QBD.APIHelper.TreezManager
 Imports Treez_3_API_Helper.TreezAPI
 Imports Treez_3_API_Helper.TreezAPI.StoreAPI.Transactions
 Imports Treez_3_API_Helper.TreezAPI.StoreAPI.Payments

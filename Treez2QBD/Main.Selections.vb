@@ -6,9 +6,6 @@ Imports APIHelper
 Imports ApplicationUpdater
 Imports ExcelHelper
 Imports QBSDKHelperV2
-Imports Treez3APIHelper
-Imports TreezToQBClassHelper
-Imports TreezToQBMethodHelper
 
 Partial Public Class Main
     Inherits System.Windows.Forms.Form

@@ -8,9 +8,6 @@ Imports APIHelper
 Imports APIHelper.CheckinClass
 Imports CommonClass
 Imports ExcelHelper
-Imports QBIntegration
-Imports TreezPayload
-Imports TreezToQBClassHelper
 Imports Treez_3_API_Helper
 Imports Treez_3_API_Helper.JsonDataStructure
 

@@ -4,8 +4,6 @@ Imports ApplicationUpdater
 Imports CommonClass
 Imports ExcelHelper
 Imports QBSDKHelperV2
-Imports Treez3APIHelper
-Imports TreezToQBClassHelper
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Public Class Main
     Inherits System.Windows.Forms.Form

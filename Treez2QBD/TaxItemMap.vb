@@ -1,6 +1,5 @@
 Imports Treez_3_API_Helper
 Imports QBSDKHelperV2
-Imports TreezToQBClassHelper
 Public Class TaxItemMap
     Private parentAppSettings As TreezToQBSettingsTree
     Dim treezTaxItemXRefList As List(Of TreezXref)

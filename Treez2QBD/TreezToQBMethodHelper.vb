@@ -4,8 +4,6 @@ Imports System.IO
 Imports System.Management
 Imports System.Xml.Serialization
 Imports APIHelper.CheckinClass
-Imports System.Text.Json
-Imports System.Text.Json.Serialization
 Imports QBSDKHelperV2.QBSDKHelper
 
 

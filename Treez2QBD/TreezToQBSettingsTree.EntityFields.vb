@@ -2,9 +2,6 @@ Imports Treez2QBD.TreezToQBClassHelper
 Imports System.Xml.Schema
 Imports System.Windows.Forms.VisualStyles.VisualStyleElement.Button
 Imports Treez2QBD.TreezToQBMethodHelper
-Imports Invoice
-Imports Treez2QBD.TreezToQBS2SFormHelper
-Imports Treez2QBD.TreezToQBClassHelper.TreezCheckinDetailed
 
 Partial Public Class TreezToQBSettingsTree
     Inherits System.Windows.Forms.Form

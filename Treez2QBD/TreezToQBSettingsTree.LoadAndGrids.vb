@@ -1,6 +1,5 @@
 Imports QBSDKHelperV2
 Imports APIHelper
-Imports TreezToQBClassHelper
 Imports System.Security.Cryptography
 Imports System.Windows.Forms.Design
 Imports System.Configuration

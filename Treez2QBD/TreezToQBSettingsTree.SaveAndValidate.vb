@@ -1,6 +1,4 @@
 Imports System.IO
-Imports TreezToQBClassHelper
-Imports TreezToQBMethodHelper
 
 Partial Public Class TreezToQBSettingsTree
     Inherits Form
