@@ -178,7 +178,6 @@ Public Class ZALROVIOExcel
 		ExtendedMessage = ""
 
 		Dim dialogFile As New OpenFileDialog
-		Dim msgText As String = ""
 
 		If String.IsNullOrEmpty(defaultFolder) Then
 			defaultFolder = My.Computer.FileSystem.SpecialDirectories.MyDocuments
@@ -311,7 +310,6 @@ Public Class ZALROVIOExcel
 		Dim fileNameExc As String = Path.GetFileNameWithoutExtension(defaultFullFileName)
 
 		Dim dialogFile As New SaveFileDialog
-		Dim msgText As String = ""
 
 		'	Populate dialog
 		dialogFile.Title = "Save File"
@@ -343,7 +341,6 @@ Public Class ZALROVIOExcel
 			Try
 				xlWorkBook.Close(False)
 			Catch ex As Exception
-				Dim i As Integer = 1
 			Finally
 				xlApp.Quit()
 			End Try
@@ -409,9 +406,7 @@ Public Class ZALROVIOExcel
 	Public Function LastRow() As Integer
 
 		' Throws exception if sheet is empty
-		Dim result As Integer = _xlWorkSheet.UsedRange.Rows.Count
-
-		Return result
+		Return _xlWorkSheet.UsedRange.Rows.Count
 	End Function
 
 	Public Enum SheetPosition
@@ -844,7 +839,6 @@ Public Class ZALROVIOExcel
 
 		Try
 			If colIdx > 0 Then
-				Dim lastValue As String = ""
 				Dim lastRowIdx As Integer = xlWorkSheet.UsedRange.Rows.Count
 				Dim colVal As String
 				' Reads from the row after headerRow up to the UsedRange row count. Empty cells
@@ -874,7 +868,6 @@ Public Class ZALROVIOExcel
 
 		Try
 			If colIdx > 0 Then
-				Dim lastValue As String = ""
 				Dim lastRowIdx As Integer = xlWorkSheet.UsedRange.Rows.Count
 				Dim colVal As String
 				For i = headerRow + 1 To lastRowIdx
