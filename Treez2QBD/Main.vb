@@ -33,7 +33,7 @@ Partial Public Class Main
     Friend WithEvents dtProcessThruDate As DateTimePicker
     Friend WithEvents menuFileChangeUser As ToolStripMenuItem
 
-#Region "Class ErrorItem"
+#Region "Form Variables"
     Dim errorList As List(Of ErrorItem)
     Dim errorSpreadsheet As String
     Dim summaryList As SummaryList
