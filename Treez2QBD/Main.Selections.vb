@@ -43,7 +43,7 @@ Partial Public Class Main
 
     End Sub
 
-    Private Sub cbSelectDate_CheckedChanged(sender As Object, e As EventArgs) Handles cbSelectDates.CheckedChanged
+    Private Sub cbSelectDates_CheckedChanged(sender As Object, e As EventArgs) Handles cbSelectDates.CheckedChanged
         If cbSelectDates.Checked = True Then
             'enable selected date fields
             dtStartReceipts.Visible = True
@@ -131,7 +131,7 @@ Partial Public Class Main
 
     End Sub
 
-    Private Sub cmbSelectQBFile_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cmbSelectLocation.SelectedIndexChanged
+    Private Sub cmbSelectLocation_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cmbSelectLocation.SelectedIndexChanged
         ' Selection changes raised while the form is still loading its locations are ignored.
         If initializing Then
             'do not want menu selection event to execute if the application is initializing
