@@ -389,13 +389,13 @@ Partial Public Class Main
             Next
         End If
 
-        Dim treezEntity1 As New TreezToQBClassHelper.TreezEntity
-        treezEntity1.EntityName = processAllVerbiage
+        Dim specialEntry As New TreezToQBClassHelper.TreezEntity
+        specialEntry.EntityName = processAllVerbiage
 
         ' "Process all" is offered only when there are at least two real entities. When it is left
         ' out, the real entities sit one slot earlier, so both counters drop by one.
         If treezEntityList.Count > 1 Then
-            treezEntityList.Insert(0, treezEntity1)
+            treezEntityList.Insert(0, specialEntry)
         Else
             processAllCount -= 1
             entityStart -= 1
@@ -404,21 +404,21 @@ Partial Public Class Main
         ' The count here already includes the "process all" entry when it was added, so with a
         ' single real entity the automated entry is left out too.
         If includeAutoProcess AndAlso treezEntityList.Count > 1 Then
-            treezEntity1 = New TreezToQBClassHelper.TreezEntity
-            treezEntity1.EntityName = processAutomatedVerbiage
-            treezEntityList.Insert(0, treezEntity1)
+            specialEntry = New TreezToQBClassHelper.TreezEntity
+            specialEntry.EntityName = processAutomatedVerbiage
+            treezEntityList.Insert(0, specialEntry)
         Else
             ' The automated entry is left out, so the counters move one slot earlier.
             processAllCount -= 1
             entityStart -= 1
         End If
 
-        treezEntity1 = New TreezToQBClassHelper.TreezEntity
-        treezEntity1.EntityName = "<Select Entity>"
+        specialEntry = New TreezToQBClassHelper.TreezEntity
+        specialEntry.EntityName = "<Select Entity>"
 
         ' The placeholder always ends up at index 0. SetButtonAndDate treats index 0 as "nothing
         ' selected".
-        treezEntityList.Insert(0, treezEntity1)
+        treezEntityList.Insert(0, specialEntry)
 
         ' DisplayMember and ValueMember are set before DataSource, so binding happens once with
         ' the right members.

@@ -22,9 +22,9 @@ Partial Public Class Main
             ' case-sensitively.
             openLogFileDialog.Filter = "All Logs and Summaries|*.log; *.Log; *.xlsx|All Logs|*.log; *.Log|All Summaries|*.xlsx|Error Logs and Summaries|*Error*.log; *Error*.Log; *Error*.xlsx"
 
-            Dim logFileDialog As DialogResult = openLogFileDialog.ShowDialog()
+            Dim logDialogResult As DialogResult = openLogFileDialog.ShowDialog()
 
-            If logFileDialog = DialogResult.OK Then
+            If logDialogResult = DialogResult.OK Then
                 If openLogFileDialog.CheckFileExists = True And openLogFileDialog.CheckPathExists = True Then
                     Dim logProcess As New Process
                     logProcess.StartInfo = New ProcessStartInfo(openLogFileDialog.FileName)

@@ -32,16 +32,16 @@ Partial Public Class Main
             ' look up the account Name
             Dim acctName As String = ""
 
-            Dim accts1 As New List(Of QBSDKHelperV2.QBSDKHelper.Account)
-            Dim accts2 As New List(Of String)
+            Dim accountList As New List(Of QBSDKHelperV2.QBSDKHelper.Account)
+            Dim accountIdList As New List(Of String)
             ' An empty ID leaves the filter list empty.
-            If Not String.IsNullOrEmpty(accountID) Then accts2.Add(accountID)
+            If Not String.IsNullOrEmpty(accountID) Then accountIdList.Add(accountID)
             Try
-                accts1 = GetAccountList(QBSDKHelperV2.QBSDKHelper.ActiveStatus.All, Nothing, accts2, Nothing)
+                accountList = GetAccountList(QBSDKHelperV2.QBSDKHelper.ActiveStatus.All, Nothing, accountIdList, Nothing)
                 ' The QB name is taken only when exactly one account matches; otherwise it stays
                 ' blank.
-                If accts1.Count = 1 Then
-                    acctName = accts1(0).FullName
+                If accountList.Count = 1 Then
+                    acctName = accountList(0).FullName
                 End If
             Catch ex As Exception
                 msg = "Exception error looking up Account ListID '" & accountID & "'. See logs for more information."
