@@ -38,7 +38,7 @@ Partial Public Class Main
         Catch ex As Exception
             ' The stack trace is shown to the user along with the message, and the dialog is
             ' simply dismissed; nothing is logged here.
-            MessageBox.Show("Exception when attempting to access the Log files" & vbLf & vbLf & "Message: " & ex.Message & vbLf & vbLf & "Stack Trace: " & ex.StackTrace.ToString, "Log FIles Error", MessageBoxButtons.OK)
+            MessageBox.Show("Exception when attempting to access the Log files" & vbLf & vbLf & "Message: " & ex.Message & vbLf & vbLf & "Stack Trace: " & ex.StackTrace, "Log FIles Error", MessageBoxButtons.OK)
         End Try
 
     End Sub
