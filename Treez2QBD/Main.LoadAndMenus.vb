@@ -23,7 +23,6 @@ Partial Public Class Main
             End If
 
             ' Check for command line arguments. Set Defaults
-            Dim cmdSwitches As Integer = 0
 
             ' Switches are matched without regard to case. Unknown arguments are ignored.
             For Each Arg As String In My.Application.CommandLineArgs

@@ -116,9 +116,6 @@ Partial Public Class Main
 
                 exApp.ActiveSheet(excelSheetName, True)
 
-                'Need the default value type for the optional parameters
-                Dim opt As Object = System.Reflection.Missing.Value
-
                 ' write the version number # and user
                 exApp.xlWorkSheet.Cells(1, 1) = "Version"
                 exApp.xlWorkSheet.Cells(1, 2) = My.Application.Info.Version.ToString
