@@ -21,7 +21,6 @@ Partial Public Class Main
             dgvSummary.Visible = False
             lblProcessSummary.Visible = False
             Dim addedSalesReceipt As QBSDKHelper.SalesReceipt = Nothing
-            Dim paymentData As TreezAPI.Payment = Nothing
 
             Dim firstProcessDate As DateTime
             Dim lastProcessDate As DateTime
@@ -41,7 +40,6 @@ Partial Public Class Main
             Dim totalTreezSales As Double = 0.0
             Dim cogsTotal As Double = 0.0
             Dim totalPayments As Double = 0.0
-            Dim addedGroupItem As Boolean = False
             Dim productGroupby As Integer
             Dim productGroupType As String
             Dim breakoutMedicalByName As String
@@ -126,7 +124,6 @@ Partial Public Class Main
                             ' A fresh list each day keeps one day's costs out of another day's
                             ' journal entry.
                             default_CostItems = New List(Of InvoiceItemTypeSummary)
-                            paymentData = Nothing
                             totalPayments = 0.0
 
                             msg = "Processing " & .EntityName & " Sales Receipt for " & firstProcessDate.ToShortDateString
@@ -201,8 +198,6 @@ Partial Public Class Main
 
                                 ' retVal is per day; only an unmapped product type clears it.
                                 retVal = True
-                                Dim demoOverride As String = demoLocation
-                                If String.IsNullOrEmpty(demoOverride) Then demoOverride = .TreezLocation
                                 Dim showReturns As Boolean = False
                                 ' An unset ShowReturn is passed to the ticket request as False.
                                 If .ShowReturn IsNot Nothing Then showReturns = .ShowReturn.Value
@@ -779,7 +774,6 @@ Partial Public Class Main
 
                                         Dim paymenttypeData As New List(Of TreezAPI.PayTypePayment)
                                         Dim giftcardData As New List(Of TreezAPI.PayTypePayment)
-                                        Dim todayDepositCutoffDateTime As DateTime = firstProcessDate
                                         Dim totalPayoutAmount As Decimal = 0
 
                                         ' Payment rows are fetched per mapped payment type, using
@@ -1439,7 +1433,6 @@ Partial Public Class Main
                                             ' or already existed. The query filters by date only;
                                             ' the class match below picks this entity's memos. An
                                             ' existing match counts as done.
-                                            Dim creditMemoListExists As Boolean = False
                                             Dim paymentTypeCreditMemoRecord As Integer = 0
                                             Dim queryCreditMemo As QBSDKHelper.CreditMemoQuery
                                             queryCreditMemo = New QBSDKHelper.CreditMemoQuery
@@ -1450,7 +1443,6 @@ Partial Public Class Main
                                             If creditMemoList.Count > 0 Then
                                                 For Each existingCreditMemo In creditMemoList
                                                     If existingCreditMemo.ClassRef.ListID = checkForClassID Then
-                                                        creditMemoListExists = True
                                                         creditMemoAdded = True
                                                         Exit For
                                                     End If
@@ -1622,8 +1614,6 @@ Partial Public Class Main
                                                 ' journalEntryAdded then stays False and the day is
                                                 ' not saved.
                                                 If consolidateCOGS.Count > 0 Then
-                                                    Dim cogsAddedOK As Boolean = True
-                                                    Dim cogsJESynced As Boolean = False
                                                     Dim addedJournalEntry As New QBSDKHelper.JournalEntry
                                                     ' The entry takes the receipt's date, which is the
                                                     ' date the existing-entry query searches on.
