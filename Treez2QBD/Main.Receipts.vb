@@ -24,7 +24,7 @@ Partial Public Class Main
 
             Dim firstProcessDate As DateTime
             Dim lastProcessDate As DateTime
-            Dim retVal As Boolean = True
+            Dim salesItemsValid As Boolean = True
             Dim salesReceiptAdded As Boolean = True
             Dim receiptAdded As Boolean = False
             Dim creditMemoAdded As Boolean = False
@@ -196,8 +196,8 @@ Partial Public Class Main
                                     summaryList.Add(CType(cmbSelectLocation.SelectedItem, TreezEntity).EntityName, CType(cmbSelectLocation.SelectedItem, TreezEntity).TreezAPIStoreID.Value.ToString, "Sales Receipts", firstProcessDate, msg)
                                 End If
 
-                                ' retVal is per day; only an unmapped product type clears it.
-                                retVal = True
+                                ' salesItemsValid is per day; only an unmapped product type clears it.
+                                salesItemsValid = True
                                 Dim showReturns As Boolean = False
                                 ' An unset ShowReturn is passed to the ticket request as False.
                                 If .ShowReturn IsNot Nothing Then showReturns = .ShowReturn.Value
@@ -370,7 +370,7 @@ Partial Public Class Main
                                         ' continues, so every unmapped product type gets its own
                                         ' error entry before the receipt is dropped.
                                         If qbconn.isListItemValid(newItemFullName, "Item") = False Then
-                                            retVal = False
+                                            salesItemsValid = False
                                             salesReceiptAdded = False
                                             CommonMethod.LogEntry(logErrorFile, .EntityName & " Sales Receipt for " &
                                                                   firstProcessDate.ToShortDateString, True)
@@ -515,7 +515,7 @@ Partial Public Class Main
                                     ' remaining work for the day sits in the Else below, including
                                     ' payments, credit memos and the journal entry, so none of it
                                     ' runs.
-                                    If Not retVal Then
+                                    If Not salesItemsValid Then
                                         CommonMethod.LogEntry(logErrorFile, .EntityName & " Sales Receipt for " &
                                                               firstProcessDate.ToShortDateString, True)
                                         msg = "No valid sales items from Treez. Sales Receipt was not created."
@@ -1042,7 +1042,7 @@ Partial Public Class Main
                                             totalTreezSales = totalTreezSales + salesReceiptTipsLineCustomer.Rate
                                         End If
 
-                                        Dim taxesAdded As Boolean = False
+                                        Dim taxLineFailed As Boolean = False
 
                                         ' Taxes
                                         TreezAPI = New TreezAPI(isTreez3Sandbox, webServiceDomain)
@@ -1078,37 +1078,37 @@ Partial Public Class Main
                                                             ' arms-length part flagged by the last AddTaxLine
                                                             ' argument.
                                                             If exciseALTax AndAlso findExciseALXref.QBListID = .QBExciseALTaxItemID Then
-                                                                Dim ExciseTaxAddedOK As String =
+                                                                Dim exciseTaxLineError As String =
                                                                     AddTaxLine(.TaxItemXref, taxRecord, addedSalesReceipt.TxnDate.Value,
                                                                                Math.Round(taxRecord.Tax_Charged.Value, 2), receiptTotal,
                                                                                totalTreezSales,
                                                                                addedSalesReceiptLineItem, entity, firstProcessDate, False)
-                                                                If Not String.IsNullOrEmpty(ExciseTaxAddedOK) Then
-                                                                    taxesAdded = True
+                                                                If Not String.IsNullOrEmpty(exciseTaxLineError) Then
+                                                                    taxLineFailed = True
                                                                     salesReceiptAdded = False
                                                                 End If
                                                             Else
                                                                 If Not Math.Round(exciseTaxALTotal, 2) = 0 Then
                                                                     Dim exciseALTaxLine As Boolean = True
-                                                                    Dim ExciseTaxAddedOK As String =
+                                                                    Dim exciseTaxLineError As String =
                                                                         AddTaxLine(.TaxItemXref, taxRecord, addedSalesReceipt.TxnDate.Value,
                                                                                    Math.Round(exciseTaxALTotal, 2), receiptTotal,
                                                                                    totalTreezSales,
                                                                                    addedSalesReceiptLineItem, entity, firstProcessDate, exciseALTaxLine)
-                                                                    If Not String.IsNullOrEmpty(ExciseTaxAddedOK) Then
-                                                                        taxesAdded = True
+                                                                    If Not String.IsNullOrEmpty(exciseTaxLineError) Then
+                                                                        taxLineFailed = True
                                                                         salesReceiptAdded = False
                                                                     End If
                                                                 End If
 
                                                                 If Not Math.Round(exciseTaxTotal, 2) = 0 Then
-                                                                    Dim ExciseTaxAddedOK As String =
+                                                                    Dim exciseTaxLineError As String =
                                                                         AddTaxLine(.TaxItemXref, taxRecord, addedSalesReceipt.TxnDate.Value,
                                                                                    Math.Round(exciseTaxTotal, 2), receiptTotal,
                                                                                    totalTreezSales,
                                                                                    addedSalesReceiptLineItem, entity, firstProcessDate, False)
-                                                                    If Not String.IsNullOrEmpty(ExciseTaxAddedOK) Then
-                                                                        taxesAdded = True
+                                                                    If Not String.IsNullOrEmpty(exciseTaxLineError) Then
+                                                                        taxLineFailed = True
                                                                         salesReceiptAdded = False
                                                                     End If
                                                                 End If
@@ -1117,20 +1117,20 @@ Partial Public Class Main
                                                         Continue For
                                                     End If
 
-                                                    Dim taxesAddedOK As String =
+                                                    Dim taxLineError As String =
                                                         AddTaxLine(.TaxItemXref, taxRecord, addedSalesReceipt.TxnDate.Value,
                                                                    Math.Round(taxRecord.Tax_Charged.Value, 2), receiptTotal, totalTreezSales,
                                                                    addedSalesReceiptLineItem, entity, firstProcessDate, False)
 
-                                                    If Not String.IsNullOrEmpty(taxesAddedOK) Then
-                                                        taxesAdded = True
+                                                    If Not String.IsNullOrEmpty(taxLineError) Then
+                                                        taxLineFailed = True
                                                         salesReceiptAdded = False
                                                     End If
                                                 End If
                                             Next
                                         End If
 
-                                        If Not taxesAdded Then
+                                        If Not taxLineFailed Then
                                             If paymenttypeData.Count > 0 Then
                                                 For Each paymentItem In .PaymentItemXref
                                                     If paymentItem.FeeAmount Is Nothing Then
@@ -1478,7 +1478,7 @@ Partial Public Class Main
                                         End If
 
                                         If receiptAdded Then
-                                            Dim addJournalEntry As Boolean = False
+                                            Dim journalEntryExists As Boolean = False
                                             Dim queryJournalEntry As QBSDKHelper.JournalEntryQuery
 
                                             queryJournalEntry = New QBSDKHelper.JournalEntryQuery
@@ -1496,16 +1496,14 @@ Partial Public Class Main
                                                     ' carries QBClassID when it is set.
                                                     If existingJournalEntry.RefNumber = "Sales COGS" Then
                                                         If existingJournalEntry.DebitCreditList(0).ClassRef.ListID = checkForClassID Then
-                                                            addJournalEntry = True
+                                                            journalEntryExists = True
                                                             journalEntryAdded = True
                                                             Exit For
                                                         End If
                                                     End If
                                                 Next
                                             End If
-                                            ' addJournalEntry is True here only when a matching
-                                            ' entry was found, in which case none is added.
-                                            If addJournalEntry Then
+                                            If journalEntryExists Then
                                                 CommonMethod.LogEntry(logFile, "COGS Journal Entry already exists for " & firstProcessDate.ToShortDateString & ". New Sales COGS Journal Entry is not added.", False)
                                                 summaryList.Add(.EntityName, .TreezAPIStoreID.Value.ToString, "Sales Receipts", firstProcessDate, "COGS Journal Entry already exists for " & firstProcessDate.ToShortDateString & ". New Sales COGS Journal Entry is not added.")
                                             Else
