@@ -47,7 +47,7 @@ Partial Public Class Main
             Dim qbInventoryItemListID As String
             Dim newItemFullName As String
             Dim thirdPartyQBClassRef As QBSDKHelper.QBRef = Nothing
-            Dim qbListID As String
+            Dim classFullName As String
             Dim default_CostItems As List(Of InvoiceItemTypeSummary)
             Dim treezProductType As String
 
@@ -284,12 +284,12 @@ Partial Public Class Main
                                                 addedSalesReceiptLineItem.Add(salesReceiptSubtotalLine)
                                             End If
 
-                                            ' qbListID and thirdPartyQBClassRef are recomputed
+                                            ' classFullName and thirdPartyQBClassRef are recomputed
                                             ' only when the customer type changes. Every later
                                             ' ticket of the same type reuses the class found for
                                             ' the first one.
                                             newCustomerType = receipt.CustomerType
-                                            qbListID = ""
+                                            classFullName = ""
 
                                             thirdPartyQBClassRef = Nothing
                                             ' Per-type class lookup. When the entity has a class,
@@ -301,7 +301,7 @@ Partial Public Class Main
                                             ' Nothing and the lines get no line class.
                                             If productGroupby = 1 And productGroupType = "Class" Then
                                                 If String.IsNullOrEmpty(classRef.ListID) Then
-                                                    qbListID = newCustomerType
+                                                    classFullName = newCustomerType
                                                 Else
                                                     ' Look up master Class name
                                                     Dim checkClassQuery As New ClassQuery
@@ -309,14 +309,14 @@ Partial Public Class Main
                                                     Dim existingClass As QBSDKHelper.Class =
                                                         checkClassQuery.QuerySingle(qbconn, qbResponse)
                                                     If qbResponse.isValidResponse Then
-                                                        qbListID = existingClass.FullName & ":" & newCustomerType
+                                                        classFullName = existingClass.FullName & ":" & newCustomerType
                                                     Else
-                                                        qbListID = newCustomerType
+                                                        classFullName = newCustomerType
                                                     End If
                                                 End If
 
                                                 Dim queryClasses As New ClassQuery
-                                                queryClasses.FullNameList.Add(qbListID)
+                                                queryClasses.FullNameList.Add(classFullName)
                                                 Dim oQBClass As QBSDKHelper.Class =
                                                     queryClasses.QuerySingle(qbconn, qbResponse)
 
@@ -625,14 +625,14 @@ Partial Public Class Main
 
                                                     salesReceiptDiscountRecordItem.RatePriceLevel = salesReceiptDiscountPricing
 
-                                                    qbListID = ""
+                                                    classFullName = ""
                                                     thirdPartyQBClassRef = Nothing
                                                     ' This is the same nested-class lookup as for the
                                                     ' sales lines, keyed by the bucket's TreezValue,
                                                     ' which holds the customer type.
                                                     If productGroupby = 1 And productGroupType = "Class" Then
                                                         If String.IsNullOrEmpty(classRef.ListID) Then
-                                                            qbListID = salesReceiptDiscountRecord.TreezValue
+                                                            classFullName = salesReceiptDiscountRecord.TreezValue
                                                         Else
                                                             ' Look up master Class name
                                                             Dim checkClassQuery As New ClassQuery
@@ -640,14 +640,14 @@ Partial Public Class Main
                                                             Dim existingClass As QBSDKHelper.Class =
                                                                 checkClassQuery.QuerySingle(qbconn, qbResponse)
                                                             If qbResponse.isValidResponse Then
-                                                                qbListID = existingClass.FullName & ":" & salesReceiptDiscountRecord.TreezValue
+                                                                classFullName = existingClass.FullName & ":" & salesReceiptDiscountRecord.TreezValue
                                                             Else
-                                                                qbListID = salesReceiptDiscountRecord.TreezValue
+                                                                classFullName = salesReceiptDiscountRecord.TreezValue
                                                             End If
                                                         End If
 
                                                         Dim queryClasses As New ClassQuery
-                                                        queryClasses.FullNameList.Add(qbListID)
+                                                        queryClasses.FullNameList.Add(classFullName)
                                                         Dim oQBClass As QBSDKHelper.Class =
                                                             queryClasses.QuerySingle(qbconn, qbResponse)
 
@@ -731,11 +731,11 @@ Partial Public Class Main
                                                         Math.Round(salesReceiptReturnRecord.Amount.Value, 2, MidpointRounding.AwayFromZero)
                                                     salesReceiptReturnRecordItem.RatePriceLevel = salesReceiptReturnPricing
 
-                                                    qbListID = ""
+                                                    classFullName = ""
                                                     thirdPartyQBClassRef = Nothing
                                                     If productGroupby = 1 And productGroupType = "Class" Then
                                                         If String.IsNullOrEmpty(classRef.ListID) Then
-                                                            qbListID = salesReceiptReturnRecord.TreezValue
+                                                            classFullName = salesReceiptReturnRecord.TreezValue
                                                         Else
                                                             ' Look up master Class name
                                                             Dim checkClassQuery As New ClassQuery
@@ -743,14 +743,14 @@ Partial Public Class Main
                                                             Dim existingClass As QBSDKHelper.Class =
                                                                 checkClassQuery.QuerySingle(qbconn, qbResponse)
                                                             If qbResponse.isValidResponse Then
-                                                                qbListID = existingClass.FullName & ":" & salesReceiptReturnRecord.TreezValue
+                                                                classFullName = existingClass.FullName & ":" & salesReceiptReturnRecord.TreezValue
                                                             Else
-                                                                qbListID = salesReceiptReturnRecord.TreezValue
+                                                                classFullName = salesReceiptReturnRecord.TreezValue
                                                             End If
                                                         End If
 
                                                         Dim queryClasses As New ClassQuery
-                                                        queryClasses.FullNameList.Add(qbListID)
+                                                        queryClasses.FullNameList.Add(classFullName)
                                                         Dim oQBClass As QBSDKHelper.Class =
                                                             queryClasses.QuerySingle(qbconn, qbResponse)
 
@@ -873,7 +873,7 @@ Partial Public Class Main
                                                     salesReceiptFeeLineCustomer.Rate = Math.Round(feeAmount, 2, MidpointRounding.AwayFromZero)
                                                     salesReceiptFeeLineItem.RatePriceLevel = salesReceiptFeeLineCustomer
 
-                                                    qbListID = ""
+                                                    classFullName = ""
                                                     thirdPartyQBClassRef = Nothing
 
                                                     If Not thirdPartyQBClassRef Is Nothing Then salesReceiptFeeLineItem.ClassRef = thirdPartyQBClassRef
@@ -970,11 +970,11 @@ Partial Public Class Main
                                                     salesReceiptReturnPricing.Rate = Math.Round(salesReceiptNonInventoryRecord.Amount.Value, 2, MidpointRounding.AwayFromZero)
                                                     salesReceiptNonInventoryRecordItem.RatePriceLevel = salesReceiptReturnPricing
 
-                                                    qbListID = ""
+                                                    classFullName = ""
                                                     thirdPartyQBClassRef = Nothing
                                                     If productGroupby = 1 And productGroupType = "Class" Then
                                                         If String.IsNullOrEmpty(classRef.ListID) Then
-                                                            qbListID = salesReceiptNonInventoryRecord.TreezValue
+                                                            classFullName = salesReceiptNonInventoryRecord.TreezValue
                                                         Else
                                                             ' Look up master Class name
                                                             Dim checkClassQuery As New ClassQuery
@@ -982,14 +982,14 @@ Partial Public Class Main
                                                             Dim existingClass As QBSDKHelper.Class =
                                                                 checkClassQuery.QuerySingle(qbconn, qbResponse)
                                                             If qbResponse.isValidResponse Then
-                                                                qbListID = existingClass.FullName & ":" & salesReceiptNonInventoryRecord.TreezValue
+                                                                classFullName = existingClass.FullName & ":" & salesReceiptNonInventoryRecord.TreezValue
                                                             Else
-                                                                qbListID = salesReceiptNonInventoryRecord.TreezValue
+                                                                classFullName = salesReceiptNonInventoryRecord.TreezValue
                                                             End If
                                                         End If
 
                                                         Dim queryClasses As New ClassQuery
-                                                        queryClasses.FullNameList.Add(qbListID)
+                                                        queryClasses.FullNameList.Add(classFullName)
                                                         Dim oQBClass As QBSDKHelper.Class =
                                                             queryClasses.QuerySingle(qbconn, qbResponse)
 
@@ -1029,7 +1029,7 @@ Partial Public Class Main
                                             salesReceiptTipsLineCustomer.Rate = Math.Round(tipsTotal, 2, MidpointRounding.AwayFromZero)
                                             salesReceiptTipsLineItem.RatePriceLevel = salesReceiptTipsLineCustomer
 
-                                            qbListID = ""
+                                            classFullName = ""
                                             thirdPartyQBClassRef = Nothing
 
                                             If Not thirdPartyQBClassRef Is Nothing Then
