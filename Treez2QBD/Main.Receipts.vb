@@ -1531,19 +1531,19 @@ Partial Public Class Main
 
                                                         inventoryAssetListID = checkProducts.Single.QBInventoryAssetListID
 
-                                                        Dim checkCustomer = From g In consolidateCOGS
+                                                        Dim checkAccount = From g In consolidateCOGS
                                                                             Where g.ItemTypeID = inventoryAssetListID
 
                                                         ' Buckets are keyed by account ListID alone.
                                                         ' Different customer types that hit the same account
                                                         ' share one line, and that line keeps the first
                                                         ' item's CustType.
-                                                        If checkCustomer.Count = 1 Then
+                                                        If checkAccount.Count = 1 Then
                                                             ' Each item is rounded away from zero before
                                                             ' summing; for example, 0.125 becomes 0.13. Both
                                                             ' sides use the same rounded figure, which keeps the
                                                             ' entry in balance.
-                                                            checkCustomer.Single.Amount += Math.Round(defaultCostItem.Amount, 2, MidpointRounding.AwayFromZero)
+                                                            checkAccount.Single.Amount += Math.Round(defaultCostItem.Amount, 2, MidpointRounding.AwayFromZero)
                                                         Else
                                                             Dim newCOGSItem As New InvoiceItemTypeSummary
                                                             newCOGSItem.CustType = defaultCostItem.CustType
@@ -1593,11 +1593,11 @@ Partial Public Class Main
                                                             End If
                                                         End If
 
-                                                        checkCustomer = From g In consolidateCOGS
+                                                        checkAccount = From g In consolidateCOGS
                                                                         Where g.ItemTypeID = costOfGoodsListID
 
-                                                        If checkCustomer.Count = 1 Then
-                                                            checkCustomer.Single.Amount += Math.Round(defaultCostItem.Amount, 2, MidpointRounding.AwayFromZero)
+                                                        If checkAccount.Count = 1 Then
+                                                            checkAccount.Single.Amount += Math.Round(defaultCostItem.Amount, 2, MidpointRounding.AwayFromZero)
                                                         Else
                                                             Dim newCOGSItem As New InvoiceItemTypeSummary
                                                             newCOGSItem.CustType = defaultCostItem.CustType
@@ -1624,8 +1624,8 @@ Partial Public Class Main
                                                         ' and -5.00, post no line.
                                                         If cogsConsolidatedItem.Amount = 0 Then Continue For
 
-                                                        Dim debitCreditLine As QBSDKHelper.QBDebitCredit
-                                                        Dim debitCreditLine2 As QBSDKHelper.QBDebitCredit
+                                                        Dim creditLine As QBSDKHelper.QBDebitCredit
+                                                        Dim debitLine As QBSDKHelper.QBDebitCredit
 
                                                         ' "From" is the inventory asset side and credits on a
                                                         ' positive amount; "To" is the COGS side and debits
@@ -1633,41 +1633,41 @@ Partial Public Class Main
                                                         ' side and post their absolute value.
                                                         If cogsConsolidatedItem.ItemDescription = "From" Then
                                                             If cogsConsolidatedItem.Amount > 0 Then
-                                                                debitCreditLine = New QBSDKHelper.QBDebitCredit()
-                                                                debitCreditLine.LineType = QBSDKHelper.DebitCreditType.Credit
-                                                                debitCreditLine.AccountRef.ListID = cogsConsolidatedItem.ItemTypeID
-                                                                debitCreditLine.Amount = CDec(cogsConsolidatedItem.Amount)
-                                                                debitCreditLine.Memo = "Sales Receipts COGS for " & addedSalesReceipt.TxnDate.Value.ToShortDateString
+                                                                creditLine = New QBSDKHelper.QBDebitCredit()
+                                                                creditLine.LineType = QBSDKHelper.DebitCreditType.Credit
+                                                                creditLine.AccountRef.ListID = cogsConsolidatedItem.ItemTypeID
+                                                                creditLine.Amount = CDec(cogsConsolidatedItem.Amount)
+                                                                creditLine.Memo = "Sales Receipts COGS for " & addedSalesReceipt.TxnDate.Value.ToShortDateString
                                                                 ' The class set here is what the rerun check reads
                                                                 ' back from the first line.
-                                                                If Not String.IsNullOrEmpty(.QBClassID) Then debitCreditLine.ClassRef.ListID = .QBClassID
-                                                                addedJournalEntry.DebitCreditList.Add(debitCreditLine)
+                                                                If Not String.IsNullOrEmpty(.QBClassID) Then creditLine.ClassRef.ListID = .QBClassID
+                                                                addedJournalEntry.DebitCreditList.Add(creditLine)
                                                             Else
-                                                                debitCreditLine2 = New QBSDKHelper.QBDebitCredit()
-                                                                debitCreditLine2.LineType = QBSDKHelper.DebitCreditType.Debit
-                                                                debitCreditLine2.AccountRef.ListID = cogsConsolidatedItem.ItemTypeID
-                                                                debitCreditLine2.Amount = CDec(-cogsConsolidatedItem.Amount)
-                                                                debitCreditLine2.Memo = "Sales Receipts COGS for " & addedSalesReceipt.TxnDate.Value.ToShortDateString
-                                                                If Not String.IsNullOrEmpty(.QBClassID) Then debitCreditLine2.ClassRef.ListID = .QBClassID
-                                                                addedJournalEntry.DebitCreditList.Add(debitCreditLine2)
+                                                                debitLine = New QBSDKHelper.QBDebitCredit()
+                                                                debitLine.LineType = QBSDKHelper.DebitCreditType.Debit
+                                                                debitLine.AccountRef.ListID = cogsConsolidatedItem.ItemTypeID
+                                                                debitLine.Amount = CDec(-cogsConsolidatedItem.Amount)
+                                                                debitLine.Memo = "Sales Receipts COGS for " & addedSalesReceipt.TxnDate.Value.ToShortDateString
+                                                                If Not String.IsNullOrEmpty(.QBClassID) Then debitLine.ClassRef.ListID = .QBClassID
+                                                                addedJournalEntry.DebitCreditList.Add(debitLine)
                                                             End If
                                                         Else
                                                             If cogsConsolidatedItem.Amount > 0 Then
-                                                                debitCreditLine2 = New QBSDKHelper.QBDebitCredit()
-                                                                debitCreditLine2.LineType = QBSDKHelper.DebitCreditType.Debit
-                                                                debitCreditLine2.AccountRef.ListID = cogsConsolidatedItem.ItemTypeID
-                                                                debitCreditLine2.Amount = CDec(cogsConsolidatedItem.Amount)
-                                                                debitCreditLine2.Memo = "Sales Receipts COGS for " & addedSalesReceipt.TxnDate.Value.ToShortDateString
-                                                                If Not String.IsNullOrEmpty(.QBClassID) Then debitCreditLine2.ClassRef.ListID = .QBClassID
-                                                                addedJournalEntry.DebitCreditList.Add(debitCreditLine2)
+                                                                debitLine = New QBSDKHelper.QBDebitCredit()
+                                                                debitLine.LineType = QBSDKHelper.DebitCreditType.Debit
+                                                                debitLine.AccountRef.ListID = cogsConsolidatedItem.ItemTypeID
+                                                                debitLine.Amount = CDec(cogsConsolidatedItem.Amount)
+                                                                debitLine.Memo = "Sales Receipts COGS for " & addedSalesReceipt.TxnDate.Value.ToShortDateString
+                                                                If Not String.IsNullOrEmpty(.QBClassID) Then debitLine.ClassRef.ListID = .QBClassID
+                                                                addedJournalEntry.DebitCreditList.Add(debitLine)
                                                             Else
-                                                                debitCreditLine = New QBSDKHelper.QBDebitCredit()
-                                                                debitCreditLine.LineType = QBSDKHelper.DebitCreditType.Credit
-                                                                debitCreditLine.AccountRef.ListID = cogsConsolidatedItem.ItemTypeID
-                                                                debitCreditLine.Amount = CDec(-cogsConsolidatedItem.Amount)
-                                                                debitCreditLine.Memo = "Sales Receipts COGS for " & addedSalesReceipt.TxnDate.Value.ToShortDateString
-                                                                If Not String.IsNullOrEmpty(.QBClassID) Then debitCreditLine.ClassRef.ListID = .QBClassID
-                                                                addedJournalEntry.DebitCreditList.Add(debitCreditLine)
+                                                                creditLine = New QBSDKHelper.QBDebitCredit()
+                                                                creditLine.LineType = QBSDKHelper.DebitCreditType.Credit
+                                                                creditLine.AccountRef.ListID = cogsConsolidatedItem.ItemTypeID
+                                                                creditLine.Amount = CDec(-cogsConsolidatedItem.Amount)
+                                                                creditLine.Memo = "Sales Receipts COGS for " & addedSalesReceipt.TxnDate.Value.ToShortDateString
+                                                                If Not String.IsNullOrEmpty(.QBClassID) Then creditLine.ClassRef.ListID = .QBClassID
+                                                                addedJournalEntry.DebitCreditList.Add(creditLine)
                                                             End If
                                                         End If
                                                     Next
