@@ -338,11 +338,11 @@ Partial Public Class Main
                                         ' unmapped type, or a lookup that throws, leaves
                                         ' newItemFullName empty, and the validity check below then
                                         ' rejects it.
-                                        Dim salesReceiptNonInventoryLineItem As ProductXref =
+                                        Dim mappedProduct As ProductXref =
                                                             .ProductXref.Find(Function(x) x.TreezValue = treezProductType)
 
-                                        If salesReceiptNonInventoryLineItem IsNot Nothing Then
-                                            qbInventoryItemListID = salesReceiptNonInventoryLineItem.QBItemListID
+                                        If mappedProduct IsNot Nothing Then
+                                            qbInventoryItemListID = mappedProduct.QBItemListID
 
                                             ' Checking to see if QB Item found and valid before adding to receipt
                                             Dim oQBItem As New QBSDKHelper.ItemNonInventory
@@ -828,28 +828,28 @@ Partial Public Class Main
                                         ' break 1 comes before break 2 within each type.
                                         paymenttypeData.Sort(Function(x, y) If(x.PaymentType.CompareTo(y.PaymentType) = 0, x.DepositBreak.Value.CompareTo(y.DepositBreak.Value), x.PaymentType.CompareTo(y.PaymentType)))
 
-                                        For Each paymentItem1 In .PaymentItemXref
+                                        For Each paymentItem In .PaymentItemXref
                                             Dim feeAmount As Decimal = 0
 
                                             ' Get Tips Associated with payment
                                             tipsTotal = tipsTotal +
-                                                paymenttypeData.Where(Function(x) x.PaymentType = paymentItem1.TreezValue).
+                                                paymenttypeData.Where(Function(x) x.PaymentType = paymentItem.TreezValue).
                                                 Sum(Function(x) x.ProcessorTipAmount.Value)
 
                                             ' Fees from Treez
-                                            If paymentItem1.FeeAmount Is Nothing Then
+                                            If paymentItem.FeeAmount Is Nothing Then
                                                 ' Without a flat FeeAmount, the fee for a payment
                                                 ' type is Treez's processor fee plus payment fee.
                                                 ' With one, it is the transaction count times that
                                                 ' amount; for example, 40 transactions at 0.50 give
                                                 ' 20.00.
                                                 feeAmount =
-                                                    paymenttypeData.Where(Function(x) x.PaymentType = paymentItem1.TreezValue).
+                                                    paymenttypeData.Where(Function(x) x.PaymentType = paymentItem.TreezValue).
                                                     Sum(Function(x) x.ProcessorFeeAmount.Value + x.PaymentFeeAmount.Value)
                                             Else
                                                 feeAmount =
-                                                    paymenttypeData.Where(Function(x) x.PaymentType = paymentItem1.TreezValue).
-                                                    Sum(Function(x) x.PaymentTypeCount.Value) * paymentItem1.FeeAmount.Value
+                                                    paymenttypeData.Where(Function(x) x.PaymentType = paymentItem.TreezValue).
+                                                    Sum(Function(x) x.PaymentTypeCount.Value) * paymentItem.FeeAmount.Value
                                             End If
 
                                             ' A zero fee posts nothing and adds nothing to the
@@ -859,15 +859,15 @@ Partial Public Class Main
                                                 ' this receipt. Otherwise it is collected in
                                                 ' totalPayoutAmount and posted later with the
                                                 ' non-inventory fee lines.
-                                                If Not String.IsNullOrEmpty(paymentItem1.QBProcessorFeeItemListID) Then
+                                                If Not String.IsNullOrEmpty(paymentItem.QBProcessorFeeItemListID) Then
                                                     Dim salesReceiptFeeLine As New SalesReceiptLine
                                                     salesReceiptFeeLine.isGroupItem = False
                                                     Dim salesReceiptFeeLineItemRefInfo As New QBRef
-                                                    salesReceiptFeeLineItemRefInfo.ListID = paymentItem1.QBProcessorFeeItemListID
+                                                    salesReceiptFeeLineItemRefInfo.ListID = paymentItem.QBProcessorFeeItemListID
                                                     salesReceiptFeeLine.ItemOrGroupRef = salesReceiptFeeLineItemRefInfo
                                                     Dim salesReceiptFeeLineItem As New QBSDKHelper.SalesReceiptLineItem
                                                     salesReceiptFeeLineItem.ItemRef = salesReceiptFeeLineItemRefInfo
-                                                    salesReceiptFeeLineItem.Desc = paymentItem1.TreezValue & " Fees"
+                                                    salesReceiptFeeLineItem.Desc = paymentItem.TreezValue & " Fees"
 
                                                     Dim salesReceiptFeeLineCustomer As New QBSDKHelper.QBRatePriceLevel
                                                     salesReceiptFeeLineCustomer.Rate = Math.Round(feeAmount, 2, MidpointRounding.AwayFromZero)
@@ -888,7 +888,7 @@ Partial Public Class Main
                                                 Else
                                                     CommonMethod.LogEntry(logFile, .EntityName & " Invoice for " &
                                                                       firstProcessDate.ToShortDateString, False)
-                                                    msg = "Payment type " & paymentItem1.TreezValue &
+                                                    msg = "Payment type " & paymentItem.TreezValue &
                                                       " has a processor fee and a Fees account is not mapped."
                                                     msg &= "The fee amount of " & feeAmount.ToString("N2") &
                                                            " is shown as a NON-INV Fee on the invoice."
@@ -966,9 +966,9 @@ Partial Public Class Main
                                                     ' Fees".
                                                     salesReceiptNonInventoryRecordItem.Desc = ("Card Fees " & salesReceiptNonInventoryRecord.TreezValue).Trim
 
-                                                    Dim salesReceiptReturnPricing As New QBSDKHelper.QBRatePriceLevel
-                                                    salesReceiptReturnPricing.Rate = Math.Round(salesReceiptNonInventoryRecord.Amount.Value, 2, MidpointRounding.AwayFromZero)
-                                                    salesReceiptNonInventoryRecordItem.RatePriceLevel = salesReceiptReturnPricing
+                                                    Dim salesReceiptNonInventoryPricing As New QBSDKHelper.QBRatePriceLevel
+                                                    salesReceiptNonInventoryPricing.Rate = Math.Round(salesReceiptNonInventoryRecord.Amount.Value, 2, MidpointRounding.AwayFromZero)
+                                                    salesReceiptNonInventoryRecordItem.RatePriceLevel = salesReceiptNonInventoryPricing
 
                                                     classFullName = ""
                                                     thirdPartyQBClassRef = Nothing
@@ -1004,9 +1004,9 @@ Partial Public Class Main
                                                     salesReceiptNonInventoryLine.SalesReceiptNonGroup = salesReceiptNonInventoryRecordItem
 
                                                     addedSalesReceiptLineItem.Add(salesReceiptNonInventoryLine)
-                                                    receiptTotal = receiptTotal + salesReceiptReturnPricing.Rate.Value
+                                                    receiptTotal = receiptTotal + salesReceiptNonInventoryPricing.Rate.Value
 
-                                                    totalTreezSales = totalTreezSales + salesReceiptReturnPricing.Rate.Value
+                                                    totalTreezSales = totalTreezSales + salesReceiptNonInventoryPricing.Rate.Value
                                                 End If
                                             Next
                                         End If
