@@ -10,9 +10,8 @@ Partial Public Class TreezToQBSettingsTree
     Private Sub panEntity_Validating(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles panEntity.Validating
         ' Mono validates the panel on the first click in the window, before any store is shown.
         If currentEntity Is Nothing Then Exit Sub
-        ' Despite its name, this flag is True while nothing differs and turns False once a change
-        ' is found. The save prompt below fires only when it ends up False.
-        Dim entitychanged As Boolean = False
+        ' The save prompt below fires only when this ends up False.
+        Dim entityUnchanged As Boolean = False
         Dim actionText = ""
         If btnEntityAddUpdate.Text = "Add" Then
             actionText = "add"
@@ -29,9 +28,9 @@ Partial Public Class TreezToQBSettingsTree
         propertiesToIgnore.Add("VendorXref")
         ' The cross-reference lists are left out here and checked one by one below. That way,
         ' entry order alone, or a Nothing list against an empty one, does not count as a change.
-        entitychanged = CompareObjects(initialEntity, currentEntity, propertiesToIgnore)
+        entityUnchanged = CompareObjects(initialEntity, currentEntity, propertiesToIgnore)
         'Treez-to-QuickBooks lists
-        If entitychanged Then
+        If entityUnchanged Then
             ' Each list block runs only while no change has been found yet. Both lists being
             ' Nothing counts as unchanged.
             If initialEntity.ProductXref Is Nothing AndAlso currentEntity.ProductXref Is Nothing Then
@@ -42,18 +41,18 @@ Partial Public Class TreezToQBSettingsTree
                     ' A Nothing list and an empty list count as equal. Only a non-empty list on
                     ' the other side marks a change.
                     If currentEntity.ProductXref.Count > 0 Then
-                        entitychanged = False
+                        entityUnchanged = False
                     End If
                 Else
                     'current must be nothing
                     If initialEntity.ProductXref.Count > 0 Then
-                        entitychanged = False
+                        entityUnchanged = False
                     End If
                 End If
             Else
                 If initialEntity.ProductXref.Count <> currentEntity.ProductXref.Count Then
                     'there are changes
-                    entitychanged = False
+                    entityUnchanged = False
                 Else
                     'cycle through the list and check for differences
                     'get in the same order
@@ -66,15 +65,15 @@ Partial Public Class TreezToQBSettingsTree
                     ' The counts are equal here, so indexing currentEntity's list by i stays in
                     ' range. The loop stops at the first pair that differs.
                     For i = 0 To initialEntity.ProductXref.Count - 1
-                        entitychanged = CompareObjects(initialEntity.ProductXref(i), currentEntity.ProductXref(i), Nothing)
-                        If entitychanged = False Then
+                        entityUnchanged = CompareObjects(initialEntity.ProductXref(i), currentEntity.ProductXref(i), Nothing)
+                        If entityUnchanged = False Then
                             Exit For
                         End If
                     Next
                 End If
             End If
         End If
-        If entitychanged Then
+        If entityUnchanged Then
             ' Same Nothing/empty, count and sorted pairwise rules as the product list, applied to
             ' payment items.
             If initialEntity.PaymentItemXref Is Nothing AndAlso currentEntity.PaymentItemXref Is Nothing Then
@@ -83,18 +82,18 @@ Partial Public Class TreezToQBSettingsTree
                 'there are changes due to at least one list being empty--but is it actually empty
                 If initialEntity.PaymentItemXref Is Nothing Then
                     If currentEntity.PaymentItemXref.Count > 0 Then
-                        entitychanged = False
+                        entityUnchanged = False
                     End If
                 Else
                     'current must be nothing
                     If initialEntity.PaymentItemXref.Count > 0 Then
-                        entitychanged = False
+                        entityUnchanged = False
                     End If
                 End If
             Else
                 If initialEntity.PaymentItemXref.Count <> currentEntity.PaymentItemXref.Count Then
                     'there are changes
-                    entitychanged = False
+                    entityUnchanged = False
                 Else
                     'cycle through the list and check for differences
                     'get in the same order
@@ -102,15 +101,15 @@ Partial Public Class TreezToQBSettingsTree
                     currentEntity.PaymentItemXref.Sort(Function(x, y) x.TreezValue.Trim.ToUpper.CompareTo(y.TreezValue.Trim.ToUpper))
 
                     For i = 0 To initialEntity.PaymentItemXref.Count - 1
-                        entitychanged = CompareObjects(initialEntity.PaymentItemXref(i), currentEntity.PaymentItemXref(i), Nothing)
-                        If entitychanged = False Then
+                        entityUnchanged = CompareObjects(initialEntity.PaymentItemXref(i), currentEntity.PaymentItemXref(i), Nothing)
+                        If entityUnchanged = False Then
                             Exit For
                         End If
                     Next
                 End If
             End If
         End If
-        If entitychanged Then
+        If entityUnchanged Then
             ' Same rules as the product list, applied to tax items.
             If initialEntity.TaxItemXref Is Nothing AndAlso currentEntity.TaxItemXref Is Nothing Then
                 'no changes
@@ -118,18 +117,18 @@ Partial Public Class TreezToQBSettingsTree
                 'there are changes due to at least one list being empty--but is it actually empty
                 If initialEntity.TaxItemXref Is Nothing Then
                     If currentEntity.TaxItemXref.Count > 0 Then
-                        entitychanged = False
+                        entityUnchanged = False
                     End If
                 Else
                     'current must be nothing
                     If initialEntity.TaxItemXref.Count > 0 Then
-                        entitychanged = False
+                        entityUnchanged = False
                     End If
                 End If
             Else
                 If initialEntity.TaxItemXref.Count <> currentEntity.TaxItemXref.Count Then
                     'there are changes
-                    entitychanged = False
+                    entityUnchanged = False
                 Else
                     'cycle through the list and check for differences
                     'get in the same order
@@ -137,15 +136,15 @@ Partial Public Class TreezToQBSettingsTree
                     currentEntity.TaxItemXref.Sort(Function(x, y) x.TreezValue.Trim.ToUpper.CompareTo(y.TreezValue.Trim.ToUpper))
 
                     For i = 0 To initialEntity.TaxItemXref.Count - 1
-                        entitychanged = CompareObjects(initialEntity.TaxItemXref(i), currentEntity.TaxItemXref(i), Nothing)
-                        If entitychanged = False Then
+                        entityUnchanged = CompareObjects(initialEntity.TaxItemXref(i), currentEntity.TaxItemXref(i), Nothing)
+                        If entityUnchanged = False Then
                             Exit For
                         End If
                     Next
                 End If
             End If
         End If
-        If entitychanged Then
+        If entityUnchanged Then
             ' Same rules as the product list, applied to cash drops.
             If initialEntity.CashDropXref Is Nothing AndAlso currentEntity.CashDropXref Is Nothing Then
                 'no changes
@@ -153,18 +152,18 @@ Partial Public Class TreezToQBSettingsTree
                 'there are changes due to at least one list being empty--but is it actually empty
                 If initialEntity.CashDropXref Is Nothing Then
                     If currentEntity.CashDropXref.Count > 0 Then
-                        entitychanged = False
+                        entityUnchanged = False
                     End If
                 Else
                     'current must be nothing
                     If initialEntity.CashDropXref.Count > 0 Then
-                        entitychanged = False
+                        entityUnchanged = False
                     End If
                 End If
             Else
                 If initialEntity.CashDropXref.Count <> currentEntity.CashDropXref.Count Then
                     'there are changes
-                    entitychanged = False
+                    entityUnchanged = False
                 Else
                     'cycle through the list and check for differences
                     'get in the same order
@@ -172,15 +171,15 @@ Partial Public Class TreezToQBSettingsTree
                     currentEntity.CashDropXref.Sort(Function(x, y) x.TreezValue.Trim.ToUpper.CompareTo(y.TreezValue.Trim.ToUpper))
 
                     For i = 0 To initialEntity.CashDropXref.Count - 1
-                        entitychanged = CompareObjects(initialEntity.CashDropXref(i), currentEntity.CashDropXref(i), Nothing)
-                        If entitychanged = False Then
+                        entityUnchanged = CompareObjects(initialEntity.CashDropXref(i), currentEntity.CashDropXref(i), Nothing)
+                        If entityUnchanged = False Then
                             Exit For
                         End If
                     Next
                 End If
             End If
         End If
-        If entitychanged Then
+        If entityUnchanged Then
             ' Same rules as the product list, applied to inventory adjustments.
             If initialEntity.InvAdjustXref Is Nothing AndAlso currentEntity.InvAdjustXref Is Nothing Then
                 'no changes
@@ -188,18 +187,18 @@ Partial Public Class TreezToQBSettingsTree
                 'there are changes due to at least one list being empty--but is it actually empty
                 If initialEntity.InvAdjustXref Is Nothing Then
                     If currentEntity.InvAdjustXref.Count > 0 Then
-                        entitychanged = False
+                        entityUnchanged = False
                     End If
                 Else
                     'current must be nothing
                     If initialEntity.InvAdjustXref.Count > 0 Then
-                        entitychanged = False
+                        entityUnchanged = False
                     End If
                 End If
             Else
                 If initialEntity.InvAdjustXref.Count <> currentEntity.InvAdjustXref.Count Then
                     'there are changes
-                    entitychanged = False
+                    entityUnchanged = False
                 Else
                     'cycle through the list and check for differences
                     'get in the same order
@@ -207,15 +206,15 @@ Partial Public Class TreezToQBSettingsTree
                     currentEntity.InvAdjustXref.Sort(Function(x, y) x.TreezValue.Trim.ToUpper.CompareTo(y.TreezValue.Trim.ToUpper))
 
                     For i = 0 To initialEntity.InvAdjustXref.Count - 1
-                        entitychanged = CompareObjects(initialEntity.InvAdjustXref(i), currentEntity.InvAdjustXref(i), Nothing)
-                        If entitychanged = False Then
+                        entityUnchanged = CompareObjects(initialEntity.InvAdjustXref(i), currentEntity.InvAdjustXref(i), Nothing)
+                        If entityUnchanged = False Then
                             Exit For
                         End If
                     Next
                 End If
             End If
         End If
-        If entitychanged Then
+        If entityUnchanged Then
             ' Same rules as the product list, applied to vendors.
             If initialEntity.VendorXref Is Nothing AndAlso currentEntity.VendorXref Is Nothing Then
                 'no changes
@@ -223,18 +222,18 @@ Partial Public Class TreezToQBSettingsTree
                 'there are changes due to at least one list being empty--but is it actually empty
                 If initialEntity.VendorXref Is Nothing Then
                     If currentEntity.VendorXref.Count > 0 Then
-                        entitychanged = False
+                        entityUnchanged = False
                     End If
                 Else
                     'current must be nothing
                     If initialEntity.VendorXref.Count > 0 Then
-                        entitychanged = False
+                        entityUnchanged = False
                     End If
                 End If
             Else
                 If initialEntity.VendorXref.Count <> currentEntity.VendorXref.Count Then
                     'there are changes
-                    entitychanged = False
+                    entityUnchanged = False
                 Else
                     'cycle through the list and check for differences
                     'get in the same order
@@ -242,8 +241,8 @@ Partial Public Class TreezToQBSettingsTree
                     currentEntity.VendorXref.Sort(Function(x, y) x.TreezValue.Trim.ToUpper.CompareTo(y.TreezValue.Trim.ToUpper))
 
                     For i = 0 To initialEntity.VendorXref.Count - 1
-                        entitychanged = CompareObjects(initialEntity.VendorXref(i), currentEntity.VendorXref(i), Nothing)
-                        If entitychanged = False Then
+                        entityUnchanged = CompareObjects(initialEntity.VendorXref(i), currentEntity.VendorXref(i), Nothing)
+                        If entityUnchanged = False Then
                             Exit For
                         End If
                     Next
@@ -251,7 +250,7 @@ Partial Public Class TreezToQBSettingsTree
             End If
         End If
         'check for changes
-        If entitychanged = False Then
+        If entityUnchanged = False Then
             If atMaxEntity = False AndAlso MessageBox.Show("Entity changes have been made. Do you want to " & actionText & "  the changes?", "Unsaved changes", MessageBoxButtons.YesNo) = DialogResult.Yes Then
                 ' An empty result means validation passed. Any text is shown to the user and
                 ' blocks the save.
