@@ -56,11 +56,11 @@ Partial Public Class TreezToQBSettingsTree
         If Not initializing Then
             If Not dgvDropXref.Rows(e.RowIndex).IsNewRow Then
                 Dim treezValue As String = dgvDropXref.Rows(e.RowIndex).Cells(treezCashDropToFromIdx).FormattedValue.ToString.Trim.ToUpper
-                Dim qbCustomer As String = ""
+                Dim qbValue As String = ""
                 ' The account cell can hold Nothing when no choice was made, so Nothing is treated
                 ' the same as an empty string.
-                If dgvDropXref.Rows(e.RowIndex).Cells(qbCashDropAcctIdx).Value IsNot Nothing Then qbCustomer = dgvDropXref.Rows(e.RowIndex).Cells(qbCashDropAcctIdx).Value.ToString.Trim.ToUpper
-                If String.IsNullOrEmpty(treezValue) Or String.IsNullOrEmpty(qbCustomer) Then
+                If dgvDropXref.Rows(e.RowIndex).Cells(qbCashDropAcctIdx).Value IsNot Nothing Then qbValue = dgvDropXref.Rows(e.RowIndex).Cells(qbCashDropAcctIdx).Value.ToString.Trim.ToUpper
+                If String.IsNullOrEmpty(treezValue) Or String.IsNullOrEmpty(qbValue) Then
                     If String.IsNullOrEmpty(treezValue) Then
                         MessageBox.Show("The Treez To/From value cannot be blank")
                     Else
@@ -142,9 +142,9 @@ Partial Public Class TreezToQBSettingsTree
         If Not initializing Then
             If Not dgvVendorXref.Rows(e.RowIndex).IsNewRow Then
                 Dim treezValue As String = dgvVendorXref.Rows(e.RowIndex).Cells(treezVendorIdx).FormattedValue.ToString.Trim.ToUpper
-                Dim qbCustomer As String = ""
-                If dgvVendorXref.Rows(e.RowIndex).Cells(qbVendorIdx).Value IsNot Nothing Then qbCustomer = dgvVendorXref.Rows(e.RowIndex).Cells(qbVendorIdx).Value.ToString.Trim.ToUpper
-                If String.IsNullOrEmpty(treezValue) Or String.IsNullOrEmpty(qbCustomer) Then
+                Dim qbValue As String = ""
+                If dgvVendorXref.Rows(e.RowIndex).Cells(qbVendorIdx).Value IsNot Nothing Then qbValue = dgvVendorXref.Rows(e.RowIndex).Cells(qbVendorIdx).Value.ToString.Trim.ToUpper
+                If String.IsNullOrEmpty(treezValue) Or String.IsNullOrEmpty(qbValue) Then
                     If String.IsNullOrEmpty(treezValue) Then
                         MessageBox.Show("The Treez Vendor cannot be blank")
                     Else
@@ -330,9 +330,9 @@ Partial Public Class TreezToQBSettingsTree
         If Not initializing Then
             If Not dgvInvAdjustXref.Rows(e.RowIndex).IsNewRow Then
                 Dim treezValue As String = dgvInvAdjustXref.Rows(e.RowIndex).Cells(treezInvAdjustReasonIdx).FormattedValue.ToString.Trim.ToUpper
-                Dim qbCustomer As String = ""
-                If dgvInvAdjustXref.Rows(e.RowIndex).Cells(qbInvAdjustReasonAcctIdx).Value IsNot Nothing Then qbCustomer = dgvInvAdjustXref.Rows(e.RowIndex).Cells(qbInvAdjustReasonAcctIdx).Value.ToString.Trim.ToUpper
-                If String.IsNullOrEmpty(treezValue) Or String.IsNullOrEmpty(qbCustomer) Then
+                Dim qbValue As String = ""
+                If dgvInvAdjustXref.Rows(e.RowIndex).Cells(qbInvAdjustReasonAcctIdx).Value IsNot Nothing Then qbValue = dgvInvAdjustXref.Rows(e.RowIndex).Cells(qbInvAdjustReasonAcctIdx).Value.ToString.Trim.ToUpper
+                If String.IsNullOrEmpty(treezValue) Or String.IsNullOrEmpty(qbValue) Then
                     If String.IsNullOrEmpty(treezValue) Then
                         MessageBox.Show("The Treez Inv Adjust Reason value cannot be blank")
                     Else
