@@ -533,15 +533,15 @@ Partial Public Class TreezToQBSettingsTree
     End Sub
 
     Private Sub btnTestAPIConnection_Click(sender As Object, e As EventArgs) Handles btnTestAPIConnection.Click
-        Dim vtnMessage As String = ""
+        Dim validationMessage As String = ""
         Try
             ' An empty return means the connection worked. Any other text is the reason it failed
             ' and is shown to the user.
-            vtnMessage = ValidateAPIConnection()
-            If String.IsNullOrEmpty(vtnMessage) Then
+            validationMessage = ValidateAPIConnection()
+            If String.IsNullOrEmpty(validationMessage) Then
                 MessageBox.Show("Connection to Treez was successful.", "Test Treez Connection", MessageBoxButtons.OK)
             Else
-                MessageBox.Show("Connection to Treez failed." & vbLf & vbLf & vtnMessage, "Test Treez Connection", MessageBoxButtons.OK)
+                MessageBox.Show("Connection to Treez failed." & vbLf & vbLf & validationMessage, "Test Treez Connection", MessageBoxButtons.OK)
             End If
         Catch ex As Exception
             MessageBox.Show("Exception error while testing Treez Connection:" & vbLf & vbLf & ex.Message, "Test Treez Connection", MessageBoxButtons.OK)

@@ -451,24 +451,24 @@ Partial Public Class TreezToQBSettingsTree
         'Used as a hover window for long text in drop down list
         If e.Index >= 0 Then
             Dim combo = TryCast(sender, ComboBox)
-            Dim lb = combo.Items(e.Index)
-            Dim itemText As String = combo.GetItemText(lb)
-            Dim lbType As String = ""
+            Dim listItem = combo.Items(e.Index)
+            Dim itemText As String = combo.GetItemText(listItem)
+            Dim tipText As String = ""
 
 
             ' The item is typed Object, so these members are resolved late at run time. The match
             ' is on the bare class name only, so any class with one of these names takes that
             ' branch. Types not listed show "List Type not defined" as the tip.
-            If lb.GetType.UnderlyingSystemType.Name = "Item" Then
-                lbType = lb.FullyQualifiedName
-            ElseIf lb.GetType.UnderlyingSystemType.Name = "ItemOtherCharge" Then
-                lbType = lb.FullName
-            ElseIf lb.GetType.UnderlyingSystemType.Name = "Account" Then
-                lbType = lb.AccountNumberName
-            ElseIf lb.GetType.UnderlyingSystemType.Name = "Vendor" Then
-                lbType = lb.Name
+            If listItem.GetType.UnderlyingSystemType.Name = "Item" Then
+                tipText = listItem.FullyQualifiedName
+            ElseIf listItem.GetType.UnderlyingSystemType.Name = "ItemOtherCharge" Then
+                tipText = listItem.FullName
+            ElseIf listItem.GetType.UnderlyingSystemType.Name = "Account" Then
+                tipText = listItem.AccountNumberName
+            ElseIf listItem.GetType.UnderlyingSystemType.Name = "Vendor" Then
+                tipText = listItem.Name
             Else
-                lbType = "List Type not defined"
+                tipText = "List Type not defined"
             End If
 
             e.DrawBackground()
@@ -480,7 +480,7 @@ Partial Public Class TreezToQBSettingsTree
             ' ms. Cb_DropDownClosed hides it when the list closes.
             If ((e.State And DrawItemState.Selected) = DrawItemState.Selected) Then
                 If combo.DroppedDown Then
-                    Me.ToolTip1.Show(lbType, combo, 2000)
+                    Me.ToolTip1.Show(tipText, combo, 2000)
                 End If
             End If
             e.DrawFocusRectangle()

@@ -43,26 +43,26 @@ Partial Public Class TreezToQBSettingsTree
                         If lbQBFiles.Text <> qbComp.CompanyName Then
                             If qbFileInfoList IsNot Nothing Then
 
-                                Dim mI As Integer = 0
+                                Dim itemIndex As Integer = 0
 
-                                ' Match on path, not name. If nothing matches, mI ends equal to
+                                ' Match on path, not name. If nothing matches, itemIndex ends equal to
                                 ' the item count and the selection is cleared. An empty list also
                                 ' ends with no selection.
                                 For Each qbFileInfo As QBFileInfo In lbQBFiles.Items
                                     If qbFileInfo.QBPathOrRealm = qbconn.CurrentQBCompanyFileName Then
-                                        lbQBFiles.SelectedIndex = mI
+                                        lbQBFiles.SelectedIndex = itemIndex
                                         btnQBDelete.Enabled = True
                                         btnQBSaveFiles.Enabled = True
                                         Exit For
                                     End If
-                                    mI += 1
-                                    If mI = lbQBFiles.Items.Count Then
+                                    itemIndex += 1
+                                    If itemIndex = lbQBFiles.Items.Count Then
                                         ' Saving is allowed even when no stored entry matches, so
                                         ' the open file can be added as new.
                                         btnQBSaveFiles.Enabled = True
                                     End If
                                 Next
-                                If mI >= lbQBFiles.Items.Count Then
+                                If itemIndex >= lbQBFiles.Items.Count Then
                                     lbQBFiles.SelectedIndex = -1
                                     ' An empty list never reaches the check in the loop.
                                     btnQBSaveFiles.Enabled = True
@@ -99,18 +99,18 @@ Partial Public Class TreezToQBSettingsTree
                         UpdateDeskTopScreenFields()
                         If qbFileInfoList IsNot Nothing Then
 
-                            Dim mI As Integer = 0
+                            Dim itemIndex As Integer = 0
 
                             For Each qbFileInfo As QBFileInfo In lbQBFiles.Items
                                 If qbFileInfo.QBPathOrRealm = qbconn.CurrentQBCompanyFileName Then
-                                    lbQBFiles.SelectedIndex = mI
+                                    lbQBFiles.SelectedIndex = itemIndex
                                     btnQBDesktop.Text = "New"
                                     btnQBDelete.Enabled = True
                                     btnQBSaveFiles.Enabled = True
                                     Exit For
                                 End If
-                                mI += 1
-                                If mI = lbQBFiles.Items.Count Then
+                                itemIndex += 1
+                                If itemIndex = lbQBFiles.Items.Count Then
                                     btnQBSaveFiles.Enabled = True
                                 End If
                             Next
@@ -146,14 +146,14 @@ Partial Public Class TreezToQBSettingsTree
         If currentQBFileInfo Is Nothing Then
             currentQBFileInfo = New QBFileInfo
         End If
-        Dim tmpGuid As Guid = Guid.Empty
+        Dim fileId As Guid = Guid.Empty
         ' A blank, unparsable or all-zero ID gets a fresh Guid. Any other ID is kept, so saving an
         ' existing entry keeps its identity.
-        Guid.TryParse(txtQBFileID.Text, tmpGuid)
-        If String.IsNullOrEmpty(txtQBFileID.Text) Or tmpGuid = Guid.Empty Then
+        Guid.TryParse(txtQBFileID.Text, fileId)
+        If String.IsNullOrEmpty(txtQBFileID.Text) Or fileId = Guid.Empty Then
             currentQBFileInfo.Id = Guid.NewGuid
         Else
-            currentQBFileInfo.Id = tmpGuid
+            currentQBFileInfo.Id = fileId
         End If
         currentQBFileInfo.QBCompanyname = txtQBCompanyName.Text
         currentQBFileInfo.QBPathOrRealm = txtQBPathOrRealm.Text

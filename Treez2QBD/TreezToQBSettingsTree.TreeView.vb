@@ -91,9 +91,9 @@ Partial Public Class TreezToQBSettingsTree
                                 ' FindString returns the first item whose text starts with this
                                 ' name, ignoring case. The loop further down reselects by exact
                                 ' path, so that path match is what finally holds.
-                                Dim qbInt = lbQBFiles.FindString(QBFile.Single.QBCompanyname)
-                                If Not lbQBFiles.SelectedIndex = qbInt Then
-                                    lbQBFiles.SelectedIndex = qbInt
+                                Dim qbFileIndex = lbQBFiles.FindString(QBFile.Single.QBCompanyname)
+                                If Not lbQBFiles.SelectedIndex = qbFileIndex Then
+                                    lbQBFiles.SelectedIndex = qbFileIndex
                                 End If
                                 UpdateDeskTopScreenFields()
                                 txtQBFileID.Text = QBFile.Single.Id.Value.ToString
