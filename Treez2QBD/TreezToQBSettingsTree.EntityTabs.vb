@@ -464,7 +464,7 @@ Partial Public Class TreezToQBSettingsTree
             Dim cmb As ComboBox = TryCast(sender, ComboBox)
             'Get the item from the collection.
             Dim objComboItem As Object = cmb.Items(e.Index)
-            Dim strItemText As String = CType(cmb.GetItemText(objComboItem), String)
+            Dim strItemText As String = cmb.GetItemText(objComboItem)
 
             'Using the DrawString method, draw each item in the combo box.
             e.DrawBackground()

@@ -32,9 +32,9 @@ Partial Public Class TreezToQBSettingsTree
             Catch iox As AccessViolationException
                 ' Rethrowing with only the stack trace means the outer message box shows that
                 ' trace as its message text.
-                Throw New Exception(iox.StackTrace.ToString)
+                Throw New Exception(iox.StackTrace)
             Catch ex As Exception
-                Throw New Exception(ex.StackTrace.ToString)
+                Throw New Exception(ex.StackTrace)
             End Try
             Exit Sub
         Catch ex As Exception
