@@ -217,7 +217,6 @@ Partial Public Class TreezToQBSettingsTree
     End Sub
 
     Private Sub btnCashDropRefresh_Click(sender As Object, e As EventArgs) Handles btnCashDropRefresh.Click
-        Dim message As String = ""
         Try
             ' Call Treez API to get the list of Cash Movement From/To Accounts and create cross-ref if needed.
             TreezToQBMethodHelper.TreezAPI = New Treez_3_API_Helper.TreezAPI(TreezToQBMethodHelper.isTreez3Sandbox, TreezToQBMethodHelper.webServiceDomain)

@@ -378,9 +378,6 @@ Partial Public Class TreezToQBSettingsTree
 
     Private Sub lbQBFiles_SelectedIndexChanged(sender As Object, e As EventArgs) Handles lbQBFiles.SelectedIndexChanged
         If Not initializing Then
-            Dim msg As String = ""
-
-            msg = ""
             'Check for Changes and prompt to Save.
             btnQBSaveFiles.Enabled = True
 
