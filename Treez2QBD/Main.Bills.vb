@@ -139,20 +139,20 @@ Partial Public Class Main
                                 demoLoc = entity.TreezLocation
                             End If
 
-                            Dim Genericthings As List(Of TreezAPI.Invoice)
+                            Dim invoiceLines As List(Of TreezAPI.Invoice)
 
                             ' A new API client is created for each day.
                             TreezAPI = New TreezAPI(isTreez3Sandbox, webServiceDomain)
                             ' This returns the invoices for one store on one day. Each entry
                             ' carries a single item line with its own ItemName, LineAmount and
                             ' LineExciseTaxAmount.
-                            Genericthings = TreezAPI.GetInvoices(entity.TreezAPIStoreID.Value, dteStart)
+                            invoiceLines = TreezAPI.GetInvoices(entity.TreezAPIStoreID.Value, dteStart)
 
-                            If Genericthings.Count > 0 Then
+                            If invoiceLines.Count > 0 Then
 
-                                For Each Genericthing As TreezAPI.Invoice In Genericthings
+                                For Each invoiceLine As TreezAPI.Invoice In invoiceLines
 
-                                    If Not String.IsNullOrEmpty(Genericthing.Vendor.Trim()) Then
+                                    If Not String.IsNullOrEmpty(invoiceLine.Vendor.Trim()) Then
 
                                         ' Created on first use, so the Find below always has a
                                         ' list.
@@ -162,7 +162,7 @@ Partial Public Class Main
 
                                         ' The lookup is exact and case-sensitive on the trimmed
                                         ' name, although the list is sorted ignoring case.
-                                        vendorXrefEntry = entity.VendorXref.Find(Function(item) item.TreezValue = Genericthing.Vendor.Trim)
+                                        vendorXrefEntry = entity.VendorXref.Find(Function(item) item.TreezValue = invoiceLine.Vendor.Trim)
 
                                         'Vendor xref
                                         If vendorXrefEntry Is Nothing Then
@@ -172,7 +172,7 @@ Partial Public Class Main
                                             ' With vendor mapping on, this run then reports the
                                             ' vendor as unmapped.
                                             vendorXrefEntry = New TreezXref()
-                                            vendorXrefEntry.TreezValue = Genericthing.Vendor.Trim()
+                                            vendorXrefEntry.TreezValue = invoiceLine.Vendor.Trim()
                                             entity.VendorXref.Add(vendorXrefEntry)
 
                                             entity.VendorXref.Sort(Function(x, y) x.TreezValue.ToUpper().CompareTo(y.TreezValue.ToUpper()))
@@ -206,7 +206,7 @@ Partial Public Class Main
                                         ' An empty result sends this line to the Else branch near
                                         ' the end, which skips it and clears bValidBill and
                                         ' bProcessed.
-                                        vendorFullName = AdjustVendorName(Genericthing.Vendor.Trim())
+                                        vendorFullName = AdjustVendorName(invoiceLine.Vendor.Trim())
 
                                         ' With vendor mapping on, the QB vendor comes only from
                                         ' the mapped QBListID. A missing mapping, or a ListID that
@@ -216,15 +216,15 @@ Partial Public Class Main
                                         ' vendorNames for the popup after all days.
                                         If entity.BillUseVendorMap.HasValue AndAlso entity.BillUseVendorMap.Value Then
                                             If String.IsNullOrEmpty(vendorXrefEntry.QBListID) Then
-                                                Dim foundEntry As String = vendorNames.Find(Function(name) name = Genericthing.Vendor.Trim())
+                                                Dim foundEntry As String = vendorNames.Find(Function(name) name = invoiceLine.Vendor.Trim())
 
                                                 If foundEntry Is Nothing Then
-                                                    vendorNames.Add(Genericthing.Vendor.Trim)
+                                                    vendorNames.Add(invoiceLine.Vendor.Trim)
                                                 End If
 
-                                                msg = "Vendor Mapping is enabled and a QB Vendor is not mapped to Treez Vendor '" & Genericthing.Vendor.Trim() & "'. Update the mapping settings and reprocess Bills."
+                                                msg = "Vendor Mapping is enabled and a QB Vendor is not mapped to Treez Vendor '" & invoiceLine.Vendor.Trim() & "'. Update the mapping settings and reprocess Bills."
                                                 summaryList.Add(entity.EntityName, entity.TreezAPIStoreID.Value.ToString(), "Bills", dteStart, msg)
-                                                LogEntry(logFile, entity.EntityName & " Vendor Mapping is enabled and a QB Vendor is not mapped to Treez Vendor '" & Genericthing.Vendor.Trim() & "'. Update the mapping settings and reprocess Bills.", False)
+                                                LogEntry(logFile, entity.EntityName & " Vendor Mapping is enabled and a QB Vendor is not mapped to Treez Vendor '" & invoiceLine.Vendor.Trim() & "'. Update the mapping settings and reprocess Bills.", False)
                                                 vendorFullName = ""
                                             Else
                                                 ' Validate mapping
@@ -234,22 +234,22 @@ Partial Public Class Main
                                                 ' the vendor was not found.
                                                 vendor = vendorQuery.QuerySingle(qbconn, qbResponse)
                                                 If String.IsNullOrEmpty(vendor.Name) Then
-                                                    Dim foundEntry As String = vendorNames.Find(Function(name) name = Genericthing.Vendor.Trim())
+                                                    Dim foundEntry As String = vendorNames.Find(Function(name) name = invoiceLine.Vendor.Trim())
 
                                                     If foundEntry Is Nothing Then
-                                                        vendorNames.Add(Genericthing.Vendor.Trim)
+                                                        vendorNames.Add(invoiceLine.Vendor.Trim)
                                                     End If
 
-                                                    msg = "The QB Vendor mapped to Treez Vendor '" & Genericthing.Vendor.Trim() & "' is not in QuickBooks. Update the mapping settings and reprocess Bills."
+                                                    msg = "The QB Vendor mapped to Treez Vendor '" & invoiceLine.Vendor.Trim() & "' is not in QuickBooks. Update the mapping settings and reprocess Bills."
                                                     summaryList.Add(entity.EntityName, entity.TreezAPIStoreID.Value.ToString(), "Bills", dteStart, msg)
-                                                    LogEntry(logFile, entity.EntityName & " The QB Vendor mapped to Treez Vendor '" & Genericthing.Vendor.Trim() & "' is not in QuickBooks. Update the mapping settings and reprocess Bills.", False)
+                                                    LogEntry(logFile, entity.EntityName & " The QB Vendor mapped to Treez Vendor '" & invoiceLine.Vendor.Trim() & "' is not in QuickBooks. Update the mapping settings and reprocess Bills.", False)
                                                     vendorFullName = ""
                                                 Else
                                                     vendorFullName = vendor.Name
                                                     ' This case-insensitive comparison only decides
                                                     ' whether the mapping is logged.
-                                                    If Genericthing.Vendor.Trim().ToUpper() <> vendorFullName.ToUpper() Then
-                                                        msg = "Treez Vendor '" & Genericthing.Vendor.Trim() & "' is mapped to QB Vendor '" & vendorFullName & "'"
+                                                    If invoiceLine.Vendor.Trim().ToUpper() <> vendorFullName.ToUpper() Then
+                                                        msg = "Treez Vendor '" & invoiceLine.Vendor.Trim() & "' is mapped to QB Vendor '" & vendorFullName & "'"
                                                         summaryList.Add(entity.EntityName, entity.TreezAPIStoreID.Value.ToString, "Bills", dteStart, msg)
                                                         LogEntry(logFile, entity.EntityName & " " & msg, False)
                                                     End If
@@ -274,10 +274,10 @@ Partial Public Class Main
 
                                                 If String.IsNullOrEmpty(vendor.Name) Then
 
-                                                    If Genericthing.Vendor.Trim() <> vendorFullName Then
-                                                        msg = "Full Treez Vendor '" & Genericthing.Vendor.Trim() & "' is not in QuickBooks. Vendor will be added as '" & vendorFullName & "'."
+                                                    If invoiceLine.Vendor.Trim() <> vendorFullName Then
+                                                        msg = "Full Treez Vendor '" & invoiceLine.Vendor.Trim() & "' is not in QuickBooks. Vendor will be added as '" & vendorFullName & "'."
                                                         summaryList.Add(entity.EntityName, entity.TreezAPIStoreID.Value.ToString, "Bills", dteStart, msg)
-                                                        LogEntry(logFile, entity.EntityName & " Full Treez Vendor '" & Genericthing.Vendor.Trim() & "' is not in QuickBooks. Vendor will be added as '" & vendorFullName & "'.", False)
+                                                        LogEntry(logFile, entity.EntityName & " Full Treez Vendor '" & invoiceLine.Vendor.Trim() & "' is not in QuickBooks. Vendor will be added as '" & vendorFullName & "'.", False)
                                                     Else
                                                         msg = "Vendor '" & vendorFullName & "' is not in QuickBooks. Vendor will be added."
                                                         summaryList.Add(entity.EntityName, entity.TreezAPIStoreID.Value.ToString, "Bills", dteStart, msg)
@@ -291,9 +291,9 @@ Partial Public Class Main
 
                                                     ' The full Treez name is kept as a vendor note only
                                                     ' when the QuickBooks name differs from it.
-                                                    If Genericthing.Vendor.Trim() <> vendorFullName Then
+                                                    If invoiceLine.Vendor.Trim() <> vendorFullName Then
                                                         Dim additionalNote As New QBSDKHelper.QBAdditionalNote
-                                                        additionalNote.Note = "Full Treez Vendor Name: " & Genericthing.Vendor.Trim
+                                                        additionalNote.Note = "Full Treez Vendor Name: " & invoiceLine.Vendor.Trim
                                                         vendor.AdditionalNotesList.Add(additionalNote)
                                                     End If
 
@@ -352,23 +352,23 @@ Partial Public Class Main
                                             ' memo. If there is no vendor invoice, the PO becomes
                                             ' the ref and the memo is empty.
                                             If entity.BillTreezPORefNum.Value Then
-                                                billRefNumber = Genericthing.TreezPO
-                                                billMemo = Genericthing.VendorInvoice
+                                                billRefNumber = invoiceLine.TreezPO
+                                                billMemo = invoiceLine.VendorInvoice
                                             Else
-                                                If String.IsNullOrEmpty(Genericthing.VendorInvoice) Then
-                                                    billRefNumber = Genericthing.TreezPO
+                                                If String.IsNullOrEmpty(invoiceLine.VendorInvoice) Then
+                                                    billRefNumber = invoiceLine.TreezPO
                                                     msg = "Vendor Invoice (Treez External ID) is not provided. Using the Treez PO Number '" & billRefNumber & "' as the Vendor Invoice"
                                                     summaryList.Add(entity.EntityName, entity.TreezAPIStoreID.Value.ToString, "Bills", dteStart, msg)
                                                     LogEntry(logFile, "Vendor Invoice (Treez External ID) is not provided. Using the Treez PO Number " & billRefNumber & " as the Vendor Invoice", False)
                                                     billMemo = ""
                                                 Else
-                                                    billRefNumber = Genericthing.VendorInvoice
-                                                    billMemo = Genericthing.TreezPO
+                                                    billRefNumber = invoiceLine.VendorInvoice
+                                                    billMemo = invoiceLine.TreezPO
                                                 End If
                                             End If
 
                                             ' Process Bill
-                                            If String.IsNullOrEmpty(previousVendorName) Or previousVendorName <> Genericthing.Vendor Or (previousBillRefNumber Is Nothing OrElse previousBillRefNumber <> billRefNumber) Then
+                                            If String.IsNullOrEmpty(previousVendorName) Or previousVendorName <> invoiceLine.Vendor Or (previousBillRefNumber Is Nothing OrElse previousBillRefNumber <> billRefNumber) Then
                                                 ' The pending bill is sent only if one was built and
                                                 ' neither its lookup nor its lines cleared bProcessed.
                                                 ' Otherwise its lines are dropped, and bProcessed is
@@ -472,10 +472,10 @@ Partial Public Class Main
                                                     End Try
                                                 End If
 
-                                                msg = "Processing Bill for Vendor '" & Genericthing.Vendor.Trim & "'"
+                                                msg = "Processing Bill for Vendor '" & invoiceLine.Vendor.Trim & "'"
                                                 summaryList.Add(entity.EntityName, entity.TreezAPIStoreID.Value.ToString, "Bills", dteStart, msg)
-                                                LogEntry(logFile, "Processing " & entity.EntityName & " Bill for " & dteStart.ToShortDateString() & ", Vendor " & Genericthing.Vendor.Trim, False)
-                                                lblStatus.Text = "Processing " & entity.EntityName & " Bill for " & dteStart.ToShortDateString() & ", Vendor " & Genericthing.Vendor.Trim
+                                                LogEntry(logFile, "Processing " & entity.EntityName & " Bill for " & dteStart.ToShortDateString() & ", Vendor " & invoiceLine.Vendor.Trim, False)
+                                                lblStatus.Text = "Processing " & entity.EntityName & " Bill for " & dteStart.ToShortDateString() & ", Vendor " & invoiceLine.Vendor.Trim
                                                 lblStatus.Refresh()
 
                                                 bill = Nothing
@@ -595,25 +595,25 @@ Partial Public Class Main
                                                         End If
                                                     Else
                                                         If foundBill Then
-                                                            msg = "WARNING - Bill is not created QuickBooks. Bill exists For Vendor '" & Genericthing.Vendor & "', bill Ref '" & billRefNumber & "' on " & dteStart.ToShortDateString
+                                                            msg = "WARNING - Bill is not created QuickBooks. Bill exists For Vendor '" & invoiceLine.Vendor & "', bill Ref '" & billRefNumber & "' on " & dteStart.ToShortDateString
                                                             summaryList.Add(entity.EntityName, entity.TreezAPIStoreID.Value.ToString, "Bills", dteStart, msg)
                                                             summaryErrorList.Add(entity.EntityName, entity.TreezAPIStoreID.Value.ToString, "Bills", dteStart, msg)
-                                                            LogEntry(logFile, "WARNING - Bill is not created QuickBooks. Bill exists For Vendor " & Genericthing.Vendor & ", bill Ref " & billRefNumber & " on " & dteStart.ToShortDateString, False)
-                                                            LogEntry(logErrorFile, "WARNING - Bill is not created QuickBooks. Bill exists For Vendor " & Genericthing.Vendor & ", bill Ref " & billRefNumber & " on " & dteStart.ToShortDateString, True)
+                                                            LogEntry(logFile, "WARNING - Bill is not created QuickBooks. Bill exists For Vendor " & invoiceLine.Vendor & ", bill Ref " & billRefNumber & " on " & dteStart.ToShortDateString, False)
+                                                            LogEntry(logErrorFile, "WARNING - Bill is not created QuickBooks. Bill exists For Vendor " & invoiceLine.Vendor & ", bill Ref " & billRefNumber & " on " & dteStart.ToShortDateString, True)
                                                         Else
-                                                            msg = "WARNING - Bill is not created: Vendor '" & Genericthing.Vendor & "' is not in QuickBooks And could not be added."
+                                                            msg = "WARNING - Bill is not created: Vendor '" & invoiceLine.Vendor & "' is not in QuickBooks And could not be added."
                                                             summaryList.Add(entity.EntityName, entity.TreezAPIStoreID.Value.ToString, "Bills", dteStart, msg)
                                                             summaryErrorList.Add(entity.EntityName, entity.TreezAPIStoreID.Value.ToString, "Bills", dteStart, msg)
-                                                            LogEntry(logFile, "WARNING - Bill is not created: Vendor " & Genericthing.Vendor & " is not in QuickBooks And could not be added.", False)
-                                                            LogEntry(logErrorFile, "WARNING - Bill is not created: Vendor " & Genericthing.Vendor & " is not in QuickBooks And could not be added.", True)
+                                                            LogEntry(logFile, "WARNING - Bill is not created: Vendor " & invoiceLine.Vendor & " is not in QuickBooks And could not be added.", False)
+                                                            LogEntry(logErrorFile, "WARNING - Bill is not created: Vendor " & invoiceLine.Vendor & " is not in QuickBooks And could not be added.", True)
                                                         End If
                                                     End If 'Add Bill
                                                 Else
-                                                    msg = "Bill Is Not created: Treez Data for Vendor '" & Genericthing.Vendor & "' does Not have a Bill Ref (Treez External ID)"
+                                                    msg = "Bill Is Not created: Treez Data for Vendor '" & invoiceLine.Vendor & "' does Not have a Bill Ref (Treez External ID)"
                                                     summaryList.Add(entity.EntityName, entity.TreezAPIStoreID.Value.ToString, "Bills", dteStart, msg)
                                                     summaryErrorList.Add(entity.EntityName, entity.TreezAPIStoreID.Value.ToString, "Bills", dteStart, msg)
-                                                    LogEntry(logFile, "Bill Is Not created: Treez Data for Vendor " & Genericthing.Vendor & " on " & dteStart.ToShortDateString() & " does Not have a Bill Ref (Treez External ID)", False)
-                                                    LogEntry(logErrorFile, "Bill Is Not created Treez Data for Vendor " & Genericthing.Vendor & " on " & dteStart.ToShortDateString() & " does Not have a Bill Ref (Treez External ID)", True)
+                                                    LogEntry(logFile, "Bill Is Not created: Treez Data for Vendor " & invoiceLine.Vendor & " on " & dteStart.ToShortDateString() & " does Not have a Bill Ref (Treez External ID)", False)
+                                                    LogEntry(logErrorFile, "Bill Is Not created Treez Data for Vendor " & invoiceLine.Vendor & " on " & dteStart.ToShortDateString() & " does Not have a Bill Ref (Treez External ID)", True)
                                                     bValidBill = False
                                                     bProcessed = False
                                                 End If
@@ -624,7 +624,7 @@ Partial Public Class Main
                                                 ' bill open a fresh expense line without closing
                                                 ' one.
                                                 previousBillRefNumber = billRefNumber
-                                                previousVendorName = Genericthing.Vendor
+                                                previousVendorName = invoiceLine.Vendor
                                                 previousItemName = Nothing
                                             End If
 
@@ -635,7 +635,7 @@ Partial Public Class Main
                                                 ' row with the same item are summed into one.
                                                 ' Example: item A at 10.005 and 5.00, then item B at
                                                 ' 3.00, give lines of 15.01 and 3.00.
-                                                If Not previousItemName Is Nothing AndAlso previousItemName <> Genericthing.ItemName Then
+                                                If Not previousItemName Is Nothing AndAlso previousItemName <> invoiceLine.ItemName Then
                                                     bill.LineExpenseList.Add(l_BillExpenseLine)
                                                     l_BillExpenseLine = Nothing
                                                 End If
@@ -646,16 +646,16 @@ Partial Public Class Main
                                                 ' from being added when it is next sent, and
                                                 ' bValidBill False stops BillLastProcessed from
                                                 ' moving.
-                                                If Genericthing.LineAmount < 0 Or Genericthing.LineExciseTaxAmount < 0 Then
+                                                If invoiceLine.LineAmount < 0 Or invoiceLine.LineExciseTaxAmount < 0 Then
 
-                                                    If Genericthing.LineAmount = -1 Or Genericthing.LineExciseTaxAmount = -1 Then
+                                                    If invoiceLine.LineAmount = -1 Or invoiceLine.LineExciseTaxAmount = -1 Then
                                                         msg = "Treez amount is missing, open a ticket with Treez about the missing data."
                                                     Else
                                                         msg = "Treez amount is less than zero."
                                                     End If
                                                     ' The popup appears only when dialogs are shown
                                                     ' and ItemName is non-blank.
-                                                    If Not hideGUI AndAlso Not String.IsNullOrEmpty(Genericthing.ItemName.Trim) Then
+                                                    If Not hideGUI AndAlso Not String.IsNullOrEmpty(invoiceLine.ItemName.Trim) Then
                                                         MessageBox.Show(msg, "Amount Data Error", MessageBoxButtons.OK)
                                                     End If
                                                     summaryList.Add(entity.EntityName, entity.TreezAPIStoreID.Value.ToString(), "Bills", dteStart, msg)
@@ -680,34 +680,34 @@ Partial Public Class Main
                                                     End If
 
                                                     ' Item xref
-                                                    Dim matchings = entity.ProductXref.Where(Function(b) b.TreezValue = Genericthing.ItemName)
+                                                    Dim matchings = entity.ProductXref.Where(Function(b) b.TreezValue = invoiceLine.ItemName)
                                                     If matchings.Count = 1 Then
                                                         l_BillExpenseLine.AccountRef.ListID = matchings.Single().QBInventoryAssetListID
                                                     Else
-                                                        msg = "Bill is not created Treez. Data for Vendor '" & Genericthing.Vendor & "'. Inventory Asset for '" & Genericthing.ItemName & "' is missing."
+                                                        msg = "Bill is not created Treez. Data for Vendor '" & invoiceLine.Vendor & "'. Inventory Asset for '" & invoiceLine.ItemName & "' is missing."
                                                         summaryList.Add(entity.EntityName, entity.TreezAPIStoreID.Value.ToString(), "Bills", dteStart, msg)
                                                         summaryErrorList.Add(entity.EntityName, entity.TreezAPIStoreID.Value.ToString(), "Bills", dteStart, msg)
-                                                        LogEntry(logFile, "Bill is not created. Treez Data for Vendor " & Genericthing.Vendor & " on " & dteStart.ToShortDateString(), False)
-                                                        LogEntry(logErrorFile, "Bill is not created. Treez Data for Vendor " & Genericthing.Vendor & " on " & dteStart.ToShortDateString(), True)
+                                                        LogEntry(logFile, "Bill is not created. Treez Data for Vendor " & invoiceLine.Vendor & " on " & dteStart.ToShortDateString(), False)
+                                                        LogEntry(logErrorFile, "Bill is not created. Treez Data for Vendor " & invoiceLine.Vendor & " on " & dteStart.ToShortDateString(), True)
                                                         If matchings.Count = 0 Then
-                                                            LogEntry(logFile, "Inventory Asset for '" & Genericthing.ItemName & "' is missing.", False)
-                                                            LogEntry(logErrorFile, "Inventory Asset for '" & Genericthing.ItemName & "' is missing.", True)
+                                                            LogEntry(logFile, "Inventory Asset for '" & invoiceLine.ItemName & "' is missing.", False)
+                                                            LogEntry(logErrorFile, "Inventory Asset for '" & invoiceLine.ItemName & "' is missing.", True)
                                                         Else
-                                                            LogEntry(logFile, "Multiple Inventory Asset entries for '" & Genericthing.ItemName & "'.", False)
+                                                            LogEntry(logFile, "Multiple Inventory Asset entries for '" & invoiceLine.ItemName & "'.", False)
                                                         End If
-                                                        LogEntry(logFile, "Bill Not created. Treez Product Type '" & Genericthing.ItemName & "' is mapped incorrectly.", False)
-                                                        LogEntry(logErrorFile, "Bill Not created. Treez Product Type '" & Genericthing.ItemName & "' is mapped incorrectly.", True)
+                                                        LogEntry(logFile, "Bill Not created. Treez Product Type '" & invoiceLine.ItemName & "' is mapped incorrectly.", False)
+                                                        LogEntry(logErrorFile, "Bill Not created. Treez Product Type '" & invoiceLine.ItemName & "' is mapped incorrectly.", True)
                                                         bValidBill = False
                                                         bProcessed = False
                                                     End If
                                                     ' previousItemName is set only when a line is
                                                     ' opened, so it always names the item of
                                                     ' l_BillExpenseLine.
-                                                    previousItemName = Genericthing.ItemName
+                                                    previousItemName = invoiceLine.ItemName
                                                 End If
 
-                                                Dim dLineAmount As Decimal = Genericthing.LineAmount
-                                                Dim dLineExciseTaxAmount As Decimal = Genericthing.LineExciseTaxAmount
+                                                Dim dLineAmount As Decimal = invoiceLine.LineAmount
+                                                Dim dLineExciseTaxAmount As Decimal = invoiceLine.LineExciseTaxAmount
                                                 ' Each Treez amount is rounded to cents, with halves
                                                 ' away from zero, before it is added. A bill total
                                                 ' can therefore differ from rounding the raw sum.
@@ -727,11 +727,11 @@ Partial Public Class Main
                                             ' here.
                                             If entity.BillUseVendorMap.HasValue AndAlso entity.BillUseVendorMap.Value Then
                                             Else
-                                                msg = "Treez adjusted vendor is blank (Starts with a "":""?). PO ID '" & Genericthing.Vendor.Trim() & "' is not processed"
+                                                msg = "Treez adjusted vendor is blank (Starts with a "":""?). PO ID '" & invoiceLine.Vendor.Trim() & "' is not processed"
                                                 summaryList.Add(entity.EntityName, entity.TreezAPIStoreID.Value.ToString(), "Bills", dteStart, msg)
                                                 summaryErrorList.Add(entity.EntityName, entity.TreezAPIStoreID.Value.ToString(), "Bills", dteStart, msg)
-                                                LogEntry(logFile, "Treez adjusted vendor is blank (Starts with "":""?). PO ID " & Genericthing.Vendor.Trim() & " is not processed", False)
-                                                LogEntry(logErrorFile, "Treez adjusted vendor is blank (Starts with "":""?). PO ID " & Genericthing.Vendor.Trim() & " is not processed", True)
+                                                LogEntry(logFile, "Treez adjusted vendor is blank (Starts with "":""?). PO ID " & invoiceLine.Vendor.Trim() & " is not processed", False)
+                                                LogEntry(logErrorFile, "Treez adjusted vendor is blank (Starts with "":""?). PO ID " & invoiceLine.Vendor.Trim() & " is not processed", True)
                                             End If
                                             bValidBill = False
                                             bProcessed = False
