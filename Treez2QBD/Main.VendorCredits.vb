@@ -35,9 +35,9 @@ Partial Public Class Main
         Dim Vendor As New QBSDKHelperV2.QBSDKHelper.Vendor
         Dim TreezXref As TreezToQBClassHelper.TreezXref
 
-        ' CurrVendorCredit and QBVendorCreditNumber together form the key of the credit group
+        ' CurrVendorName and QBVendorCreditNumber together form the key of the credit group
         ' being built. They are part of the per-day reset.
-        Dim CurrVendorCredit As String = ""
+        Dim CurrVendorName As String = ""
         Dim QBVendorFullName As String = ""
         Dim vendorKey As String = ""
         Dim TreezVendorCreditNumber As String = Nothing
@@ -140,7 +140,7 @@ Partial Public Class Main
 
                         ' Per-day state is cleared so that amounts and a pending credit never
                         ' cross into the next day, and the day's first row always starts a group.
-                        CurrVendorCredit = ""
+                        CurrVendorName = ""
                         QBVendorCreditNumber = Nothing
                         VendorCredit = Nothing
                         ExpenseLine = Nothing
@@ -285,7 +285,7 @@ Partial Public Class Main
                                         If Not String.IsNullOrEmpty(QBVendorFullName) Then
                                             ' The lookup and add are skipped when QBVendorFullName
                                             ' equals the vendor stored for the current group.
-                                            If CurrVendorCredit <> QBVendorFullName Then
+                                            If CurrVendorName <> QBVendorFullName Then
                                                 'does this vendor exists in QB - exists and mapped, or exists and added
                                                 Dim vq As New QBSDKHelper.VendorQuery
                                                 vq.FullNameList.Add(QBVendorFullName)
@@ -403,7 +403,7 @@ Partial Public Class Main
                                             '     Create Vendor Credit Header, current Vendor Credit is blank (start) or new Vendor Credit
                                             '             SO saving totals, going to next Vendor Credit, OR have processed the last invoice
 
-                                            If String.IsNullOrEmpty(CurrVendorCredit) Or CurrVendorCredit <> treezVendorCredit.Vendor.Trim Or (QBVendorCreditNumber Is Nothing OrElse QBVendorCreditNumber <> TreezVendorCreditNumber) Then
+                                            If String.IsNullOrEmpty(CurrVendorName) Or CurrVendorName <> treezVendorCredit.Vendor.Trim Or (QBVendorCreditNumber Is Nothing OrElse QBVendorCreditNumber <> TreezVendorCreditNumber) Then
                                                 ' This block runs on a group change: the first row,
                                                 ' a trimmed vendor that differs from the group's
                                                 ' vendor, or a credit number that differs from the
@@ -486,12 +486,12 @@ Partial Public Class Main
                                                         ' An exception while writing flags the run and keeps
                                                         ' the credit out. process is set back to true when
                                                         ' the new group starts below.
-                                                        msg = String.Concat("Exception error while processing Vendor Credit for Vendor '", CurrVendorCredit, "'. See logs for more information.")
+                                                        msg = String.Concat("Exception error while processing Vendor Credit for Vendor '", CurrVendorName, "'. See logs for more information.")
                                                         summaryList.Add(entity.EntityName, entity.TreezAPIStoreID.Value.ToString, "Vendor Credits", VendorCreditProcessDate, msg)
                                                         summaryErrorList.Add(entity.EntityName, entity.TreezAPIStoreID.Value.ToString, "Vendor Credits", VendorCreditProcessDate, msg)
-                                                        CommonMethod.LogEntry(logFile, String.Concat("QuickBooks SDK error while processing ", entity.EntityName, " Vendor Credit for Vendor ", CurrVendorCredit, " on ", VendorCreditProcessDate.ToShortDateString), False)
+                                                        CommonMethod.LogEntry(logFile, String.Concat("QuickBooks SDK error while processing ", entity.EntityName, " Vendor Credit for Vendor ", CurrVendorName, " on ", VendorCreditProcessDate.ToShortDateString), False)
                                                         CommonMethod.LogEntry(logFile, String.Concat("Error message: ", ex.Message), False)
-                                                        CommonMethod.LogEntry(logErrorFile, String.Concat("QuickBooks SDK error while processing ", entity.EntityName, " Vendor Credit for Vendor ", CurrVendorCredit, " on ", VendorCreditProcessDate.ToShortDateString), True)
+                                                        CommonMethod.LogEntry(logErrorFile, String.Concat("QuickBooks SDK error while processing ", entity.EntityName, " Vendor Credit for Vendor ", CurrVendorName, " on ", VendorCreditProcessDate.ToShortDateString), True)
                                                         CommonMethod.LogEntry(logErrorFile, String.Concat("Error message: ", ex.Message), True)
                                                         If Not ex.InnerException Is Nothing Then
                                                             If Not String.IsNullOrEmpty(ex.InnerException.Message) Then CommonMethod.LogEntry(logErrorFile, String.Concat(vbTab, "Inner Exception: ", ex.InnerException.Message), True)
@@ -719,7 +719,7 @@ Partial Public Class Main
                                                 ' the header step and add lines to VendorCredit, or
                                                 ' to nothing when it is Nothing.
                                                 QBVendorCreditNumber = TreezVendorCreditNumber
-                                                CurrVendorCredit = treezVendorCredit.Vendor.Trim
+                                                CurrVendorName = treezVendorCredit.Vendor.Trim
                                                 ' Clearing CurrProduct makes the first row of the
                                                 ' group open a fresh expense line instead of closing
                                                 ' one.
@@ -887,12 +887,12 @@ Partial Public Class Main
                                             End If
                                         End If
                                     Catch ex As Exception
-                                        msg = String.Concat("Exception error while processing Vendor Credit for Vendor '", CurrVendorCredit, "'. See logs for more information.")
+                                        msg = String.Concat("Exception error while processing Vendor Credit for Vendor '", CurrVendorName, "'. See logs for more information.")
                                         summaryList.Add(entity.EntityName, entity.TreezAPIStoreID.Value.ToString, "Vendor Credits", VendorCreditProcessDate, msg)
                                         summaryErrorList.Add(entity.EntityName, entity.TreezAPIStoreID.Value.ToString, "Vendor Credits", VendorCreditProcessDate, msg)
-                                        CommonMethod.LogEntry(logFile, String.Concat("QuickBooks SDK error while processing ", entity.EntityName, " Vendor Credit for Vendor ", CurrVendorCredit, " on ", VendorCreditProcessDate.ToShortDateString), False)
+                                        CommonMethod.LogEntry(logFile, String.Concat("QuickBooks SDK error while processing ", entity.EntityName, " Vendor Credit for Vendor ", CurrVendorName, " on ", VendorCreditProcessDate.ToShortDateString), False)
                                         CommonMethod.LogEntry(logFile, String.Concat("Error message: ", ex.Message), False)
-                                        CommonMethod.LogEntry(logErrorFile, String.Concat("QuickBooks SDK error while processing ", entity.EntityName, " Vendor Credit for Vendor ", CurrVendorCredit, " on ", VendorCreditProcessDate.ToShortDateString), True)
+                                        CommonMethod.LogEntry(logErrorFile, String.Concat("QuickBooks SDK error while processing ", entity.EntityName, " Vendor Credit for Vendor ", CurrVendorName, " on ", VendorCreditProcessDate.ToShortDateString), True)
                                         CommonMethod.LogEntry(logErrorFile, String.Concat("Error message: ", ex.Message), True)
 
                                         entityOK = False
