@@ -32,13 +32,11 @@ Partial Public Class Main
         ' bill.
         Dim bill As QBSDKHelper.Bill = Nothing
         Dim l_BillExpenseLine As QBSDKHelper.BillExpenseLine = Nothing
-        Dim billExpList As New List(Of QBSDKHelper.BillExpenseLine)
         ' Holds Treez vendor names with a missing or invalid mapping, without duplicates, for the
         ' one popup at the end.
         Dim vendorNames As New List(Of String)
         Dim dteStart As Date
         Dim dteEnd As Date
-        Dim vendorList As New List(Of QBSDKHelper.Vendor)
         Dim vendor As New QBSDKHelper.Vendor()
         Dim vendorXrefEntry As TreezXref
         Dim previousVendorName As String = ""
@@ -126,7 +124,6 @@ Partial Public Class Main
                         previousBillRefNumber = Nothing
                         bill = Nothing
                         l_BillExpenseLine = Nothing
-                        billExpList = New List(Of QBSDKHelper.BillExpenseLine)
                         dAccumCOGSExciseAmount = 0
                         bProcessed = True
                         bAdded = False
@@ -481,7 +478,6 @@ Partial Public Class Main
                                                 bill = Nothing
                                                 l_BillExpenseLine = Nothing
 
-                                                billExpList = New List(Of QBSDKHelper.BillExpenseLine)
                                                 dAccumCOGSExciseAmount = 0
                                                 ' bProcessed goes back to True for the new bill even
                                                 ' if the previous bill failed. bValidBill stays

@@ -25,13 +25,11 @@ Partial Public Class Main
         ' excise and manual sums, and the flags that decide writing and saving the date.
         Dim VendorCredit As QBSDKHelperV2.QBSDKHelper.VendorCredit = Nothing
         Dim ExpenseLine As QBSDKHelperV2.QBSDKHelper.VendorCreditExpenseLine = Nothing
-        Dim ExciseLines As New List(Of QBSDKHelperV2.QBSDKHelper.VendorCreditExpenseLine)
 
         Dim vendorErrorList As New List(Of String)
 
         Dim VendorCreditProcessDate As Date
         Dim VendorCreditLastProcessDate As Date
-        Dim VendorList As New List(Of QBSDKHelperV2.QBSDKHelper.Vendor)
         Dim Vendor As New QBSDKHelperV2.QBSDKHelper.Vendor
         Dim TreezXref As TreezToQBClassHelper.TreezXref
 
@@ -144,7 +142,6 @@ Partial Public Class Main
                         QBVendorCreditNumber = Nothing
                         VendorCredit = Nothing
                         ExpenseLine = Nothing
-                        ExciseLines = New List(Of QBSDKHelperV2.QBSDKHelper.VendorCreditExpenseLine)
                         ExciseAmount = 0
                         ManualCreditAmount = 0
                         RevertCreditAmount = 0
@@ -561,7 +558,6 @@ Partial Public Class Main
                                                     ' for the new group is considered.
                                                     VendorCredit = Nothing
                                                     ExpenseLine = Nothing
-                                                    ExciseLines = New List(Of QBSDKHelperV2.QBSDKHelper.VendorCreditExpenseLine)
                                                     ExciseAmount = 0
                                                     ManualCreditAmount = 0
                                                     RevertCreditAmount = 0
