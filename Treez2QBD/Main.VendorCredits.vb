@@ -365,7 +365,7 @@ Partial Public Class Main
                                             'additional logic to get the Treez Invoice or Internal ID if adding additional info from Treez
                                             '(A) Vendor Credit Ref: Append Vendor Invoice, just Vendor Invoice or just Internal ID
                                             '(B) Memo: append Internal ID if exists
-                                            '20a1 add the treez external id to the memo
+                                            'add the treez external id to the memo
                                             vendorKey = treezVendorCredit.Vendor.Trim
 
                                             ' BillTreezPORefNum must have a value, since .Value is
@@ -440,7 +440,6 @@ Partial Public Class Main
                                                         vq.FullNameList.Add(VendorCredit.VendorRef.FullName)
                                                         If String.IsNullOrEmpty(vq.QuerySingle(qbconn, qbResponse).Name) Then
                                                             'if vendor does not exists - do not add the Vendor Credit
-                                                            '20b2b
                                                             msg = String.Concat("Vendor '", VendorCredit.VendorRef.FullName, "' is not in QuickBooks. Credit Ref '", VendorCredit.RefNumber, "' is not added")
                                                             summaryList.Add(entity.EntityName, entity.TreezAPIStoreID.Value.ToString, "Vendor Credits", VendorCreditProcessDate, msg)
                                                             summaryErrorList.Add(entity.EntityName, entity.TreezAPIStoreID.Value.ToString, "Vendor Credits", VendorCreditProcessDate, msg)
@@ -848,7 +847,6 @@ Partial Public Class Main
                                         Vendor = vq.QuerySingle(qbconn, qbResponse)
                                         If String.IsNullOrEmpty(Vendor.Name) Then
                                             'if vendor does not exists - do not add the vendorCredit
-                                            '20b2b
                                             msg = String.Concat("Vendor '", VendorCredit.VendorRef.FullName, "' is not in QuickBooks. Vendor Credit Ref '", VendorCredit.RefNumber, "' is not added")
                                             summaryList.Add(entity.EntityName, entity.TreezAPIStoreID.Value.ToString, "Vendor Credits", VendorCreditProcessDate, msg)
                                             summaryErrorList.Add(entity.EntityName, entity.TreezAPIStoreID.Value.ToString, "Vendor Credits", VendorCreditProcessDate, msg)
