@@ -106,7 +106,6 @@ Public Class DeleteTransactions
             Dim treezEntity As TreezToQBClassHelper.TreezEntity = treezEntityList(1)
             Dim qbfileinfoList = appSettings.QBFileInfoList.Where(Function(t) t.QBPathOrRealm = treezEntity.QBFullFileName)
             If qbfileinfoList.Count = 1 Then
-                Dim selectedQBFileInfo = qbfileinfoList.Single
                 lblStatus.Text = ""
             Else
                 lblStatus.Text = ""
@@ -481,7 +480,6 @@ Public Class DeleteTransactions
             If billList.Count > 0 Then
                 For x As Integer = billList.Count - 1 To 0 Step -1
                     Dim bill As QBSDKHelperV2.QBSDKHelper.Bill = billList(x)
-                    Dim foundMatchingClass As Boolean = False
 
                     ' check if the memo either contains the vendor invoice number or was one treez created
                     If Not bill.Memo.ToUpper.Contains("TreezVendorInvoice".ToUpper) Then
@@ -584,7 +582,6 @@ Public Class DeleteTransactions
             If creditMemoList.Count > 0 Then
                 For x As Integer = creditMemoList.Count - 1 To 0 Step -1
                     Dim creditMemo As QBSDKHelperV2.QBSDKHelper.VendorCredit = creditMemoList(x)
-                    Dim foundMatchingClass As Boolean = False
 
                     ' check if the memo either contains the vendor invoice number or was one treez created
                     If Not creditMemo.Memo.ToUpper.Contains("TreezVendorCredit".ToUpper) Then

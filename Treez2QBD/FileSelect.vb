@@ -141,8 +141,6 @@ Partial Public Class FileSelect
                 lstFileList.Items.Add(sFile)
             Next
 
-            Dim fileCount As Integer = 0
-
         Catch ex As Exception
             MessageBox.Show("An error occured for this folder. Try another folder.")
         End Try

@@ -414,7 +414,6 @@ Public Class PaymentItemMap
         ' All checks run on a row before the loop stops at the first row with a problem. One bad
         ' row can therefore raise several message boxes.
         Dim returnValue As Boolean = True
-        Dim isNewRow As Boolean = True
         Dim rowIdx As Integer
         For rowIdx = 0 To dgvPaymentItemMap.Rows.Count - 1
             Dim row As DataGridViewRow = dgvPaymentItemMap.Rows(rowIdx)

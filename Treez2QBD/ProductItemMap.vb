@@ -515,7 +515,6 @@ Public Class ProductItemMap
     ''' <returns>True/False </returns>
     Private Function ValidateGrid() As Boolean
         Dim isGridValid As Boolean = True
-        Dim currentRowIsValid As Boolean = True
         Dim dgvRow As DataGridViewRow
         Dim dgvRowCnt As Integer
 
