@@ -87,12 +87,12 @@ Partial Public Class FileSelect
                 End If
 
             Catch ex As System.AccessViolationException
-                MsgBox(ex.StackTrace.ToString, vbApplicationModal)
+                MsgBox(ex.StackTrace, vbApplicationModal)
                 blnErr = True
 
 
             Catch ex As Exception
-                MsgBox(ex.StackTrace.ToString, vbApplicationModal)
+                MsgBox(ex.StackTrace, vbApplicationModal)
                 blnErr = True
 
             Finally
