@@ -46,7 +46,7 @@ Partial Public Class FileSelect
 
 
             'Create the folder browser dialog.
-            Dim openFileDlg As New FolderBrowserDialog
+            Dim folderBrowserDlg As New FolderBrowserDialog
 
             ' Continue stays off until an entry is picked in the list.
             btnContinue.Enabled = False
@@ -56,17 +56,17 @@ Partial Public Class FileSelect
 
                 'If a folder was browsed before, use it as the default
                 If My.Settings.LastBrowsedFolder <> "" Then
-                    openFileDlg.SelectedPath = My.Settings.LastBrowsedFolder
+                    folderBrowserDlg.SelectedPath = My.Settings.LastBrowsedFolder
                 End If
 
-                openFileDlg.ShowNewFolderButton = False
+                folderBrowserDlg.ShowNewFolderButton = False
 
                 'Display the folder browser dialog box.
-                openResult = openFileDlg.ShowDialog()
+                openResult = folderBrowserDlg.ShowDialog()
 
                 'If DialogResult.OK, list the files in the folder.
                 If openResult = DialogResult.OK Then
-                    folderPath = openFileDlg.SelectedPath
+                    folderPath = folderBrowserDlg.SelectedPath
 
                     ListFiles(folderPath)
 
