@@ -58,9 +58,7 @@ Public Class TaxItemMap
     Private Sub btnUpdate_Click(sender As Object, e As EventArgs) Handles btnUpdate.Click
         parentAppSettings.ComboTextsToValues(dgvTaxItemMap)
         If ValidateGrid() Then
-            ' This local list is built fresh from the grid and assigned to currentEntity, not to
-            ' the field of the same name.
-            Dim treezTaxItemXRefList As New List(Of TreezXref)
+            Dim newTaxItemXRefList As New List(Of TreezXref)
             For Each dr As DataGridViewRow In dgvTaxItemMap.Rows
                 If dr.IsNewRow = False Then
                     Dim treezTaxItemXRef As New TreezXref
@@ -68,7 +66,7 @@ Public Class TaxItemMap
                     treezTaxItemXRef.TreezRate = CDec(dr.Cells(treezTaxRateIdx).Value)
                     treezTaxItemXRef.IsALExciseTax = dr.Cells(treezExciseIdx).Value
                     treezTaxItemXRef.QBListID = dr.Cells(qbTaxItemIdx).Value.ToString
-                    treezTaxItemXRefList.Add(treezTaxItemXRef)
+                    newTaxItemXRefList.Add(treezTaxItemXRef)
                 End If
             Next
             ' SelectedValue is the ListID of the chosen item; index 0 gives the placeholder's
@@ -76,8 +74,8 @@ Public Class TaxItemMap
             parentAppSettings.currentEntity.QBExciseALTaxItemID = cmbALExciseTaxItem.SelectedValue
             ' List.Sort is not stable, so rows sharing a name but differing in rate may be saved
             ' in any relative order.
-            If treezTaxItemXRefList.Count > 1 Then treezTaxItemXRefList.Sort(Function(x, y) x.TreezValue.ToUpper.CompareTo(y.TreezValue.ToUpper))
-            parentAppSettings.currentEntity.TaxItemXref = treezTaxItemXRefList
+            If newTaxItemXRefList.Count > 1 Then newTaxItemXRefList.Sort(Function(x, y) x.TreezValue.ToUpper.CompareTo(y.TreezValue.ToUpper))
+            parentAppSettings.currentEntity.TaxItemXref = newTaxItemXRefList
             Me.Close()
         End If
     End Sub
@@ -85,29 +83,29 @@ Public Class TaxItemMap
         Me.Close()
     End Sub
     Private Sub SetupTaxItemMapXrefGrid()
-        Dim emptyItemOffSetCharge As New QBSDKHelper.ItemOtherCharge
-        emptyItemOffSetCharge.ListID = ""
-        emptyItemOffSetCharge.FullName = "<Not Selected>"
-        Dim tempQBTaxItemChargeList As List(Of QBSDKHelper.ItemOtherCharge)
+        Dim notSelectedTaxItem As New QBSDKHelper.ItemOtherCharge
+        notSelectedTaxItem.ListID = ""
+        notSelectedTaxItem.FullName = "<Not Selected>"
+        Dim alExciseTaxItemList As List(Of QBSDKHelper.ItemOtherCharge)
         ' qbTaxItemList is sorted and given the placeholder in place, so later opens of this form
         ' find it at index 0 and skip this step. An empty list gets the placeholder alone.
-        If parentAppSettings.qbTaxItemList.Count > 0 AndAlso parentAppSettings.qbTaxItemList(0).FullName = emptyItemOffSetCharge.FullName Then
+        If parentAppSettings.qbTaxItemList.Count > 0 AndAlso parentAppSettings.qbTaxItemList(0).FullName = notSelectedTaxItem.FullName Then
             'Do nothing already in place
         Else
             parentAppSettings.qbTaxItemList.Sort(Function(x, y) x.FullName.CompareTo(y.FullName))
-            parentAppSettings.qbTaxItemList.Insert(0, emptyItemOffSetCharge)
+            parentAppSettings.qbTaxItemList.Insert(0, notSelectedTaxItem)
         End If
         ' A separate list gives this combo box its own binding, apart from the grid column that
         ' binds to qbTaxItemList itself.
-        tempQBTaxItemChargeList = New List(Of QBSDKHelper.ItemOtherCharge)
+        alExciseTaxItemList = New List(Of QBSDKHelper.ItemOtherCharge)
         For Each taxCharge As QBSDKHelper.ItemOtherCharge In parentAppSettings.qbTaxItemList
-            tempQBTaxItemChargeList.Add(taxCharge)
+            alExciseTaxItemList.Add(taxCharge)
         Next
 
         initializing = True
         ' Clearing DataSource first makes the combo box rebind even when given the same items.
         cmbALExciseTaxItem.DataSource = Nothing
-        cmbALExciseTaxItem.DataSource = tempQBTaxItemChargeList
+        cmbALExciseTaxItem.DataSource = alExciseTaxItemList
         cmbALExciseTaxItem.DisplayMember = "FullName"
         cmbALExciseTaxItem.ValueMember = "ListID"
         ' Index 0 is the "<Not Selected>" placeholder.
@@ -143,24 +141,24 @@ Public Class TaxItemMap
         initializing = True
         If treezTaxItemXRefList IsNot Nothing AndAlso treezTaxItemXRefList.Count > 0 Then
             For Each treezTaxItemMap As TreezXref In treezTaxItemXRefList
-                Dim headeridx As Integer = dgvTaxItemMap.Rows.Add()
-                dgvTaxItemMap.Rows(headeridx).Cells(treezTaxItemIdx).Value = treezTaxItemMap.TreezValue
-                dgvTaxItemMap.Rows(headeridx).Cells(treezTaxRateIdx).Value = treezTaxItemMap.TreezRate.Value
-                dgvTaxItemMap.Rows(headeridx).Cells(treezExciseIdx).Value = treezTaxItemMap.IsALExciseTax.Value
+                Dim newRowIdx As Integer = dgvTaxItemMap.Rows.Add()
+                dgvTaxItemMap.Rows(newRowIdx).Cells(treezTaxItemIdx).Value = treezTaxItemMap.TreezValue
+                dgvTaxItemMap.Rows(newRowIdx).Cells(treezTaxRateIdx).Value = treezTaxItemMap.TreezRate.Value
+                dgvTaxItemMap.Rows(newRowIdx).Cells(treezExciseIdx).Value = treezTaxItemMap.IsALExciseTax.Value
 
                 If String.IsNullOrEmpty(treezTaxItemMap.QBListID) Then
-                    dgvTaxItemMap.Rows(headeridx).Cells(qbTaxItemIdx).Value = emptyItemOffSetCharge.ListID
+                    dgvTaxItemMap.Rows(newRowIdx).Cells(qbTaxItemIdx).Value = notSelectedTaxItem.ListID
                 Else
-                    Dim categoryList = From ic In parentAppSettings.qbTaxItemList Where ic.ListID = treezTaxItemMap.QBListID
-                    If categoryList.Count = 1 Then
-                        dgvTaxItemMap.Rows(headeridx).Cells(qbTaxItemIdx).Value = categoryList.Single.ListID
+                    Dim matchingTaxItems = From ic In parentAppSettings.qbTaxItemList Where ic.ListID = treezTaxItemMap.QBListID
+                    If matchingTaxItems.Count = 1 Then
+                        dgvTaxItemMap.Rows(newRowIdx).Cells(qbTaxItemIdx).Value = matchingTaxItems.Single.ListID
                     Else
-                        dgvTaxItemMap.Rows(headeridx).Cells(qbTaxItemIdx).Value = emptyItemOffSetCharge.ListID
+                        dgvTaxItemMap.Rows(newRowIdx).Cells(qbTaxItemIdx).Value = notSelectedTaxItem.ListID
                     End If
                 End If
             Next
         Else
-            If dgvTaxItemMap.Rows.Count > 0 Then dgvTaxItemMap.Rows(0).Cells(qbTaxItemIdx).Value = emptyItemOffSetCharge.ListID
+            If dgvTaxItemMap.Rows.Count > 0 Then dgvTaxItemMap.Rows(0).Cells(qbTaxItemIdx).Value = notSelectedTaxItem.ListID
         End If
         initializing = False
         ' Subscribed here rather than with Handles, so this method must run only once per form.
