@@ -126,14 +126,14 @@ Public Class GenerateProductMap
                                 Dim invAssetAccount = qbquery.QuerySingle(TreezToQBMethodHelper.qbconn, TreezToQBMethodHelper.qbResponse)
                                 If TreezToQBMethodHelper.qbResponse.isValidResponse AndAlso Not String.IsNullOrEmpty(invAssetAccount.Name) Then
                                     'Assign account
-                                    Dim nme As String = invAssetAccount.FullName.Substring((assetAccount.FullName.Length + 1))
-                                    ' nme is the part after "Parent:". For example "Inventory
+                                    Dim categoryName As String = invAssetAccount.FullName.Substring((assetAccount.FullName.Length + 1))
+                                    ' categoryName is the part after "Parent:". For example "Inventory
                                     ' Asset:FLOWER" minus "Inventory Asset:" gives "FLOWER". The
                                     ' override applies only when exactly one entry has that
                                     ' category.
-                                    Dim pmrx = products.Where(Function(x) x.TreezValue = nme)
-                                    If pmrx.Count = 1 Then
-                                        pmrx.Single.QBInventoryAssetListID = invAssetAccount.ListID
+                                    Dim categoryEntries = products.Where(Function(x) x.TreezValue = categoryName)
+                                    If categoryEntries.Count = 1 Then
+                                        categoryEntries.Single.QBInventoryAssetListID = invAssetAccount.ListID
                                     End If
                                 End If
                             End If
@@ -149,10 +149,10 @@ Public Class GenerateProductMap
                                 If TreezToQBMethodHelper.qbResponse.isValidResponse AndAlso Not String.IsNullOrEmpty(cogsRexpenseAccount.Name) Then
                                     'Assign account
 
-                                    Dim nme As String = cogsRexpenseAccount.FullName.Substring((cogsAccount.FullName.Length + 1))
-                                    Dim pmrx = products.Where(Function(x) x.TreezValue = nme)
-                                    If pmrx.Count = 1 Then
-                                        pmrx.Single.QBCostOfGoodsSoldListID = cogsRexpenseAccount.ListID
+                                    Dim categoryName As String = cogsRexpenseAccount.FullName.Substring((cogsAccount.FullName.Length + 1))
+                                    Dim categoryEntries = products.Where(Function(x) x.TreezValue = categoryName)
+                                    If categoryEntries.Count = 1 Then
+                                        categoryEntries.Single.QBCostOfGoodsSoldListID = cogsRexpenseAccount.ListID
                                     End If
 
                                 End If
