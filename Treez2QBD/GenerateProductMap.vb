@@ -68,7 +68,6 @@ Public Class GenerateProductMap
                     lblQBFileStatus.Text = "Connecting to " & System.IO.Path.GetFileName(locToSet.QBFullFileName)
                     lblQBFileStatus.Refresh()
 
-                    Dim connectionOK As Boolean = True
                     TreezToQBMethodHelper.qbconn = New QBConnection
                     TreezToQBMethodHelper.connInfo.UseCurrentOpenQBFile = TreezToQBMethodHelper.useCurrentOpenQBFile
                     TreezToQBMethodHelper.connInfo.QbFileAndPath = locToSet.QBFullFileName
