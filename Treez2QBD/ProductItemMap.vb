@@ -228,7 +228,7 @@ Public Class ProductItemMap
 
 
         ' "= Not True" is the same as "= False". All seven columns are created in every mode, so
-        ' every index lookup from 339 onward finds its column. Only the arguments for the mode's
+        ' every index lookup in the rows below finds its column. Only the arguments for the mode's
         ' unused columns differ.
         If parentAppSettings.currentEntity.BreakoutAdultMedical = Not True Then
             CommonMethod.InsertGridComboBoxColumn(Me.dgvProductMap, newColIndx, "QB Cost of Goods Sold",
@@ -647,7 +647,7 @@ Public Class ProductItemMap
     Private Sub dgvProductMap_DataError(sender As Object, e As DataGridViewDataErrorEventArgs) Handles dgvProductMap.DataError
         ' Setting "" makes the cell match the placeholder's ListID, so a value missing from the
         ' combo's data source shows as "<Not Selected>" instead of raising the error again. For
-        ' example, a saved item id that no longer exists in the item list is loaded at 519, fails
+        ' example, a saved item id that no longer exists in the item list is loaded into its cell, fails
         ' here, and is then caught by ValidateGrid.
         dgvProductMap.Rows(e.RowIndex).Cells(e.ColumnIndex).Value = ""
     End Sub
