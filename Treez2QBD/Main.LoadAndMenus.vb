@@ -22,8 +22,7 @@ Partial Public Class Main
                 My.Settings.Save()
             End If
 
-            ' Check for command line arguments. Set Defaults
-
+            ' Check for command line arguments
             ' Switches are matched without regard to case. Unknown arguments are ignored.
             For Each Arg As String In My.Application.CommandLineArgs
 
