@@ -173,7 +173,7 @@ Partial Public Class Main
                                         Dim amount As Decimal
                                         Dim exciseTaxAmount As Decimal
                                         Dim balanceAmount As Decimal
-                                        Dim isPostEnciteTax As Boolean
+                                        Dim isSinglePair As Boolean
 
                                         If String.IsNullOrEmpty(adjustment.Product_Type) Then
                                             msg = "Treez Product Type is missing for transaction(s) on " & adjustment.Date.Value.ToShortDateString & " for Reason '" & adjustment.Type & "'"
@@ -205,12 +205,12 @@ Partial Public Class Main
                                             ' Determine if adjustment is using Excise Tax configuration
                                             If (Not entity.QBInvAdjustExciseTaxAdjustAccountID Is Nothing) AndAlso Not entity.ExciseInCOGS.GetValueOrDefault() Then
                                                 ' Adjustment is using Excise Tax configuration. Amount is split into 2 lines when there is a balance
-                                                isPostEnciteTax = balanceAmount = 0
+                                                isSinglePair = balanceAmount = 0
                                             Else
-                                                isPostEnciteTax = True
+                                                isSinglePair = True
                                             End If
 
-                                            If isPostEnciteTax Then
+                                            If isSinglePair Then
                                                 ' Do not post 0 $ line
                                                 If amount <> 0 Then
                                                     ' Increase or decrease based on positive or negative amount
