@@ -348,10 +348,10 @@ Partial Public Class Main
                                                     End If
                                                 End If
                                             Else
-                                                Dim debitAccountB As String
-                                                Dim creditAccountA As String
-                                                debitAccountB = ""
-                                                creditAccountA = ""
+                                                Dim exciseDebitAccount As String
+                                                Dim exciseCreditAccount As String
+                                                exciseDebitAccount = ""
+                                                exciseCreditAccount = ""
                                                 ' A zero amount is skipped here as well, even when
                                                 ' PreExciseCost is nonzero.
                                                 If amount <> 0 Then
@@ -419,13 +419,13 @@ Partial Public Class Main
                                                         ' Example: TotalCost 12.50 and PreExciseCost 10.00
                                                         ' give debits of 10.00 and 2.50 against a credit of
                                                         ' 12.50.
-                                                        debitAccountB = entity.QBInvAdjustExciseTaxAdjustAccountID
+                                                        exciseDebitAccount = entity.QBInvAdjustExciseTaxAdjustAccountID
                                                         creditAccount = adjAccountID
                                                     Else
                                                         ' Decrease is a CREDIT to COGS (adjust) account based on negative number
                                                         debitAccount = adjAccountID
                                                         creditAccount = productTypeAccountID
-                                                        creditAccountA = entity.QBInvAdjustExciseTaxAdjustAccountID
+                                                        exciseCreditAccount = entity.QBInvAdjustExciseTaxAdjustAccountID
                                                         ' For a decrease the amounts are made positive and
                                                         ' the balance is recomputed from them, which flips
                                                         ' its sign. Example: TotalCost -12.50 and
@@ -442,10 +442,10 @@ Partial Public Class Main
                                                     Dim debitItem As QBDebitCredit = New QBDebitCredit
                                                     debitItem.LineType = DebitCreditType.Debit
                                                     debitItem.AccountRef.ListID = debitAccount
-                                                    ' debitAccountB is set only for an increase, so it
+                                                    ' exciseDebitAccount is set only for an increase, so it
                                                     ' alone decides whether this first debit carries
                                                     ' exciseTaxAmount or the full amount.
-                                                    If Not String.IsNullOrEmpty(debitAccountB) Then
+                                                    If Not String.IsNullOrEmpty(exciseDebitAccount) Then
                                                         debitItem.Amount = exciseTaxAmount
                                                     Else
                                                         debitItem.Amount = amount
@@ -456,10 +456,10 @@ Partial Public Class Main
 
                                                     journalAddEntry.DebitCreditList.Add(debitItem)
                                                     ' Add Excise Tax
-                                                    If Not String.IsNullOrEmpty(debitAccountB) Then
+                                                    If Not String.IsNullOrEmpty(exciseDebitAccount) Then
                                                         debitItem = New QBDebitCredit
                                                         debitItem.LineType = DebitCreditType.Debit
-                                                        debitItem.AccountRef.ListID = debitAccountB
+                                                        debitItem.AccountRef.ListID = exciseDebitAccount
                                                         debitItem.Amount = balanceAmount
                                                         debitItem.Memo = adjustment.Product_Type & " (" & mapToQBAccountValueQ.Single.TreezValue & ")"
                                                         If Not String.IsNullOrEmpty(entity.QBClassID) Then debitItem.ClassRef.ListID = entity.QBClassID
@@ -469,10 +469,10 @@ Partial Public Class Main
                                                     Dim creditItem As QBDebitCredit = New QBDebitCredit
                                                     creditItem.LineType = DebitCreditType.Credit
                                                     creditItem.AccountRef.ListID = creditAccount
-                                                    ' creditAccountA is set only for a decrease, so it
+                                                    ' exciseCreditAccount is set only for a decrease, so it
                                                     ' alone decides whether this credit carries
                                                     ' exciseTaxAmount or the full amount.
-                                                    If Not String.IsNullOrEmpty(creditAccountA) Then
+                                                    If Not String.IsNullOrEmpty(exciseCreditAccount) Then
                                                         creditItem.Amount = exciseTaxAmount
                                                     Else
                                                         creditItem.Amount = amount
@@ -483,7 +483,7 @@ Partial Public Class Main
                                                     journalAddEntry.DebitCreditList.Add(creditItem)
 
                                                     ' Add Excise Tax
-                                                    If Not String.IsNullOrEmpty(creditAccountA) Then
+                                                    If Not String.IsNullOrEmpty(exciseCreditAccount) Then
                                                         ' A zero balance never reaches this point, because
                                                         ' it takes the single-pair path above. A positive
                                                         ' balance is credited to the excise account. A
@@ -495,7 +495,7 @@ Partial Public Class Main
                                                         If balanceAmount > 0 Then
                                                             creditItem = New QBDebitCredit
                                                             creditItem.LineType = DebitCreditType.Credit
-                                                            creditItem.AccountRef.ListID = creditAccountA
+                                                            creditItem.AccountRef.ListID = exciseCreditAccount
                                                             creditItem.Amount = balanceAmount
                                                             creditItem.Memo = adjustment.Product_Type & " (" & mapToQBAccountValueQ.Single.TreezValue & ")"
                                                             If Not String.IsNullOrEmpty(entity.QBClassID) Then creditItem.ClassRef.ListID = entity.QBClassID
@@ -504,7 +504,7 @@ Partial Public Class Main
                                                         Else
                                                             debitItem = New QBDebitCredit
                                                             debitItem.LineType = DebitCreditType.Debit
-                                                            debitItem.AccountRef.ListID = creditAccountA
+                                                            debitItem.AccountRef.ListID = exciseCreditAccount
                                                             debitItem.Amount = -balanceAmount
                                                             debitItem.Memo = adjustment.Product_Type & " (" & mapToQBAccountValueQ.Single.TreezValue & ")"
                                                             If Not String.IsNullOrEmpty(entity.QBClassID) Then debitItem.ClassRef.ListID = entity.QBClassID
