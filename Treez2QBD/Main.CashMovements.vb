@@ -71,7 +71,7 @@ Partial Public Class Main
                          End Function
 
         ' Total of the movements posted for the day, used only in the success message.
-        Dim addCount As Decimal
+        Dim addedTotal As Decimal
 
         Try
             ' With no company file configured, no day is processed.
@@ -93,7 +93,7 @@ Partial Public Class Main
                         Dim jeList As List(Of JournalEntry)
                         Dim isExistInQB As Boolean
 
-                        addCount = 0
+                        addedTotal = 0
                         msg = "Processing " & entity.EntityName & " cash movement Journal Entries for " & currentDate.ToShortDateString
                         summaryList.Add(entity.EntityName, entity.TreezAPIStoreID.Value.ToString, "Cash Movement", currentDate, msg)
                         LogEntry(logFile, msg)
@@ -198,7 +198,7 @@ Partial Public Class Main
                                             If debitAccount = "1" Then debitAccount = entity.QBDropClearingAccountID
                                         End If
 
-                                        addCount += amount
+                                        addedTotal += amount
                                         If isSummary Then
                                             UpdateSummaryList(debitSummaryList, toName, debitAccount, amount, "debit", entity, currentDate)
                                             UpdateSummaryList(creditSummaryList, fromName, creditAccount, amount, "credit", entity, currentDate)
@@ -229,7 +229,7 @@ Partial Public Class Main
                                         Try
                                             journalAddEntry.Add(qbconn, qbResponse)
                                             If qbResponse.isValidResponse Then
-                                                msg = "Cash Movement Journal Entry Ref Number '" & journalAddEntry.RefNumber & "' is added. Total amount: " & addCount.ToString("C2")
+                                                msg = "Cash Movement Journal Entry Ref Number '" & journalAddEntry.RefNumber & "' is added. Total amount: " & addedTotal.ToString("C2")
                                                 summaryList.Add(entity.EntityName, entity.TreezAPIStoreID.Value.ToString, "Cash Movement", currentDate, msg)
                                                 LogEntry(logFile, msg)
                                             Else

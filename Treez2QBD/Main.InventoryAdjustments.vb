@@ -73,7 +73,7 @@ Partial Public Class Main
 
         ' This is the sum of absolute amounts of the adjustments posted for the day. It is reset
         ' each day and used only in the success message.
-        Dim addCount As Decimal
+        Dim addedTotal As Decimal
 
         Try
             ' With no company file configured, no day is processed and no summary message is
@@ -101,7 +101,7 @@ Partial Public Class Main
                         ' This is reset each day so a missing Product_Type on one day does not
                         ' discard the next day's lines.
                         isInvalidProductXref = False
-                        addCount = 0
+                        addedTotal = 0
                         msg = "Processing " & entity.EntityName & " inventory adjustment Journal Entries for " & currentDate.ToShortDateString
                         summaryList.Add(entity.EntityName, entity.TreezAPIStoreID.Value.ToString, "Inv Adjustments", currentDate, msg)
                         LogEntry(logFile, "Processing " & entity.EntityName & " inventory adjustment Journal Entries for " & currentDate.ToShortDateString)
@@ -268,7 +268,7 @@ Partial Public Class Main
                                                         msg = "Inventory adjustments Journal Entry entry not added."
                                                         ' When the inventory asset account and the
                                                         ' adjustment account are the same, the adjustment is
-                                                        ' left out entirely: no lines are added, addCount is
+                                                        ' left out entirely: no lines are added, addedTotal is
                                                         ' not increased, and the rest of the day still
                                                         ' posts. The excluded amount shown is the unrounded
                                                         ' TotalCost.
@@ -281,7 +281,7 @@ Partial Public Class Main
                                                     Else
                                                         ' Continue processing if accounts are not the same
                                                         ' Accumulate total inventory adjustments amount
-                                                        addCount += Math.Abs(amount)
+                                                        addedTotal += Math.Abs(amount)
 
                                                         ' Debit/Credit accounts are based on positive
                                                         ' Increasing positive 16 - DEBIT COGS CREDIT inventory
@@ -400,7 +400,7 @@ Partial Public Class Main
                                                     End If
 
                                                     ' Accumulate total inventory adjustments amount
-                                                    addCount += Math.Abs(amount)
+                                                    addedTotal += Math.Abs(amount)
 
                                                     ' Debit/Credit accounts are based on positive
                                                     ' Increasing positive 16 - DEBIT COGS CREDIT inventory
@@ -554,11 +554,11 @@ Partial Public Class Main
                                             If journalAddEntry.DebitCreditList.Count > 0 Then
                                                 journalAddEntry.Add(qbconn, qbResponse)
                                                 If qbResponse.isValidResponse Then
-                                                    If addCount > 0 Then
+                                                    If addedTotal > 0 Then
                                                         msg = "Inventory Adjustments Journal Entry Ref Number '" & journalAddEntry.RefNumber & "' is added."
-                                                        msg &= " Total amount: " & addCount.ToString("C2")
+                                                        msg &= " Total amount: " & addedTotal.ToString("C2")
                                                         summaryList.Add(entity.EntityName, entity.TreezAPIStoreID.Value.ToString, "Inv Adjustments", currentDate, msg)
-                                                        LogEntry(logFile, "Inventory Adjustments Journal Entry Ref Number '" & journalAddEntry.RefNumber & "' is added." & " Total amount: " & addCount.ToString("C2"))
+                                                        LogEntry(logFile, "Inventory Adjustments Journal Entry Ref Number '" & journalAddEntry.RefNumber & "' is added." & " Total amount: " & addedTotal.ToString("C2"))
                                                     End If
                                                 Else
                                                     ' This stops the last processed date from being
