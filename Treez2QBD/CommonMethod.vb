@@ -337,13 +337,10 @@ Public Module CommonMethod
         xmlWriter.Close()
     End Sub
 
-    ''' <summary>
-    ''' xml is the path of the file to read, not XML text.
-    ''' </summary>
-    Public Function Deserialize(Of T)(ByVal xml As String) As T
+    Public Function Deserialize(Of T)(ByVal filePath As String) As T
         Dim xmlserial As XmlSerializer = New XmlSerializer(GetType(T))
         ' The file is only read, and Using closes it also when the content throws.
-        Using fs As New FileStream(xml, FileMode.Open, FileAccess.Read)
+        Using fs As New FileStream(filePath, FileMode.Open, FileAccess.Read)
             Dim tr As New Xml.XmlTextReader(fs)
             ' Leaves the reader with no resolver, so external resources the file refers to are not
             ' fetched.

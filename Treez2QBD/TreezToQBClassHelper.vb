@@ -108,13 +108,13 @@ Public Class TreezToQBClassHelper
                 xw.Flush()
             End Using
         End Sub
-        Private Function Deserialize(Of T)(ByVal xml As String) As T
+        Private Function Deserialize(Of T)(ByVal filePath As String) As T
 
             Dim xs As New XmlSerializer(GetType(T))
             ' FileMode.Open throws if the file is missing. The settings constructor checks
             ' File.Exists before calling this. The file is only read, and Using closes it also
             ' when the content throws.
-            Using fs As New FileStream(xml, FileMode.Open, FileAccess.Read)
+            Using fs As New FileStream(filePath, FileMode.Open, FileAccess.Read)
                 Dim xtr As New XmlTextReader(fs)
                 ' With DTDs prohibited, a file containing a DOCTYPE raises an XmlException instead of
                 ' having its entity declarations processed.
