@@ -214,7 +214,7 @@ Public Class TreezToQBClassHelper
         Private _refreshToken As String
 #End Region
 
-#Region "TreezEntity Constructors"
+#Region "QBFileInfo Constructors"
         Public Sub New()
             ' New entries have no Id, and GetQBFile cannot find an entry until an Id is assigned.
             Id = Nothing
@@ -229,7 +229,7 @@ Public Class TreezToQBClassHelper
             RefreshToken = ""
         End Sub
 #End Region
-#Region "TreezEntity Public Properties"
+#Region "QBFileInfo Public Properties"
         Public Property Id As Guid?
             Get
                 Return _id
