@@ -148,12 +148,12 @@ Public Class TreezToQBClassHelper
                 ' Entries whose Id is Nothing never match, because comparing a null Guid? with a
                 ' Guid gives Nothing, which the Where clause treats as false. The list must not be
                 ' Nothing here, or the query throws.
-                Dim x = From y In _qbFileInfoList
-                        Where y.Id = qbID
+                Dim idMatchQ = From y In _qbFileInfoList
+                               Where y.Id = qbID
                 ' Zero matches and more than one match both fall through to the blank default, so
                 ' two entries sharing an Id make that Id unfindable.
-                If x.Count = 1 Then
-                    GetQBFile = x.Single
+                If idMatchQ.Count = 1 Then
+                    GetQBFile = idMatchQ.Single
                 End If
             End If
         End Function
