@@ -175,23 +175,23 @@ Public Module CommonMethod
     End Sub
 
     Function BuildFullFilename(ByVal filePath As String, ByVal fileName As String, Optional delimiter As String = "\")
-        Dim tmpStr As String
+        Dim fullFilename As String
 
-        tmpStr = Trim(filePath)
+        fullFilename = Trim(filePath)
 
         ' Adds the delimiter only when the path doesn't already end with it. " C:\Data " and "
         ' a.txt " give "C:\Data\a.txt". An empty path gives just the trimmed file name.
-        If tmpStr.Length > 0 Then
-            If tmpStr.Substring(tmpStr.Length - 1) <> delimiter Then
-                tmpStr += (delimiter + Trim(fileName))
+        If fullFilename.Length > 0 Then
+            If fullFilename.Substring(fullFilename.Length - 1) <> delimiter Then
+                fullFilename += (delimiter + Trim(fileName))
             Else
-                tmpStr += Trim(fileName)
+                fullFilename += Trim(fileName)
             End If
         Else    ' No path to the file
-            tmpStr = Trim(fileName)
+            fullFilename = Trim(fileName)
         End If
 
-        Return tmpStr
+        Return fullFilename
     End Function
 
     Public Sub AddListItem(ByVal SettingsList As List(Of CommonClass.ConfigItem), ByVal cfgName As String, ByVal cfgDescription As String, ByVal cfgDataType As String, Optional ByVal cfgDataMinLength As Integer = 0, Optional ByVal cfgDataMaxLength As Integer = 0)
