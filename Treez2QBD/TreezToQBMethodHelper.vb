@@ -116,7 +116,7 @@ Module TreezToQBMethodHelper
                         ' Exclusion is by exact property name, case-sensitive.
                         If Not excludeList.Contains(propName) Then
                             'See if this is a KVP
-                            If currProp.PropertyType.Name.ToString.Contains("KeyValuePair") Then
+                            If currProp.PropertyType.Name.Contains("KeyValuePair") Then
                                 If currProp.GetValue(source1).Key <> currProp.GetValue(source2).Key Or
                                     currProp.GetValue(source1).Value <> currProp.GetValue(source2).Value Then
                                     CompareObjects = False
