@@ -228,15 +228,12 @@ Public Module CommonMethod
     End Function
 
     Public Function GetUserName(Optional ByVal fullName As Boolean = False) As String
-        Dim RetStr As String
-
         If fullName Then
             Return My.User.Name
         Else
             If TypeOf My.User.CurrentPrincipal Is WindowsPrincipal Then
                 Dim parts() As String = Split(My.User.Name, "\")
-                RetStr = parts(1)
-                Return RetStr
+                Return parts(1)
 
             Else
                 Return My.User.Name

@@ -146,10 +146,7 @@ Partial Public Class Main
                             If Not isExistInQB Then
                                 ' Get inventory adjustments from Treez
                                 Dim adjustList As List(Of Treez_3_API_Helper.TreezAPI.InventoryAdjustment)
-                                Dim tStoreLocation As String
 
-                                tStoreLocation = demoLocation
-                                If String.IsNullOrEmpty(tStoreLocation) Then tStoreLocation = entity.TreezLocation
                                 TreezAPI = New Treez_3_API_Helper.TreezAPI(isTreez3Sandbox, webServiceDomain)
                                 ' Adjustments are requested for this store one day at a time.
                                 adjustList = TreezAPI.GetInventoryAdjustments(CInt(entity.TreezAPIStoreID.Value), currentDate)
